@@ -1,0 +1,13 @@
+Friend Class MyAddin
+    Inherits VALRETIAToolInterface.SolidEdgeAddin
+
+    ''' <summary>
+    ''' Only passes the Solid Edge add-in object to the base class.
+    ''' </summary>
+    Friend Sub New(ByVal SEAddin As SolidEdgeFramework_VALRETIA.AddIn)
+        MyBase.New(SEAddin)
+
+
+    End Sub
+
+End Class
