@@ -6,19 +6,27 @@ set -euo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
 CONFIG=${CONFIG:-Debug}
+# native replacements of Windows DLLs (stubs/native/<name>.c -> out/lib<name>.so, found by Mono next to the assemblies)
+mkdir -p out
+for c in stubs/native/*.c; do
+  [ -e "$c" ] || continue
+  gcc -shared -fPIC -O2 -o "out/lib$(basename "${c%.c}").so" "$c" -ldl
+done
+# tests run from their own bin folders: let Mono find the native replacements in out/ there too
+export LD_LIBRARY_PATH="$PWD/out${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}"
 dotnet build VALRETIA.slnx -c "$CONFIG" -nologo -v:minimal
 [ "${1:-}" = "test" ] || exit 0
 
 NUGET=${NUGET_PACKAGES:-$HOME/.nuget/packages}
 RUNNER="$NUGET/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
 dlls=()
-for proj in tests/*/*.*proj; do
-  [ -e "$proj" ] || continue
+# the test projects that the solution holds
+for proj in $(grep -o 'Path="tests/[^"]*"' VALRETIA.slnx | cut -d'"' -f2); do
   name=$(basename "${proj%.*}")
   dlls+=("$(dirname "$proj")/bin/$CONFIG/$name.dll")
 done
 [ ${#dlls[@]} -gt 0 ] || { echo "no test projects"; exit 1; }
-mkdir -p out/test-results
+rm -rf out/test-results; mkdir -p out/test-results
 rc=0
 for dll in "${dlls[@]}"; do
   xvfb-run -a mono "$RUNNER" "$dll" -noappdomain -xml "out/test-results/$(basename "$dll" .dll).xml" || rc=1

@@ -205,7 +205,7 @@ Public Class FormTransAdmin
     For ind As Integer = 1 To TheTrans.TranslationStorage.LanguageCount
       ' Index is 1-based: with Languages {"EN","DE"} the items are (EN,1) and (DE,2).
       ' CboLang_SelectedIndexChanged copies it into SecLang.
-      cbo.Items.Add(New With {.Name = TheTrans.TranslationReader.Languages(ind - 1), .Index = ind})
+      cbo.Items.Add(New With {.Name = TheTrans.TranslationReader.Languages(ind - 1), .Index = TheTrans.TranslationReader.LanguageIndex(TheTrans.TranslationReader.Languages(ind - 1))})
 
     Next
     cbo.DisplayMember = "Name"
@@ -629,7 +629,7 @@ Public Class FormTransAdmin
     ' DefaultButton2 makes No the default answer. A language with zero translations stays, because
     ' both the question and the deletion are skipped.
     If iCount > 0 AndAlso
-      MsgBox(MyNLS.NLTranslate("Messages", "AskDeleteAllCategoryTranslations",
+      MsgBox(MyNLS.NLTranslate("Messages", "AskDeleteAllLanguageTranslations",
                                TranslationRead.FindLanguageName(CurrentLanguage), CStr(iCount)),
              MsgBoxStyle.YesNo + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2, My.Application.Info.Title) = MsgBoxResult.Yes Then
 
@@ -689,7 +689,7 @@ Public Class FormTransAdmin
     iCount = TranslationRead.TranslationCountByCategory(CurrentCategory)
 
     If iCount > 0 Then
-      Result = CType(MsgBox(MyNLS.NLTranslate("Messages", "AskDeleteAllLanguageTranslations", CurrentCategory, CStr(iCount)),
+      Result = CType(MsgBox(MyNLS.NLTranslate("Messages", "AskDeleteAllCategoryTranslations", CurrentCategory, CStr(iCount)),
              MsgBoxStyle.YesNo + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2, My.Application.Info.Title), DialogResult)
     End If
     ' With zero translations no question is asked and Result keeps its default (None). The iCount
@@ -834,7 +834,7 @@ Public Class FormTransAdmin
 
       ' ReleaseComObject frees the COM reference at once instead of leaving it to the garbage
       ' collector.
-      System.Runtime.InteropServices.Marshal.ReleaseComObject(SeInstall)
+      If System.Runtime.InteropServices.Marshal.IsComObject(SeInstall) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(SeInstall)
 
     End If
 

@@ -37,7 +37,7 @@ Public Class NewValuesForm
     End Sub
 
     Private Sub TBoxValue1_Validating(sender As Object, e As CancelEventArgs) Handles TBoxValue1.Validating
-        Dim errId As LangTranslationEditor.EEditError = LangTranslationEditor.EEditError.NoEdit
+        Dim errId As LangTranslationEditor.EEditError = LangTranslationEditor.EEditError.Success
         ' An empty box is not checked and its error mark is cleared.
         If TBoxValue1.Text.Length = 0 Then
             ErrorProvider1.SetError(TBoxValue1, "")
@@ -52,7 +52,7 @@ Public Class NewValuesForm
             Case EValidateType.Key
                 errId = TransEdit.ValidateKey(TBoxValue1.Text, CurrentCategory)
         End Select
-        If errId <> LangTranslationEditor.EEditError.NoEdit Then
+        If errId <> LangTranslationEditor.EEditError.Success Then
             ' Cancel keeps the focus in the box, and the text is selected so it can be typed over
             ' directly.
             e.Cancel = True
@@ -70,9 +70,9 @@ Public Class NewValuesForm
         Dim typeName As String = myNls.NLTranslate("NewKeyForm", valType.ToString)
 
         Select Case status
-            Case LangTranslationEditor.EEditError.InvalidExisting
+            Case LangTranslationEditor.EEditError.Exists
                 retVal = myNls.NLTranslate("NewKeyForm", "InvalidExisting", typeName, value)
-            Case LangTranslationEditor.EEditError.InvalidValue
+            Case LangTranslationEditor.EEditError.Invalid
                 retVal = myNls.NLTranslate("NewKeyForm", "InvalidValue", typeName, value)
         End Select
         Return retVal

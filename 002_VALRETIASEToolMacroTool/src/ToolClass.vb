@@ -110,6 +110,7 @@ Public Class VALRETIATool
                     strCmdID = strCmdID.Trim()
                     If strCmdID = "" Then
                         m_CommandEnabled(i) = False
+                        i += 1
                         Continue For
                     End If
                     ' Created per command, so each message lists only the language-file errors of
@@ -132,7 +133,7 @@ Public Class VALRETIATool
                                         m_Nls.LangFilePath & "\" & _
                                         m_Nls.LangFileName & _
                                         vbCrLf & sb.ToString)
-                        FoundLangFileError = False
+                        FoundLangFileError = True
                     End If
                     Dim aCmd As String() = Nothing
                     ' ListCommandMacros is matched to ListCommandID by position. A command without

@@ -42,6 +42,20 @@ Public Class OutputFormatter
     Dim _LineCount As Integer
 
     ''' <summary>
+    ''' Written for this build (011 calls it): without node output only the BOM is written.
+    ''' </summary>
+    Private _AllowMultipleRevisions As Boolean = False
+    Private _DoNodeOutput As Boolean = True
+
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal AllowMultipleRevisions As Boolean, ByVal DoNodeOutput As Boolean)
+        _AllowMultipleRevisions = AllowMultipleRevisions
+        _DoNodeOutput = DoNodeOutput
+    End Sub
+
+    ''' <summary>
     ''' Initializes the output process
     ''' Deletes old existing output files
     ''' Sets the Text file format
@@ -58,9 +72,9 @@ Public Class OutputFormatter
 
         ' This is kept for WriteNodes and WriteBom. GenerateOutputFileNames may still change
         ' its node and BOM modes.
-        Me._OutOptions = OOptions
+        Me._OutOptions = If(TryCast(TryCast(OOptions, ICloneable)?.Clone(), Framework.Interfaces.ITransferOutputOptions), OOptions)
 
-        Me._outFiles = GenerateOutputFileNames(OOptions, InParser)
+        Me._outFiles = GenerateOutputFileNames(Me._OutOptions, InParser)
         If Me._outFiles Is Nothing Then
             Me.ErrText = Me.ErrText
             success = False
@@ -139,18 +153,19 @@ Public Class OutputFormatter
     Public Function WriteNodes(ByVal TOptions As Framework.Interfaces.ITransferOptions, ByVal InParser As Framework.Interfaces.ITransferInputParser) As Boolean Implements Framework.Interfaces.ITransferOutputFormatter.WriteNodes
         logger.Info("Write element information")
         Dim retval As Boolean = False
+        If Not _DoNodeOutput Then Return (InParser.ErrText = "")
 
         Dim DataList As List(Of Framework.Interfaces.ITransferOptions.TransferFieldData) = Nothing
 
 
         ' Must run after InitOutput, which fills _outFiles and _OutOptions.
-        If (Me._OutOptions.OutputNodesMode = Framework.Interfaces.ITransferOutputOptions.eOutputNodeMode.Onefile) Then
+        If (Me._OutOptions.OutputNodesMode = Framework.Interfaces.ITransferOutputOptions.EOutputNodeMode.AllInOneFile) Then
 
             Dim ofile As TargetFile
             ofile = Me._outFiles.GetFile(InParser.TopElement.ID)
             With InParser
 
-                If Me._OutOptions.OutputGeneralMode = Framework.Interfaces.ITransferOutputOptions.eOutputMode.TransferIntoOneFile Then
+                If Me._OutOptions.OutputGeneralMode = Framework.Interfaces.ITransferOutputOptions.EOutputMode.NodesAndBOMInOneFile Then
                     ' In one-file transfer the node section name is written first. WriteBom
                     ' later appends its section to the same file, so WriteNodes has to run
                     ' before WriteBom.
@@ -197,7 +212,7 @@ Public Class OutputFormatter
             ' This overwrites ErrText, including any encoding message left by InitOutput.
             Me.ErrText = _outFiles.LastFileError
 
-        ElseIf Me._OutOptions.OutputNodesMode = VALRETIA.Framework.Interfaces.ITransferOutputOptions.eOutputNodeMode.individualfiles Then
+        ElseIf Me._OutOptions.OutputNodesMode = VALRETIA.Framework.Interfaces.ITransferOutputOptions.EOutputNodeMode.SeparateEachElement Then
 
             With InParser
 
@@ -252,13 +267,13 @@ Public Class OutputFormatter
         Dim ofile As TargetFile
 
         ' No BOM file was registered for this mode, so nothing is written.
-        If Me._OutOptions.OutputGeneralMode = Framework.Interfaces.ITransferOutputOptions.eOutputMode.SeparateNodesBom Then
+        If Me._OutOptions.OutputGeneralMode = Framework.Interfaces.ITransferOutputOptions.EOutputMode.OnlyNodes Then
             Return True
         Else
 
-            If (Me._OutOptions.OutputBomMode = Framework.Interfaces.ITransferOutputOptions.eOutputBomMode.Onefile) Then
+            If (Me._OutOptions.OutputBomMode = Framework.Interfaces.ITransferOutputOptions.EOutputBomMode.AllInOneFile) Then
                 Dim DataLists As List(Of List(Of Framework.Interfaces.ITransferOptions.TransferFieldData)) = Nothing
-                If Me._OutOptions.OutputGeneralMode = Framework.Interfaces.ITransferOutputOptions.eOutputMode.TransferIntoOneFile Then
+                If Me._OutOptions.OutputGeneralMode = Framework.Interfaces.ITransferOutputOptions.EOutputMode.NodesAndBOMInOneFile Then
                     ' In one-file transfer the BOM goes into the same file as the nodes, after
                     ' their lines.
                     ofile = Me._outFiles.GetFile(InParser.TopElement.ID)
@@ -267,7 +282,7 @@ Public Class OutputFormatter
                 End If
 
                 With InParser
-                    If Me._OutOptions.OutputGeneralMode = Framework.Interfaces.ITransferOutputOptions.eOutputMode.TransferIntoOneFile Then
+                    If Me._OutOptions.OutputGeneralMode = Framework.Interfaces.ITransferOutputOptions.EOutputMode.NodesAndBOMInOneFile Then
                         retval = ofile.WriteLine(Me._OutOptions.BomSectionName, True)
                     End If
                     retval = ofile.WriteLine(Me.GetDataHeader(Me._OutOptions.EnableBomHeader, TOptions.StructureFields, Me._OutOptions.BomFieldSeparator), True)
@@ -290,7 +305,7 @@ Public Class OutputFormatter
 
                                         retval = ofile.WriteLine(Me.GetNextDataLine(InParser.TConfig.StructureFields,
                                                                                     DataList,
-                                                                                    Me._OutOptions.EnableFieldTitles,
+                                                                                    Me._OutOptions.EnableBomTitles,
                                                                                     Me._OutOptions.BomTitleSeparator), True)
                                         If retval = False Then Exit For
                                     Next tEF
@@ -311,7 +326,7 @@ Public Class OutputFormatter
                         Return True
                     End If
                 End With
-            ElseIf Me._OutOptions.OutputBomMode = VALRETIA.Framework.Interfaces.ITransferOutputOptions.eOutputBomMode.individualfiles Then
+            ElseIf Me._OutOptions.OutputBomMode = VALRETIA.Framework.Interfaces.ITransferOutputOptions.EOutputBomMode.SeparateEachBomLevel Then
                 Dim DataLists As List(Of List(Of Framework.Interfaces.ITransferOptions.TransferFieldData)) = Nothing
                 ' Starts True, so an empty UniqueAsmElementList counts as success in this
                 ' mode.
@@ -335,7 +350,7 @@ Public Class OutputFormatter
                                     retval = Me._outFiles.GetFile("BOM_" & anElement.ID).WriteLine(
                                         Me.GetNextDataLine(InParser.TConfig.StructureFields,
                                                            DataList,
-                                                           Me._OutOptions.EnableFieldTitles,
+                                                           Me._OutOptions.EnableBomTitles,
                                                            Me._OutOptions.BomTitleSeparator), True)
                                     If retval = False Then Exit For
                                 Next tEF
@@ -388,24 +403,24 @@ Public Class OutputFormatter
         logger.InfoFormat("write to {0}", OOptions.TargetPath)
         If Directory.Exists(OOptions.TargetPath) Then
 
-            If OOptions.OutputGeneralMode = Framework.Interfaces.ITransferOutputOptions.eOutputMode.TransferIntoOneFile Then
+            If OOptions.OutputGeneralMode = Framework.Interfaces.ITransferOutputOptions.EOutputMode.NodesAndBOMInOneFile Then
                 ' This changes the caller's options object, the same one held in _OutOptions.
                 ' As a result, WriteNodes and WriteBom both take their one-file branches in
                 ' this mode.
-                OOptions.OutputNodesMode = VALRETIA.Framework.Interfaces.ITransferOutputOptions.eOutputNodeMode.Onefile
-                OOptions.OutputBomMode = VALRETIA.Framework.Interfaces.ITransferOutputOptions.eOutputBomMode.Onefile
+                OOptions.OutputNodesMode = VALRETIA.Framework.Interfaces.ITransferOutputOptions.EOutputNodeMode.AllInOneFile
+                OOptions.OutputBomMode = VALRETIA.Framework.Interfaces.ITransferOutputOptions.EOutputBomMode.AllInOneFile
                 ' Only in this mode does a missing element list give an empty file list
                 ' instead of an exception.
                 If InParser.ElementList IsNot Nothing Then
                     Me.AddAllInOneFile(outFiles, OOptions.TargetPath, OOptions.NodeFilePattern, TimeStamp, InParser)
                 End If
-            ElseIf OOptions.OutputGeneralMode = Framework.Interfaces.ITransferOutputOptions.eOutputMode.SeparateNodesBom Or OOptions.OutputGeneralMode = VALRETIA.Framework.Interfaces.ITransferOutputOptions.eOutputMode.SeparateFilesGlobal Then
+            ElseIf OOptions.OutputGeneralMode = Framework.Interfaces.ITransferOutputOptions.EOutputMode.OnlyNodes Or OOptions.OutputGeneralMode = VALRETIA.Framework.Interfaces.ITransferOutputOptions.EOutputMode.SeparateNodesAndBOM Then
                 ' nodes
                 If InParser.ElementList IsNot Nothing Then
 
-                    If OOptions.OutputNodesMode = VALRETIA.Framework.Interfaces.ITransferOutputOptions.eOutputNodeMode.Onefile Then
+                    If OOptions.OutputNodesMode = VALRETIA.Framework.Interfaces.ITransferOutputOptions.EOutputNodeMode.AllInOneFile Then
                         Me.AddOneNodesFile(outFiles, OOptions.TargetPath, OOptions.NodeFilePattern, TimeStamp, InParser)
-                    ElseIf OOptions.OutputNodesMode = VALRETIA.Framework.Interfaces.ITransferOutputOptions.eOutputNodeMode.individualfiles Then
+                    ElseIf OOptions.OutputNodesMode = VALRETIA.Framework.Interfaces.ITransferOutputOptions.EOutputNodeMode.SeparateEachElement Then
                         Me.AddIndividualNodeFiles(outFiles, OOptions.TargetPath, OOptions.NodeFilePattern, TimeStamp, InParser)
                     Else
                         Throw New NotImplementedException("unknown nodes output mode")
@@ -413,13 +428,13 @@ Public Class OutputFormatter
 
                     ' BOMs
 
-                    If OOptions.OutputGeneralMode <> VALRETIA.Framework.Interfaces.ITransferOutputOptions.eOutputMode.SeparateNodesBom Then
+                    If OOptions.OutputGeneralMode <> VALRETIA.Framework.Interfaces.ITransferOutputOptions.EOutputMode.OnlyNodes Then
 
                         ' No BOM file is registered in SeparateNodesBom mode, and WriteBom
                         ' returns early for the same mode.
-                        If OOptions.OutputBomMode = VALRETIA.Framework.Interfaces.ITransferOutputOptions.eOutputBomMode.Onefile Then
+                        If OOptions.OutputBomMode = VALRETIA.Framework.Interfaces.ITransferOutputOptions.EOutputBomMode.AllInOneFile Then
                             Me.AddOneStructureFile(outFiles, OOptions.TargetPath, OOptions.BomFilePattern, TimeStamp, InParser)
-                        ElseIf OOptions.OutputBomMode = VALRETIA.Framework.Interfaces.ITransferOutputOptions.eOutputBomMode.individualfiles Then
+                        ElseIf OOptions.OutputBomMode = VALRETIA.Framework.Interfaces.ITransferOutputOptions.EOutputBomMode.SeparateEachBomLevel Then
                             Me.AddIndividualStructureFiles(outFiles, OOptions.TargetPath, OOptions.BomFilePattern, TimeStamp, InParser)
                         Else
                             Throw New NotImplementedException("Unknown structure output mode")

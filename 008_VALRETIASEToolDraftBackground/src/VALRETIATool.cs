@@ -4,12 +4,8 @@ using VALRETIA.ToolsBase;
 using VALRETIA.Framework.Config;
 using VALRETIA.Framework.IO;
 using VALRETIA.Framework.Text;
-using VALRETIA.SolidEdge.Constant.LookupTables;
 using VALRETIA.SolidEdge.Model.SESheets1;
-using VALRETIA.SolidEdge.RunTime;
-using VALRETIA.SolidEdge.Sheets;
 using VALRETIA.SolidEdge.Teamcenter;
-using VALRETIA.SolidEdgeConstant;
 using VALRETIA.SETool.DraftBackground.Model;
 using VALRETIATool.VALRETIAToolInterfaces2;
 using SolidEdgeConstants_VALRETIA;
@@ -24,7 +20,6 @@ using System.Reflection;
 using System.Resources;
 using System.Windows.Forms;
 using System.Xml.Serialization;
-using VALRETIA.SE_Helper.SolidEdge.Sheet_Extensions;
 
 namespace VALRETIA.SETool.DraftBackground
 {
@@ -677,7 +672,7 @@ namespace VALRETIA.SETool.DraftBackground
         {
             // Line breaks are replaced so the log entry stays on one line, while the dialog keeps
             // them.
-            _logger.Error(message.Replace(Environment.NewLine, " "));
+            _logger.Error(message.Replace(System.Environment.NewLine, " "));
             ErrorMessage = message;
             MessageBox.Show(message, "Draft Background Updater",
                 MessageBoxButtons.OK, MessageBoxIcon.Warning);
@@ -835,7 +830,7 @@ namespace VALRETIA.SETool.DraftBackground
             " FullCompare: Compare name and size.\n" +
             " IgnoreSheetName: Compare size only ignoring sheet name.\n" +
             " IgnoreSize: Compare name only ignoring sheet size.\r\n")]
-        [DefaultValue(SESheetModel.ECompareMode.IgnoreSheetName)]
+        [DefaultValue(SESheetModel.ECompareMode.FullCompare)]
         public SESheetModel.ECompareMode SheetCompareMode 
         { 
             get 
@@ -878,12 +873,12 @@ namespace VALRETIA.SETool.DraftBackground
 
         [Category(CAT_TEXTBOX)]
         [Description("Layer name for template TextBox elements.")]
-        [DefaultValue("VALRETIA_SheetText")]
+        [DefaultValue("VALRETIA_Hide")]
         public string TextBoxBackgroundSheetLayerName { get; set; }
 
         [Category(CAT_TEXTBOX)]
         [Description("Layer Name on Worksheet for generated TextBox elements.")]
-        [DefaultValue("VALRETIA_SheetText")]
+        [DefaultValue("_SheetText")]
         public string TextBoxWorkSheetLayerName { get; set; }
 
         [Category(CAT_TEXTBOX)]
@@ -901,12 +896,12 @@ namespace VALRETIA.SETool.DraftBackground
 
         [Category(CAT_CALLOUT)]
         [Description("Layer name for template Callout elements.")]
-        [DefaultValue("VALRETIA_SheetText")]
+        [DefaultValue("VALRETIA_Hide")]
         public string CalloutBackgroundSheetLayerName { get; set; }
 
         [Category(CAT_CALLOUT)]
         [Description("Layer Name on Worksheet for generated Callout elements.")]
-        [DefaultValue("VALRETIA_SheetText")]
+        [DefaultValue("_SheetText")]
         public string CalloutWorkSheetLayerName { get; set; }
 
         [Category(CAT_CALLOUT)]

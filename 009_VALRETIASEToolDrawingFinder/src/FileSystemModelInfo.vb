@@ -71,6 +71,7 @@ Friend Class FileSystemModelInfo
     End Sub
 
     Friend Overrides Sub FindDraftDocuments(SEAppl As SolidEdgeFramework_VALRETIA.Application)
+        DependentFiles.Clear() ' a repeated search must not append the same drafts again
         If ManagedMode = BaseModelInfo.EManagedMode.Unmanaged Then
             FindUnmangedDraftFiles(SEAppl)
         Else

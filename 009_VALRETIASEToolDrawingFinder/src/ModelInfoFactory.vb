@@ -84,12 +84,12 @@ Class ModelInfoFactory
     Private Function GetTopModelInfo(ByVal TopDoc As SolidEdgeFramework_VALRETIA.SolidEdgeDocument, ByVal OccDocInfo As SolidEdge.Model.OccurrenceDocumentInfo) As BaseModelInfo
         ' Any mode not listed returns Nothing.
         Select Case MgmMode
-            Case BaseModelInfo.EManagedMode.FileSystemMode,
-                 BaseModelInfo.EManagedMode.FileSystemActivateMode
+            Case BaseModelInfo.EManagedMode.Unmanaged,
+                 BaseModelInfo.EManagedMode.BuildIn
                 Dim moi As BaseModelInfo = New FileSystemModelInfo(OccDocInfo, MgmMode, UnmangedDirectoryList, TopDoc)
                 Return moi
-            Case BaseModelInfo.EManagedMode.TCMode,
-                 BaseModelInfo.EManagedMode.TCActivateMode, BaseModelInfo.EManagedMode.TCExtendedMode
+            Case BaseModelInfo.EManagedMode.TeamcenterOffline,
+                 BaseModelInfo.EManagedMode.TeamcenterLoggedIn, BaseModelInfo.EManagedMode.TeamcenterConcept
                 ' The Teamcenter connection comes from the top document's application. Sub-level
                 ' calls reuse oTC and CachePath from the last top-level call, so in Teamcenter
                 ' modes a top-level call must come first.
@@ -104,12 +104,12 @@ Class ModelInfoFactory
         ' Non-graphic occurrence documents get no model information.
         If OccDocInfo.IsNonGraphic Then Return Nothing
         Select Case MgmMode
-            Case BaseModelInfo.EManagedMode.FileSystemMode,
-                 BaseModelInfo.EManagedMode.FileSystemActivateMode
+            Case BaseModelInfo.EManagedMode.Unmanaged,
+                 BaseModelInfo.EManagedMode.BuildIn
                 Dim moi As BaseModelInfo = New FileSystemModelInfo(OccDocInfo, MgmMode, UnmangedDirectoryList, SubDoc)
                 Return moi
-            Case BaseModelInfo.EManagedMode.TCMode,
-                 BaseModelInfo.EManagedMode.TCActivateMode, BaseModelInfo.EManagedMode.TCExtendedMode
+            Case BaseModelInfo.EManagedMode.TeamcenterOffline,
+                 BaseModelInfo.EManagedMode.TeamcenterLoggedIn, BaseModelInfo.EManagedMode.TeamcenterConcept
                 Dim moi As BaseModelInfo = New TeamcenterModelInfo(OccDocInfo, MgmMode, oTC, CachePath)
                 Return moi
             Case Else

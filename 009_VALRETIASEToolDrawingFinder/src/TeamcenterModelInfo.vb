@@ -87,6 +87,7 @@ Friend Class TeamcenterModelInfo
     End Sub
 
     Friend Overrides Sub FindDraftDocuments(SEAppl As SolidEdgeFramework_VALRETIA.Application)
+        DependentFiles.Clear() ' a repeated search must not append the same drafts again
         If IsTCOffline Then
             FindTCOfflineDraftFiles(SEAppl)
         Else

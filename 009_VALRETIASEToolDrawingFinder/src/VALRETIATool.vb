@@ -84,8 +84,8 @@ Public Class VALRETIATool
         End Get
     End Property
 
-    Private Shared _ManagedMode As SolidEdge.Model.BaseModelInfo.EManagedMode
-    Friend Shared ReadOnly Property ManagedMode() As SolidEdge.Model.BaseModelInfo.EManagedMode
+    Private Shared _ManagedMode As BaseModelInfo.EManagedMode
+    Friend Shared ReadOnly Property ManagedMode() As BaseModelInfo.EManagedMode
         Get
             Return _ManagedMode
         End Get
@@ -190,7 +190,7 @@ Public Class VALRETIATool
             _ToolCommands = New ToolCommands
             _ToolCommands.HelpFile = _HelpFile
         End If
-        _ManagedMode = SolidEdge.Model.BaseModelInfo.EManagedMode.Unmanaged
+        _ManagedMode = BaseModelInfo.EManagedMode.Unmanaged
         Dim isManaged As Boolean = False
         ' Errors here, including a missing application, are swallowed and leave isManaged False,
         ' so the mode stays Unmanaged unless Teamcenter decides it.
@@ -368,20 +368,20 @@ Public Class VALRETIATool
     ''' which wins over BuildIn, which wins over Unmanaged. Example: BuildInOn True with Tc Online
     ''' gives TeamcenterLoggedIn.
     ''' </summary>
-    Private Function GetManagedMode(Tc As SE_Teamcenter.ETCMode, BuildInOn As Boolean) As SolidEdge.Model.BaseModelInfo.EManagedMode
+    Private Function GetManagedMode(Tc As SE_Teamcenter.ETCMode, BuildInOn As Boolean) As BaseModelInfo.EManagedMode
         ' die Policy nur dann checken, wenn TC off, standalone oder read only
         ' sonst wird direkt mit der Policy der Daten gearbeitet
-        Dim myResult As SolidEdge.Model.BaseModelInfo.EManagedMode = SolidEdge.Model.BaseModelInfo.EManagedMode.Unmanaged
+        Dim myResult As BaseModelInfo.EManagedMode = BaseModelInfo.EManagedMode.Unmanaged
         If BuildInOn Then
-            myResult = SolidEdge.Model.BaseModelInfo.EManagedMode.BuildIn
+            myResult = BaseModelInfo.EManagedMode.BuildIn
         End If
         If Tc = SE_Teamcenter.ETCMode.Offline Or Tc = SE_Teamcenter.ETCMode.Standalone Then
-            myResult = SolidEdge.Model.BaseModelInfo.EManagedMode.TeamcenterOffline
+            myResult = BaseModelInfo.EManagedMode.TeamcenterOffline
         End If
         If Tc = SE_Teamcenter.ETCMode.Online Then
-            myResult = SolidEdge.Model.BaseModelInfo.EManagedMode.TeamcenterLoggedIn
+            myResult = BaseModelInfo.EManagedMode.TeamcenterLoggedIn
         ElseIf Tc = SE_Teamcenter.ETCMode.ConceptOnline Then
-            myResult = SolidEdge.Model.BaseModelInfo.EManagedMode.TeamcenterConcept
+            myResult = BaseModelInfo.EManagedMode.TeamcenterConcept
         End If
         Return myResult
     End Function

@@ -64,6 +64,7 @@ Module DimEdFunctions
     RadiusLineNotConnect = 400
     RadiusLineConnect
     RadiusLineConnInside
+    SymbolRadiusLine
 
     ValueCenter = 500
     ValueRight

@@ -337,13 +337,13 @@ Friend Class FrmMainGroups
             Case DimEdFunctions.EDimFunctions.MultiplyXn, DimEdFunctions.EDimFunctions.MultiplyXnFullCircle
                 ' The plain variable count uses DimCountNumber. The full-circle one uses
                 ' DimCount360Number and passes True.
-                PredefinedPräfixOrSuffix_1100.GenerateCountStrings(If(numberFunction = DimEdFunctions.EDimFunctions.MultiplyXn, PrivateOptions.DimCountNumber, PrivateOptions.DimCount360Number), PrivateOptions, numberFunction = DimEdFunctions.EDimFunctions.MultiplyXnFullCircle)
                 _DimCountForm = New frmDimCount()
                 _DimCountForm.PrivateOptions = PrivateOptions
                 _DimCountForm.XPos = Me.Left + 50
                 _DimCountForm.YPos = Me.Top + 50
                 _DimCountForm.Func = numberFunction
                 _DimCountForm.ShowDialog(Me)
+                PredefinedPräfixOrSuffix_1100.GenerateCountStrings(If(numberFunction = DimEdFunctions.EDimFunctions.MultiplyXn, PrivateOptions.DimCountNumber, PrivateOptions.DimCount360Number), PrivateOptions, numberFunction = DimEdFunctions.EDimFunctions.MultiplyXnFullCircle)
                 ' GetButton with one argument searches groups 1 to 7 only. The refreshed tooltip
                 ' therefore lands on the regular button, not on a favourite copy.
                 Dim tmpBtn As Button = GetButton(If(numberFunction = DimEdFunctions.EDimFunctions.MultiplyXn, DimEdFunctions.EDimFunctions.MultiplyXn, DimEdFunctions.EDimFunctions.MultiplyXnFullCircle))

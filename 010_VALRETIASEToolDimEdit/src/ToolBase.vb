@@ -53,7 +53,7 @@ Module ToolBase
     ''' afterwards, and Nothing is ignored.
     ''' </summary>
     Friend Sub ReleaseCOM(ByVal this As Object)
-        If this IsNot Nothing Then
+        If this IsNot Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(this) Then
             Runtime.InteropServices.Marshal.ReleaseComObject(this)
             this = Nothing
         End If

@@ -1,6 +1,7 @@
 Imports log4net
 Imports VALRETIA.Framework.Bom
-Imports VALRETIA.Framework.Interfaces.ITransferOptions
+Imports TransferField = VALRETIA.Framework.Interfaces.ITransferOptions.TransferField
+Imports TransferFieldData = VALRETIA.Framework.Interfaces.ITransferOptions.TransferFieldData
 Imports VALRETIA.Framework.Text
 Imports VALRETIA.Framework.Units
 Imports VALRETIA.SETool.ExpERP.SEModelParser
@@ -848,7 +849,12 @@ Friend Class SETransferElement
         ' UserOccValues adds nothing, so the default shows when no occurrence has the value.
         MyFieldData.ValueType = Field.SourceType
         If o.UserOccValues.ContainsKey(Field.SourceNameString) Then
-            MyFieldData.AddValue(o.UserOccValues(Field.SourceNameString))
+            ' The text is added as the field's type, since only STRING takes text values.
+            Select Case MyFieldData.ValueType.ToLower
+                Case "double" : MyFieldData.AddValue(CDbl(Val(o.UserOccValues(Field.SourceNameString))))
+                Case "bool" : MyFieldData.AddValue(CBool(o.UserOccValues(Field.SourceNameString)))
+                Case Else : MyFieldData.AddValue(o.UserOccValues(Field.SourceNameString))
+            End Select
         End If
     End Sub
 

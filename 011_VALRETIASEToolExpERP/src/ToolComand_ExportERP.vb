@@ -67,22 +67,22 @@ Friend Class ToolComand_ExportERP
         Dim TransferOutput As New OutputFormatter(VALRETIATool.MyOptions.PrefsTransfer.AllowMultipleRevisions, VALRETIATool.MyOptions.PrefsOutput.DoNodeOutput)
 
 
-        Dim SEDoc As SolidEdge.Model.OccurrenceDocumentInfo
-        SolidEdge.Model.OccurrenceDocumentInfo.CollectSEOccDocuments = True
+        Dim SEDoc As OccurrenceDocumentInfo
+        OccurrenceDocumentInfo.CollectSEOccDocuments = True
         SEDoc = Nothing
         ' For any other document type SEDoc stays Nothing when the top element is built.
         Select Case Doc.Type
             Case SolidEdgeFramework_VALRETIA.DocumentTypeConstants.igAssemblyDocument
-                SEDoc = New SolidEdge.Model.OccurrenceDocumentInfo(CType(Doc, SolidEdgeAssembly_VALRETIA.AssemblyDocument))
+                SEDoc = New OccurrenceDocumentInfo(CType(Doc, SolidEdgeAssembly_VALRETIA.AssemblyDocument))
             Case SolidEdgeFramework_VALRETIA.DocumentTypeConstants.igPartDocument
-                SEDoc = New SolidEdge.Model.OccurrenceDocumentInfo(CType(Doc, SolidEdgePart_VALRETIA.PartDocument))
+                SEDoc = New OccurrenceDocumentInfo(CType(Doc, SolidEdgePart_VALRETIA.PartDocument))
             Case SolidEdgeFramework_VALRETIA.DocumentTypeConstants.igSheetMetalDocument
-                SEDoc = New SolidEdge.Model.OccurrenceDocumentInfo(CType(Doc, SolidEdgePart_VALRETIA.SheetMetalDocument))
+                SEDoc = New OccurrenceDocumentInfo(CType(Doc, SolidEdgePart_VALRETIA.SheetMetalDocument))
         End Select
 
         Parser.TopElement = New SETransferElement(SEDoc, Parser.TConfig, vFormat)
 
-        If Parser.TopElement.ModelType = SETransferElement.ESEModelType.UndefinedType Then
+        If Parser.TopElement.ModelType = SETransferElement.ESEModelType.Undefined Then
             MsgBox(VALRETIATool.MyNls.GetNLString("Output.ParserUndefinedTopElement", EC, Parser.ErrText))
             _logger.Error(VALRETIATool.MyNls.GetNLString("Output.ParserUndefinedTopElement", EC, Parser.ErrText))
             Return
@@ -134,6 +134,7 @@ Friend Class ToolComand_ExportERP
         Dim DrftViews As SolidEdgeDraft_VALRETIA.DrawingViews = Nothing
         Dim DrftViw As SolidEdgeDraft_VALRETIA.DrawingView = Nothing
         Dim ModLnk As SolidEdgeDraft_VALRETIA.ModelLink = Nothing
+        Dim ModelDoc As Object = Nothing
         Try
 
             DrftSht = Doc.ActiveSheet
@@ -149,7 +150,7 @@ Friend Class ToolComand_ExportERP
 
                 End Try
                 If ModLnk IsNot Nothing Then
-                    TransferSEModel(ModLnk.ModelDocument)
+                    ModelDoc = ModLnk.ModelDocument
                 Else
                     MsgBox(VALRETIATool.MyNls.GetNLString("Parse.ErrNoModelInDraft", EC), MsgBoxStyle.Exclamation, VALRETIATool.MyNls.GetNLString("VALRETIATool.ToolName", EC))
                     _logger.Error(VALRETIATool.MyNls.GetNLString("Parse.ErrNoModelInDraft", EC))
@@ -162,6 +163,8 @@ Friend Class ToolComand_ExportERP
             MsgBox(VALRETIATool.MyNls.GetNLString("Parse.ErrNoModelFileForDraft", EC), MsgBoxStyle.Exclamation, VALRETIATool.MyNls.GetNLString("VALRETIATool.ToolName", EC))
             _logger.Error(VALRETIATool.MyNls.GetNLString("Parse.ErrNoModelFileForDraft", EC))
         End Try
+        ' The model is transferred outside the Try, so its own errors keep their messages.
+        If ModelDoc IsNot Nothing Then TransferSEModel(ModelDoc)
 
         ' Runs after both the success and the error path, releasing in reverse order of
         ' acquisition.

@@ -1,4 +1,4 @@
-Imports SolidEdgeConstants = SolidEdgeFramework_VALRETIA.SolidEdgeConstants
+' Imports SolidEdgeConstants = SolidEdgeFramework_VALRETIA.SolidEdgeConstants (unused; the alias clashes with the interop namespace SolidEdgeConstants)
 Imports System.Runtime.InteropServices
 Imports System.Drawing
 Imports System.Windows.Forms

@@ -72,7 +72,7 @@ Public Class VALRETIATool
     ''' Order matters: _Nls must exist before SetMyLanguage and before the preference message reads
     ''' texts from it. Returns True only when a language was resolved and commands are unlocked.
     ''' </summary>
-    Public Function Initialize(ByVal Language As String, ByVal SEAddin As SolidEdgeFramework_VALRETIA.AddIn, ByVal SEAppl As Object, ByVal GlobalPath As String) As Boolean Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUTool.Initialize
+    Public Function Initialize(ByVal Language As String, ByVal SEAddin As SolidEdgeFramework_VALRETIA.AddIn, ByVal SEAppl As Object, ByVal GlobalPath As String) As Boolean
         Dim Useless_Key As Boolean = False
         logger = log4net.LogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType)
         _SEApplication = TryCast(SEAppl, SolidEdgeFramework_VALRETIA.Application)

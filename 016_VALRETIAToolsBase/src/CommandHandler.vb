@@ -228,7 +228,7 @@ Partial Public Class CommandHandler
                 Return True
 
             Catch ex As Exception
-                Me._IsStarted = True
+                Me._IsStarted = False
                 Return False
             End Try
 
@@ -370,8 +370,8 @@ Partial Public Class CommandHandler
         If Me.CmdDefinition.DoDialog Or CmdDefinition.DoCommandBar Then
             Dim i As Integer
             ' A type that cannot be created as a Form is skipped and not added. Later dialogs then
-            ' sit at lower positions in Dialogs than in DialogTypes, but InitDialog still receives
-            ' the DialogTypes index.
+            ' sit at lower positions in Dialogs than in DialogTypes, so InitDialog receives the
+            ' index in Dialogs.
             For i = 0 To CmdDefinition.DialogTypes.Count - 1
                 Dim DType As Type = CmdDefinition.DialogTypes(i)
                 Dim DI As New DialogInformation(DType)
@@ -382,7 +382,7 @@ Partial Public Class CommandHandler
                     'add the dialog to the list of dialogs
                     Me.Dialogs.Add(DI)
                     'init dialog dependant state vars
-                    Me.BehaviorHnd.ToolCommandBehavior.InitDialog(Me, i)
+                    Me.BehaviorHnd.ToolCommandBehavior.InitDialog(Me, Me.Dialogs.Count - 1)
                     'let the dialog set the DialogDisplayInformation
                     CType(DI.Form, IDialog).SetDialogInfo(Me, DI)
 
@@ -536,7 +536,7 @@ Partial Public Class CommandHandler
         ''If DialogBar or CommandBar is used, form must be restored and to top
         '' Justlike Forms to be on top, if the window is active 
 
-        If Me.CmdDefinition.DoDialog AndAlso Me.ActiveDialog.DialogFloating Then
+        If Me.CmdDefinition.DoDialog AndAlso Me.ActiveDialog IsNot Nothing AndAlso Me.ActiveDialog.DialogFloating Then
             If _SEApp.WindowState = 1 Then
                 Me.FormSwitchDisplay(False)
             Else

@@ -79,7 +79,7 @@ Public Class ToolBaseFunctions
     End Function
 
     Public Shared Sub ReleaseCOM(ByVal this As Object)
-        If this IsNot Nothing Then
+        If this IsNot Nothing AndAlso Marshal.IsComObject(this) Then
             Marshal.ReleaseComObject(this)
 
         End If

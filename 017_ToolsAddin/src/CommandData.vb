@@ -1,4 +1,4 @@
-Imports VALRETIA = VALRETIA.Framework
+Imports VALRETIA.Framework
 
 ''' <summary>
 ''' Describes one ribbon command. ToolConfiguredKey is the key the tool asked for, while Key is the

@@ -203,7 +203,7 @@ Module SECommands
             Try
                 ' The cast sits inside the Try, so a non-document ActiveDoc makes the cast
                 ' throw. The command is then not started and only the error is logged.
-                _Logger.Debug("Start Tool " & toolIndex.ToString & " command " & toolCommandIndex.ToString & " for " & CType(ActiveDoc, SolidEdgeFramework_VALRETIA.SolidEdgeDocument).Name)
+                _Logger.Debug("Start Tool " & toolIndex.ToString & " command " & toolCommandIndex.ToString & " for " & TryCast(ActiveDoc, SolidEdgeFramework_VALRETIA.SolidEdgeDocument)?.Name)
                 _Logger.InfoFormat("Start Tool '{0}' command {1}", MyAddinTools.Item(toolIndex).SEToolInfo.ToolName, toolCommandIndex)
                 MyAddinTools.Item(toolIndex).Tool.StartCommand(toolCommandIndex, ActiveDoc)
             Catch ex As Exception
@@ -310,8 +310,8 @@ Module SECommands
 
         a2 = StatusBarText.Split(vbLf)
         If a2.Count >= 3 Then
-            FileDir = IO.Path.GetDirectoryName(a2(2))
-            If IO.Directory.Exists(FileDir) Then
+            FileDir = System.IO.Path.GetDirectoryName(a2(2))
+            If System.IO.Directory.Exists(FileDir) Then
                 GetExternalProgramPath = FileDir
             Else
                 GetExternalProgramPath = ""

@@ -236,7 +236,7 @@ Public Class VALRETIAAddin : Inherits SolidEdgeAddin
                 ' CommandStyles, the help lists and Buttons.
                 For i As Integer = 0 To .CommandCount - 1
                     Try
-                        Dim groupName As String = .GroupNames.Item(i)
+                        Dim groupName As String = .GroupNames(i)
                         .Buttons(i) = _addinEx.AddCommandBarButton(environment.CATID, groupName, .CommandIds(i))
                         .Buttons(i).LoadFace(.CommandIcons(i))
                         .Buttons(i).Style = .CommandStyles(i)
@@ -372,7 +372,7 @@ Public Class VALRETIAAddin : Inherits SolidEdgeAddin
         ' The flags come from the tool's own update logic. When update text exists, the
         ' text-defined flag is added so Solid Edge shows MenuItemText instead of the stored
         ' label. Empty text keeps the default label.
-        CmdFlags = VALRETIA.SECommands.UpdateToolCommand(CommandID)
+        CmdFlags = SECommands.UpdateToolCommand(CommandID)
         Dim CommandText As String = SECommands.GetCommandUpdateText(CommandID)
         If Not String.IsNullOrEmpty(CommandText) Then
             _Logger.DebugFormat("Command active={0}, {1}={2}", CmdFlags <> 0, CommandID, CommandText)
@@ -496,7 +496,7 @@ Public Class VALRETIAAddin : Inherits SolidEdgeAddin
             Select Case licSrc.LicenseType
                 ' Normal licenses never produce a message.
                 Case ILicenseProviderReader.ELicenseType.Normal
-                Case ILicenseProviderReader.ELicenseType.Trial, ILicenseProviderReader.ELicenseType.Evaluation
+                Case ILicenseProviderReader.ELicenseType.Demo, ILicenseProviderReader.ELicenseType.Subscription
                     ' Zero or negative days means expired. Otherwise the warning shows the
                     ' remaining days once they reach the threshold; with a threshold of 14, 14
                     ' days left warns and 15 does not.
@@ -572,6 +572,7 @@ Public Class VALRETIAAddin : Inherits SolidEdgeAddin
         ' "log4netConfig.xml" gives "A.B.log4netConfig.xml". The name must match the embedded
         ' resource exactly, including case.
         Dim stream As System.IO.Stream = asm.GetManifestResourceStream(Convert.ToString(assemblyNamespace + Convert.ToString(".")) + configFileName)
+        If stream Is Nothing Then Exit Sub
         log4net.Config.XmlConfigurator.Configure(stream)
         stream.Close()
     End Sub
@@ -581,7 +582,7 @@ Public Class VALRETIAAddin : Inherits SolidEdgeAddin
     ''' again by this code. Nothing is skipped silently except Nothing.
     ''' </summary>
     Private Sub ReleaseCOM(ByVal ThisObject As Object)
-        If ThisObject IsNot Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(ThisObject)
+        If ThisObject IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(ThisObject) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(ThisObject)
     End Sub
 
     Private LicTimer As System.Timers.Timer
@@ -642,7 +643,7 @@ Public Class VALRETIAAddin : Inherits SolidEdgeAddin
         ' AutoConnect = 1 makes Solid Edge load the add-in at startup.
         Dim rk As RegistryKey = Nothing
         Dim rk2 As RegistryKey = Nothing
-        Dim Env As VALRETIA.EnvironmentInfos = VALRETIA.SECommands.DefineEnvironments
+        Dim Env As EnvironmentInfos = SECommands.DefineEnvironments
 
         ' Exceptions are swallowed, so registration never fails because of these keys. The
         ' Finally block closes whatever was opened.

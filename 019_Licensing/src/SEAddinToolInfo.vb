@@ -679,7 +679,7 @@ Friend Class SEAddinToolInfo
     Friend Function GetCurrentToolTexts(ByVal c As Short,
                                    ByRef Caption As String,
                                    ByRef ToolTip As String,
-                                   ByRef Description As String, ByVal ImageFile As String) As Boolean
+                                   ByRef Description As String, ByRef ImageFile As String) As Boolean
         ' Outputs are cleared first, so on a False result the caller gets empty strings.
         Caption = ""
         ToolTip = ""

@@ -3,8 +3,7 @@ Imports System.IO
 Imports System.Linq
 Imports System.Text
 Imports System.Windows.Forms
-Imports Licensing.ILicenseProvider
-Imports Licensing.ILicenseProviderReader
+Imports ELicenseStatus = Licensing.ILicenseProvider.ELicenseStatus
 Imports Licensing.InternetHelper
 Imports VALRETIA.Framework.Text.NLS
 Imports VALRETIA.Framework.Constants
@@ -513,7 +512,7 @@ Friend Class SEAddinTools
         Catch ex As Exception
             seVer = New Version
         Finally
-            If app IsNot Nothing Then
+            If app IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(app) Then
                 ' The COM object is released on both success and failure, so it is not held until
                 ' garbage collection.
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(app)

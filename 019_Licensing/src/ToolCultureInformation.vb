@@ -117,7 +117,7 @@ Friend Class ToolCultureInformation
             End If
 
 
-            If SEInstallData IsNot Nothing Then
+            If SEInstallData IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(SEInstallData) Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(SEInstallData)
             End If
         Catch ex As Exception

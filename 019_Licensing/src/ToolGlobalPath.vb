@@ -142,6 +142,8 @@ Friend Class ToolGlobalPath
             End If
             ' The path info is recalculated at once. Any exception is swallowed and the function
             ' returns False.
+            ' The default path lies beside the Tools folder, as for the constructor (SEAddinTools).
+            If Path.GetFileName(toolPath).ToLower() = "tools" Then toolPath = Directory.GetParent(toolPath).FullName
             CalculateGlobalPathInfo(toolPath, _SolidEdgeMainVerson)
             result = True
         Catch ex As Exception

@@ -124,7 +124,7 @@ Public Class LangTranslationEditor
         Dim LocCat = From cat In TranslationStorage.Dataset.Tables("P_Categories")
                      Join trans In TranslationStorage.Dataset.Tables("P_Translations")
                      On cat.Field(Of String)("CategoryName") Equals trans.Field(Of String)("Keyword")
-                     Where trans.Field(Of Int32)("LangID") = LangId And
+                     Where trans.Field(Of Int32)("LangID") = LangId And trans.Field(Of Int32)("CategoryID") = 0 And
                         cat.Field(Of Int32)("CatID") >= 0
                      Select cat, trans
 
@@ -211,7 +211,7 @@ Public Class LangTranslationEditor
         ' Both key and category must be non-empty, otherwise Undefined is returned.
         If Not (String.IsNullOrEmpty(TransKey) Or String.IsNullOrEmpty(CurCat)) Then
             Try
-                If TranslationReader.TranslationCountByKey(TransKey, CurCat) > 0 Then
+                If TranslationReader.TranslationCountByKey(CurCat, TransKey) > 0 Then
                     LVal = EEditError.Exists
                 Else
                     LVal = EEditError.Success
@@ -376,7 +376,7 @@ Public Class LangTranslationEditor
     Public Function AddKey(ByVal Category As String, ByVal Lang As String, ByVal Key As String, ByVal PrimText As String) As EEditError
         Dim Ret As EEditError = EEditError.Undefined
         ' The key must be absent from the category in every language before it is added for Lang.
-        If LangReader.TranslationCountByKey(Key, Category) = 0 Then
+        If LangReader.TranslationCountByKey(Category, Key) = 0 Then
             AddTranslation(Category, Lang, Key, PrimText)
             Ret = EEditError.Success
         Else
@@ -387,7 +387,7 @@ Public Class LangTranslationEditor
     Public Function ChangeKey(ByVal Category As String, ByVal Lang As String, ByVal OldKey As String, ByVal OldPrimText As String, ByVal NewKey As String, ByVal NewPrimText As String) As EEditError
         Dim CatInd As Integer = LangReader.CategoryIndex(Category)
         Dim LangId As Integer = LangReader.LanguageIndex(Lang)
-        If CatInd < 0 And LangId <= 0 Then Return EEditError.Invalid
+        If CatInd < 0 Or LangId <= 0 Then Return EEditError.Invalid
 
         ' The key is renamed in every language of the category, but LocalText is replaced only in
         ' the row for Lang. OldPrimText is not consulted.
@@ -415,7 +415,7 @@ Public Class LangTranslationEditor
 
         If Not (String.IsNullOrEmpty(TransKey) Or String.IsNullOrEmpty(CurCat)) Then
             Try
-                If TranslationReader.TranslationCountByKey(TransKey, CurCat) > 0 Then
+                If TranslationReader.TranslationCountByKey(CurCat, TransKey) > 0 Then
                     LVal = EEditError.Exists
                 Else
                     LVal = EEditError.Success

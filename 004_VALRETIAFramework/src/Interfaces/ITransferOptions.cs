@@ -363,7 +363,7 @@ namespace VALRETIA.Framework.Interfaces
                 }
             }
 
-            [Browsable(false)]
+            [Browsable(false), System.Xml.Serialization.XmlIgnore]
             public Dictionary<string, string> Translator
             {
                 get

@@ -220,9 +220,9 @@ namespace VALRETIA.SETool.DraftBackground.View
             // Item order must match ECompareMode values, since SelectedIndex is cast straight to
             // and from the enum.
             string[] strings = new string[] {
-                    toolNLS.NLTranslate("Form1", SESheetModel.ECompareMode.CurrentToTemplate.ToString()),
-                    toolNLS.NLTranslate("Form1", SESheetModel.ECompareMode.TemplateToCurrent.ToString()),
-                    toolNLS.NLTranslate("Form1", SESheetModel.ECompareMode.AllValues.ToString()) };
+                    toolNLS.NLTranslate("Form1", SESheetModel.ECompareMode.FullCompare.ToString()),
+                    toolNLS.NLTranslate("Form1", SESheetModel.ECompareMode.IgnoreSheetName.ToString()),
+                    toolNLS.NLTranslate("Form1", SESheetModel.ECompareMode.IgnoreSize.ToString()) };
 
             this.CompareMode.Items.AddRange(strings);
             // Setting the index raises SelectedIndexChanged, which fills the list for the first
@@ -236,7 +236,7 @@ namespace VALRETIA.SETool.DraftBackground.View
             ButtonOK.Enabled = false;
             // Any result above NoUpdatesNecessary is a problem: show the error if there is one and
             // leave OK disabled with no rows.
-            if (Updater.GetUpdateInformation() > DocumentUpdater.EUpdateProblems.NoUpdatesNecessary)
+            if (Updater.GetUpdateInformation() > DocumentUpdater.EUpdateResult.NoUpdate)
             {
                 if (Updater.ErrorMessage != "")
                 {

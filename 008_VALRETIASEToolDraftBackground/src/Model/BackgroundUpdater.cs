@@ -274,19 +274,19 @@ namespace VALRETIA.SETool.DraftBackground.Model
                 SEBackgroundSheetChanger.EReplaceResult ret = BackgroundChanger.ReplaceBackground(curSheet);
                 switch (ret)
                 {
-                    case SEBackgroundSheetChanger.EReplaceResult.Ok:
+                    case SEBackgroundSheetChanger.EReplaceResult.BackgroundReplaced:
                         _Logger.Info("Sheet'" + oldSheetName + "' replaced by '" + curSheet.Name + "'");
                         break;
-                    case SEBackgroundSheetChanger.EReplaceResult.NoTemplate:
+                    case SEBackgroundSheetChanger.EReplaceResult.BackgroundNotReplaced:
                         _Logger.Warn("No replacement for '" + curSheet.Name + "', not found in template.");
                         break;
-                    case SEBackgroundSheetChanger.EReplaceResult.SizeChanged:
+                    case SEBackgroundSheetChanger.EReplaceResult.BackgroundSizeChanged:
                         _Logger.Warn("Size changed in '" + curSheet.Name + "'.");
                         break;
-                    case SEBackgroundSheetChanger.EReplaceResult.RenameFailed:
+                    case SEBackgroundSheetChanger.EReplaceResult.BackgroundRenameFailed:
                         _Logger.Warn("Replace done, but rename of '" + curSheet.Name + "' failed.");
                         break;
-                    case SEBackgroundSheetChanger.EReplaceResult.Failed:
+                    case SEBackgroundSheetChanger.EReplaceResult.BackgroundReplaceFailed:
                         _Logger.Error("Replace of '" + curSheet.Name + "' failed.");
                         break;
                 }

@@ -165,6 +165,7 @@ namespace VALRETIA.SETool.DraftBackground.Model
             // The template is opened in the running Solid Edge instance without showing it and is
             // closed again below.
             templateDocument = OpenDocumentInvisble(templateFileName, CurrentDocument.Application);
+            ErrorMessage = (templateDocument == null) ? _NLS.NLTranslate("MessageText", "TemplateNotFound", templateFileName) : "";
             if (templateDocument == null)
                 return EUpdateResult.NoTemplate;
 

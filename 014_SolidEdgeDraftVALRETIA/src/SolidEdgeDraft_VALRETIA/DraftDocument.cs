@@ -12,7 +12,7 @@ namespace SolidEdgeDraft_VALRETIA
     [Guid("016B11FB-CDC0-11CE-A035-08003601E53B")]
     [InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     [TypeIdentifier()]
-    public interface DraftDocument
+    public partial interface DraftDocument
     {
         
         /// <summary>

@@ -13,7 +13,7 @@ namespace SolidEdgeDraft_VALRETIA
     [Guid("2F364920-5EB1-11CE-956A-08003601DFE5")]
     [InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     [TypeIdentifier()]
-    public interface Section
+    public partial interface Section
     {
         
         [DispId(104)]

@@ -17,7 +17,7 @@ namespace SolidEdgeDraft_VALRETIA
     [InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     [DefaultMember("Item")]
     [TypeIdentifier()]
-    public interface SectionSheets : System.Collections.IEnumerable
+    public partial interface SectionSheets : System.Collections.IEnumerable
     {
         
         [DispId(103)]

@@ -13,7 +13,7 @@ namespace SolidEdgeDraft_VALRETIA
     [InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     [DefaultMember("Item")]
     [TypeIdentifier()]
-    public interface Sections : System.Collections.IEnumerable
+    public partial interface Sections : System.Collections.IEnumerable
     {
         
         [DispId(0)]

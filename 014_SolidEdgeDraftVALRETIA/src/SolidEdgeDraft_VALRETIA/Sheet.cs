@@ -14,7 +14,7 @@ namespace SolidEdgeDraft_VALRETIA
     [Guid("FFB20FA0-339B-11CE-956A-08003601DFE5")]
     [InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     [TypeIdentifier()]
-    public interface Sheet
+    public partial interface Sheet
     {
         
         /// <summary>

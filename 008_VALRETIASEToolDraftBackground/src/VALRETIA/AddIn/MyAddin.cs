@@ -7,7 +7,7 @@ namespace VALRETIA.AddIn
     /// <summary>
     /// Solid Edge AddIn class of my own
     /// </summary>
-    internal class SolidEdgeAddin {
+    public class SolidEdgeAddin {
     /// <summary>
     /// Reference to the given AddIn instance
     /// </summary>
@@ -21,7 +21,7 @@ namespace VALRETIA.AddIn
         /// When the add-in is null, both references stay null and every version property then
         /// throws InvalidOperationException.
         /// </summary>
-        internal SolidEdgeAddin(SolidEdgeFramework_VALRETIA.AddIn SEAddin)
+        public SolidEdgeAddin(SolidEdgeFramework_VALRETIA.AddIn SEAddin)
         {
             _addInInstance = SEAddin;
             if (SEAddin != null)
@@ -37,7 +37,7 @@ namespace VALRETIA.AddIn
         /// This constructor has no add-in instance, so AddIn, AddInEx, AddInEx2 and the EdgeBar
         /// properties all return null.
         /// </summary>
-        internal SolidEdgeAddin(SolidEdgeFramework_VALRETIA.Application SEApplication)
+        public SolidEdgeAddin(SolidEdgeFramework_VALRETIA.Application SEApplication)
         {
             _addInInstance = null;
             _application = SEApplication;
@@ -183,7 +183,7 @@ namespace VALRETIA.AddIn
     /// <summary>
     /// class for the logic of the add in
     /// </summary>
-    internal class MyAddin : SolidEdgeAddin
+    public class MyAddin : SolidEdgeAddin
     {
 
         #region Konstruktor

@@ -322,8 +322,8 @@ namespace VALRETIA.SolidEdge.Model.SESheets1
                     sheet.SheetSetup.SheetSizeOption = background.SheetSetup.SheetSizeOption;
                     if (sheet.SheetSetup.SheetSizeOption == PaperSizeConstants.igCustomSheetSize)
                     {
-                        sheet.Background.SheetSetup.SheetWidth = background.SheetSetup.SheetWidth;
-                        sheet.Background.SheetSetup.SheetHeight = background.SheetSetup.SheetHeight;
+                        sheet.SheetSetup.SheetWidth = background.SheetSetup.SheetWidth;
+                        sheet.SheetSetup.SheetHeight = background.SheetSetup.SheetHeight;
                     }
                 }
             }

@@ -1,0 +1,161 @@
+Namespace Common
+
+    ''' <summary>
+    ''' Command line switches of the licence command, written for this build from its calls in
+    ''' LicenseTool.Main. A switch is given as -x or --long; one that takes a value (flag
+    ''' FLAG_VALUE) reads the next argument, or the text after "=" or ":" (-f=x, --filename:x).
+    ''' Parse calls each given switch's action with the parser and the value ("" for plain
+    ''' switches). Unknown arguments go to UnknownCommands; a value switch without its value, and a
+    ''' FLAG_REQUIRED switch that is not given, go to MissingRequiredCommands.
+    ''' </summary>
+    Public Class CommandParser
+
+        ''' <summary>The switch takes a value</summary>
+        Public Const FLAG_VALUE As Integer = 1
+        ''' <summary>The switch must be given</summary>
+        Public Const FLAG_REQUIRED As Integer = 2
+        ''' <summary>The switch asks for the help text</summary>
+        Public Const FLAG_HELP As Integer = 4
+
+        Private Class ArgumentInfo
+            Public ShortName As String
+            Public LongName As String
+            Public Description As String
+            Public ValueName As String
+            Public Flags As Integer
+            Public Action As Action(Of CommandParser, String)
+            Public Found As Boolean
+        End Class
+
+        Private ReadOnly _Title As String
+        Private ReadOnly _Arguments As New List(Of ArgumentInfo)
+        Private ReadOnly _UnknownCommands As New List(Of String)
+        Private ReadOnly _MissingCommands As New List(Of String)
+
+        Public Sub New(title As String)
+            _Title = title
+        End Sub
+
+        Public ReadOnly Property UnknownCommands As List(Of String)
+            Get
+                Return _UnknownCommands
+            End Get
+        End Property
+
+        Public Function MissingRequiredCommands() As List(Of String)
+            Return _MissingCommands
+        End Function
+
+        Public Sub Argument(shortName As String, longName As String, description As String, action As Action(Of CommandParser, String))
+            Argument(shortName, longName, description, "", 0, action)
+        End Sub
+
+        Public Sub Argument(shortName As String, longName As String, description As String, flags As Integer, action As Action(Of CommandParser, String))
+            Argument(shortName, longName, description, "", flags, action)
+        End Sub
+
+        Public Sub Argument(shortName As String, longName As String, description As String, valueName As String, flags As Integer, action As Action(Of CommandParser, String))
+            _Arguments.Add(New ArgumentInfo With {.ShortName = shortName, .LongName = longName, .Description = description,
+                                                  .ValueName = valueName, .Flags = flags, .Action = action})
+        End Sub
+
+        ''' <summary>Parses the arguments the program was started with.</summary>
+        Public Sub Parse()
+            Parse(Environment.GetCommandLineArgs().Skip(1).ToArray())
+        End Sub
+
+        Public Sub Parse(args() As String)
+            _UnknownCommands.Clear()
+            _MissingCommands.Clear()
+            For Each Arg As ArgumentInfo In _Arguments
+                Arg.Found = False
+            Next
+
+            Dim Index As Integer = 0
+            While Index < args.Length
+                Dim Token As String = args(Index)
+                Index += 1
+                Dim Name As String = Nothing
+                Dim Value As String = Nothing
+                Dim Info As ArgumentInfo = Nothing
+                If Token.StartsWith("--") AndAlso Token.Length > 2 Then
+                    Name = Token.Substring(2)
+                ElseIf Token.StartsWith("-") AndAlso Token.Length > 1 Then
+                    Name = Token.Substring(1)
+                End If
+                If Name IsNot Nothing Then
+                    Dim Sep As Integer = Name.IndexOfAny({"="c, ":"c})
+                    If Sep > 0 Then
+                        Value = Name.Substring(Sep + 1)
+                        Name = Name.Substring(0, Sep)
+                    End If
+                    Info = FindArgument(Name, Token.StartsWith("--"))
+                End If
+                If Info Is Nothing Then
+                    _UnknownCommands.Add(Token)
+                    Continue While
+                End If
+
+                If (Info.Flags And FLAG_VALUE) <> 0 Then
+                    If Value Is Nothing AndAlso Index < args.Length AndAlso Not IsSwitch(args(Index)) Then
+                        Value = args(Index)
+                        Index += 1
+                    End If
+                    If String.IsNullOrEmpty(Value) Then
+                        _MissingCommands.Add(Usage(Info))
+                        Continue While
+                    End If
+                ElseIf Value IsNot Nothing Then
+                    _UnknownCommands.Add(Token)
+                    Continue While
+                End If
+                Info.Found = True
+                Info.Action?.Invoke(Me, If(Value, ""))
+            End While
+
+            For Each Arg As ArgumentInfo In _Arguments
+                If (Arg.Flags And FLAG_REQUIRED) <> 0 AndAlso Not Arg.Found AndAlso Not _MissingCommands.Contains(Usage(Arg)) Then
+                    _MissingCommands.Add(Usage(Arg))
+                End If
+            Next
+        End Sub
+
+        ''' <summary>The help text: title, usage line and one line per switch.</summary>
+        Public Function GetHelp() As String
+            Dim Text As New System.Text.StringBuilder
+            Dim Exe As String = IO.Path.GetFileName(Environment.GetCommandLineArgs()(0))
+            If Not String.IsNullOrEmpty(_Title) Then Text.AppendLine(_Title)
+            Text.AppendLine("Usage: " & Exe & " [options]")
+            Text.AppendLine("Options:")
+            For Each Arg As ArgumentInfo In _Arguments
+                Text.AppendLine(String.Format("  {0,-40} {1}", Usage(Arg), Arg.Description))
+            Next
+            Return Text.ToString()
+        End Function
+
+        Private Function FindArgument(name As String, isLong As Boolean) As ArgumentInfo
+            For Each Arg As ArgumentInfo In _Arguments
+                If isLong Then
+                    If String.Equals(Arg.LongName, name, StringComparison.OrdinalIgnoreCase) Then Return Arg
+                ElseIf Arg.ShortName = name Then
+                    Return Arg
+                End If
+            Next
+            Return Nothing
+        End Function
+
+        ''' <summary>A switch is "-" with text, but not a negative number.</summary>
+        Private Shared Function IsSwitch(token As String) As Boolean
+            Dim Number As Double
+            Return token.StartsWith("-") AndAlso token.Length > 1 AndAlso Not Double.TryParse(token, Number)
+        End Function
+
+        Private Shared Function Usage(arg As ArgumentInfo) As String
+            Dim Text As String = "-" & arg.ShortName & ", --" & arg.LongName
+            If (arg.Flags And FLAG_VALUE) <> 0 Then Text &= " <" & If(arg.ValueName = "", "value", arg.ValueName) & ">"
+            Return Text
+        End Function
+
+    End Class
+
+End Namespace
