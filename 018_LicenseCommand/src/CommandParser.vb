@@ -120,10 +120,12 @@ Namespace Common
             Next
         End Sub
 
-        ''' <summary>The help text: title, usage line and one line per switch.</summary>
+        ''' <summary>The help text: an empty line, title, usage line and one line per switch.</summary>
         Public Function GetHelp() As String
             Dim Text As New System.Text.StringBuilder
             Dim Exe As String = IO.Path.GetFileName(Environment.GetCommandLineArgs()(0))
+            ' starts on a new line, as it follows the header written without a line end (-?)
+            Text.AppendLine()
             If Not String.IsNullOrEmpty(_Title) Then Text.AppendLine(_Title)
             Text.AppendLine("Usage: " & Exe & " [options]")
             Text.AppendLine("Options:")

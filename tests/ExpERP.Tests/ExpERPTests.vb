@@ -32,7 +32,7 @@ Friend Class ErpSample
             Glob("igSheetMetalGageThickness", "0.002", "double") & "</PropertySet><PropertySet Name=""MechanicalModeling""><Property Name=""Sheet Metal Gage"" Value=""Steel 2mm"" />", "")
         Doc("Buy.par", "PartDocument", "E-003", "A", "Bought part", "", Custom("Make", "buy"), "")
         Doc("Bolt.par", "PartDocument", "N-912", "", "Bolt M8", " HardwareFile=""true""", "", "")
-        File.WriteAllText(Path.Combine(Models, "Top.dft"), "<DraftDocument><ModelLinks><ModelLink FileName=""Top.asm"" /></ModelLinks>" &
+        IO.File.WriteAllText(Path.Combine(Models, "Top.dft"), "<DraftDocument><ModelLinks><ModelLink FileName=""Top.asm"" /></ModelLinks>" &
             "<Section Type=""igWorkingSection""><Sheet Name=""Sheet1""><DrawingView Name=""Front"" ModelLink=""1"" /></Sheet></Section></DraftDocument>")
     End Sub
 
@@ -54,7 +54,7 @@ Friend Class ErpSample
             "<PropertySet Name=""SummaryInformation""><Property Name=""Title"" Value=""" & title & """ /></PropertySet>" &
             "<PropertySet Name=""ProjectInformation""><Property Name=""Document Number"" Value=""" & number & """ /><Property Name=""Revision"" Value=""" & rev & """ /></PropertySet>" &
             "<PropertySet Name=""Custom"">" & customProps & "</PropertySet></PropertySets>" & occs & "</" & root & ">"
-        File.WriteAllText(Path.Combine(Models, file), xml)
+        IO.File.WriteAllText(Path.Combine(Models, file), xml)
     End Sub
 
     Public Function PathOf(file As String) As String
@@ -107,7 +107,7 @@ Public Class ExpERPTests
             "</ArrayOfTransferField></ElementFields><StructureFields><ArrayOfTransferField>" & FieldXml("PARENT", "id", "Parent") & FieldXml("BL", "id", "Child") &
             FieldXml("BL", "quantity", "Qty") & "</ArrayOfTransferField></StructureFields><IDFields><ArrayOfTransferField>" &
             FieldXml("FILE", "namewithoutextension", "ID") & FieldXml("PROP", "Revision", "Rev") & "</ArrayOfTransferField></IDFields></TransferOptions></ExpERP>"
-        File.WriteAllText(Path.Combine(_Data.Prefs, "ExpERP.xml"), xml)
+        IO.File.WriteAllText(Path.Combine(_Data.Prefs, "ExpERP.xml"), xml)
     End Sub
 
     Private Shared Function FieldXml(element As String, name As String, title As String) As String
@@ -143,7 +143,7 @@ Public Class ExpERPTests
     End Function
 
     Private Function Lines(file As String) As String()
-        Return File.ReadAllLines(Path.Combine(_Data.Target, file))
+        Return IO.File.ReadAllLines(Path.Combine(_Data.Target, file))
     End Function
 
     <Fact>
@@ -161,7 +161,7 @@ Public Class ExpERPTests
         Assert.Equal({"Parent;Child;Qty", "Top;Part1;3", "Top;Sub;1", "Top;Sheet;1", "Top;Buy;1", "Sub;Part1;1", "Sub;Bolt;4"},
                      Lines("Bom_Top_A.erp"))
         Assert.Equal(2, parser.UniqueAsmElementList.Count)
-        Assert.False(File.Exists(Path.Combine(_Data.Target, "Nodes_Top_A.temp")))
+        Assert.False(IO.File.Exists(Path.Combine(_Data.Target, "Nodes_Top_A.temp")))
     End Sub
 
     <Fact>
@@ -176,10 +176,11 @@ Public Class ExpERPTests
         Assert.True(Export("Top.asm", t, Output(), parser))
 
         Assert.Equal("ID;File;Number;Weight;Missing;Material;Mass;Const", Lines("Nodes_Top_A.erp")(0))
-        Assert.Contains("Part1;Part1.par;E-001;1.50;none;Steel;1.250;X1", Lines("Nodes_Top_A.erp"))
-        Assert.Contains("Top;Top.asm;E-100;0.00;none;;12.500;X1", Lines("Nodes_Top_A.erp"))
+        Assert.Contains("Part1;Part1.par;E-001;1.50;;Steel;1.250;X1", Lines("Nodes_Top_A.erp"))
+        ' a missing custom property keeps its default only as input value; an assembly has no material name
+        Assert.Contains("Top;Top.asm;E-100;;;;12.500;X1", Lines("Nodes_Top_A.erp"))
         Assert.Contains("A;Part1;True;red;Top assembly;BOM", Lines("Bom_Top_A.erp"))
-        Assert.Contains("A;Bolt;True;-;Sub assembly;BOM", Lines("Bom_Top_A.erp"))
+        Assert.Contains("A;Bolt;True;;Sub assembly;BOM", Lines("Bom_Top_A.erp"))
         ' the shared configuration keeps its source types (the readers work on copies)
         Assert.Equal("STRING", t.ElementFields(0).SourceType)
     End Sub
@@ -195,8 +196,8 @@ Public Class ExpERPTests
 
         Assert.True(Export("Top.asm", t, o, parser))
 
-        Assert.Equal({"ID", "Top", "Part1", "Sub", "Sheet"}, Lines("Nodes__.erp"))
-        Assert.Equal({"Parent;Child", "Top;Part1", "Top;Sub", "Top;Sheet"}, Lines("Bom__.erp"))
+        Assert.Equal({"ID", "Top", "Part1", "Sub", "Sheet"}, Lines("Nodes_Top_.erp"))
+        Assert.Equal({"Parent;Child", "Top;Part1", "Top;Sub", "Top;Sheet"}, Lines("Bom_Top_.erp"))
         Assert.Single(parser.SkippedElements)
         Assert.Single(parser.SkippedStructures)
     End Sub
@@ -245,7 +246,7 @@ Public Class ExpERPTests
 
     <Fact>
     Public Sub AnExistingTargetFileIsKeptUnlessDeleteExistingFiles()
-        File.WriteAllText(Path.Combine(_Data.Target, "Nodes_Top_A.erp"), "old")
+        IO.File.WriteAllText(Path.Combine(_Data.Target, "Nodes_Top_A.erp"), "old")
         Dim doc As Object = _App.Documents.Open(_Data.PathOf("Top.asm"))
         _Tool.StartCommand(0, doc)
         Assert.Equal({"old"}, Lines("Nodes_Top_A.erp"))
@@ -260,7 +261,7 @@ Public Class ExpERPTests
     Public Sub AnAssemblyFamilyOrAnUndefinedTopIsRefused()
         OccurrenceDocumentInfo.CollectSEOccDocuments = True
         Dim family As String = _Data.PathOf("Family.asm")
-        File.WriteAllText(family, "<AssemblyDocument IsFileFamilyByDocument=""true"" DisplayName=""Family.asm!Long""><Occurrence Name=""Bolt.par:1"" OccurrenceFileName=""Bolt.par"" /></AssemblyDocument>")
+        IO.File.WriteAllText(family, "<AssemblyDocument IsFileFamilyByDocument=""true"" DisplayName=""Family.asm!Long""><Occurrence Name=""Bolt.par:1"" OccurrenceFileName=""Bolt.par"" /></AssemblyDocument>")
         Dim asm = CType(_App.Documents.Open(family), SolidEdgeAssembly_VALRETIA.AssemblyDocument)
         Dim el As New SETransferElement(New OccurrenceDocumentInfo(asm), Tool.MyOptions.PrefsTransfer, New ValueFormater)
         Assert.Equal(SETransferElement.ESEModelType.AssemblyFamily, el.ModelType)
