@@ -1,5 +1,5 @@
 Friend Class MyAddin
-    Inherits VALRETIAToolInterface.SolidEdgeAddin
+    Inherits VALRETIA.AddIn.SolidEdgeAddin
 
     ''' <summary>
     ''' Only passes the Solid Edge add-in object to the base class.

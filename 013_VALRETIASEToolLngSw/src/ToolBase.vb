@@ -26,7 +26,7 @@ Module ToolBase
     End Function
 
     Friend Sub ReleaseCOM(ByVal this As Object)
-        If Not (this Is Nothing) Then
+        If Not (this Is Nothing) AndAlso Marshal.IsComObject(this) Then
             Marshal.ReleaseComObject(this)
             this = Nothing
         End If

@@ -1,0 +1,143 @@
+Imports System.Diagnostics
+
+''' <summary>
+''' A copy of LicenseCommand.exe with its libraries, language file and two test tools in a temporary
+''' folder, run with a registry of its own (HOME and MONO_REGISTRY_PATH point into the folder) whose
+''' BaseURLs name a web server on this machine.
+''' </summary>
+Public Class LicenseCommandPlace
+    Implements IDisposable
+
+    Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "liccmd_" & Guid.NewGuid.ToString("N"))
+    Public ReadOnly AppPath As String
+    Private ReadOnly _Server As New LocalServer
+
+    Public Sub New()
+        AppPath = Path.Combine(Root, "app")
+        Directory.CreateDirectory(AppPath)
+        Dim Bin As String = Path.GetDirectoryName(GetType(LicenseCommandPlace).Assembly.Location)
+        For Each BinFile As String In Directory.GetFiles(Bin)
+            Dim Ext As String = Path.GetExtension(BinFile).ToLower
+            If (Ext = ".dll" OrElse Ext = ".exe" OrElse Ext = ".config") AndAlso Not Path.GetFileName(BinFile).StartsWith("xunit") Then
+                File.Copy(BinFile, Path.Combine(AppPath, Path.GetFileName(BinFile)))
+            End If
+        Next
+        Directory.CreateDirectory(Path.Combine(AppPath, "Languages"))
+        For Each LanFile As String In Directory.GetFiles(Path.Combine(Bin, "Languages"))
+            File.Copy(LanFile, Path.Combine(AppPath, "Languages", Path.GetFileName(LanFile)))
+        Next
+        BuildTool(Path.Combine(AppPath, "Tools"), "TstLic", 7, "{7A1B2C3D-0007-4E5F-8A9B-0C1D2E3F4A57}")
+        BuildTool(Path.Combine(AppPath, "Tools"), "TstFree", 0, "{7A1B2C3D-0000-4E5F-8A9B-0C1D2E3F4A50}")
+        Directory.CreateDirectory(Path.Combine(Root, "home"))
+        Directory.CreateDirectory(Path.Combine(Root, "registry"))
+        Dim RegSet As String = Path.Combine(Root, "RegSet.exe")
+        BuildRegSet(RegSet)
+        Assert.Equal(0, Run(RegSet, "HKEY_LOCAL_MACHINE\Software\TeldaVio\SE Tools", "BaseURLs", _Server.BaseURL).ExitCode)
+    End Sub
+
+    Public Function LicenseCommand(ParamArray args() As String) As (ExitCode As Integer, Output As String)
+        Return Run(Path.Combine(AppPath, "LicenseCommand.exe"), args)
+    End Function
+
+    Private Function Run(exe As String, ParamArray args() As String) As (ExitCode As Integer, Output As String)
+        Dim Info As New ProcessStartInfo("mono") With {.UseShellExecute = False, .RedirectStandardOutput = True,
+            .RedirectStandardError = True, .WorkingDirectory = Root}
+        Info.Arguments = """" & exe & """ " & String.Join(" ", args.Select(Function(a) """" & a & """"))
+        Info.EnvironmentVariables("HOME") = Path.Combine(Root, "home")
+        Info.EnvironmentVariables("MONO_REGISTRY_PATH") = Path.Combine(Root, "registry")
+        Info.EnvironmentVariables("MONO_IOMAP") = "all"
+        Info.EnvironmentVariables.Remove("SE_STANDIN_VERSION")
+        Using Proc As Process = Process.Start(Info)
+            Dim ErrText = Proc.StandardError.ReadToEndAsync()
+            Dim Output As String = Proc.StandardOutput.ReadToEnd()
+            Assert.True(Proc.WaitForExit(120000), "LicenseCommand did not end")
+            Return (Proc.ExitCode, Output & ErrText.Result)
+        End Using
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _Server.Dispose()
+        Try
+            Directory.Delete(Root, True)
+        Catch ex As Exception
+        End Try
+    End Sub
+End Class
+
+''' <summary>
+''' LicenseCommand's switches and exit codes (EExitCode) as a person sees them in a shell.
+''' </summary>
+Public Class LicenseCommandTests
+    Implements IClassFixture(Of LicenseCommandPlace)
+
+    Private ReadOnly _Place As LicenseCommandPlace
+
+    Public Sub New(place As LicenseCommandPlace)
+        _Place = place
+    End Sub
+
+    <Fact>
+    Public Sub UnknownSwitch_IsInvalidArgument()
+        Dim Result = _Place.LicenseCommand("-x")
+        Assert.Equal(1, Result.ExitCode)
+        Assert.Contains("Invalid command: -x", Result.Output)
+        Assert.Contains("--filename <Path to license file>", Result.Output)
+    End Sub
+
+    <Fact>
+    Public Sub NeitherQueryNorFile_IsMissingArgument()
+        Dim Result = _Place.LicenseCommand()
+        Assert.Equal(2, Result.ExitCode)
+        Assert.Contains("Use argument -q or -f", Result.Output)
+    End Sub
+
+    <Fact>
+    Public Sub FileSwitchWithoutFile_IsReportedAsMissingArgument()
+        Dim Result = _Place.LicenseCommand("-f")
+        Assert.Equal(1, Result.ExitCode)
+        Assert.Contains("ERROR: Missing argument: -f, --filename <Path to license file>", Result.Output)
+    End Sub
+
+    <Fact>
+    Public Sub Help_ShowsTheSwitches()
+        Dim Result = _Place.LicenseCommand("-?")
+        Assert.Equal(0, Result.ExitCode)
+        Assert.Contains("-g, --global <global preferences path>", Result.Output)
+        Assert.Contains("-o, --off <switch off tool>", Result.Output)
+    End Sub
+
+    <Fact>
+    Public Sub FileThatIsNoLicence_IsRefused()
+        Dim LicFile As String = Path.Combine(_Place.Root, "not-a-licence.lic")
+        File.WriteAllLines(LicFile, {"; comment", "This is just a text", "7:TstLic:Test tool TstLic"})
+        Dim Result = _Place.LicenseCommand("-f", LicFile, "-v")
+        Assert.Equal(4, Result.ExitCode)
+        Assert.Contains("Wrong license file:", Result.Output)
+        Assert.Contains("This is no valid license file: " & LicFile, Result.Output)
+        Assert.DoesNotContain("Licenses stored", Result.Output)
+    End Sub
+
+    <Fact>
+    Public Sub MissingLicenceFile_IsInvalidLicenseFile()
+        Dim Result = _Place.LicenseCommand("--filename", Path.Combine(_Place.Root, "missing.lic"))
+        Assert.Equal(3, Result.ExitCode)
+        Assert.Contains("License file not found", Result.Output)
+    End Sub
+
+    <Fact>
+    Public Sub GlobalPathThatDoesNotExist_IsInvalidGlobalPath()
+        Dim Result = _Place.LicenseCommand("-g", Path.Combine(_Place.Root, "no-such-folder"))
+        Assert.Equal(7, Result.ExitCode)
+        Assert.Contains("Global preference path not found!!", Result.Output)
+    End Sub
+
+    <Fact>
+    Public Sub Query_WithoutLicences_ListsNone()
+        Dim Result = _Place.LicenseCommand("-q", "-v")
+        Assert.Equal(0, Result.ExitCode)
+        Assert.Contains("installed Solid Edge Version: 226", Result.Output)
+        Assert.Contains("Found 2 SE Tools", Result.Output)
+        Assert.Contains("No licenses installed", Result.Output)
+    End Sub
+
+End Class
