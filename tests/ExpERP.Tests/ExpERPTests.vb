@@ -70,6 +70,34 @@ Friend Class ErpSample
 End Class
 
 ''' <summary>
+''' Closes the message boxes the tool shows (MsgBox) and keeps their texts, so a test can check them.
+''' </summary>
+Friend Class MessageBoxWatcher
+    Implements IDisposable
+
+    Public ReadOnly Messages As New List(Of String)
+    Private WithEvents _Timer As New System.Windows.Forms.Timer With {.Interval = 100}
+
+    Public Sub New()
+        _Timer.Start()
+    End Sub
+
+    Private Sub Tick(sender As Object, e As EventArgs) Handles _Timer.Tick
+        For Each f As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList
+            If Not f.GetType.Name.Contains("MessageBox") Then Continue For
+            Dim fi = f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            Messages.Add(If(fi Is Nothing, f.Text, CStr(fi.GetValue(f))))
+            f.Close()
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _Timer.Stop()
+        _Timer.Dispose()
+    End Sub
+End Class
+
+''' <summary>
 ''' The export's jobs on the stand-in files. Every test starts the tool as the add-in would
 ''' (VALRETIATool.InitializeToolEx with the application, SE version 225, and the preferences folder).
 ''' </summary>
@@ -79,6 +107,7 @@ Public Class ExpERPTests
     Private ReadOnly _Data As New ErpSample
     Private ReadOnly _App As SEStandIn.Application
     Private ReadOnly _Tool As New Tool
+    Private ReadOnly _Boxes As New MessageBoxWatcher
 
     Public Sub New()
         Environment.SetEnvironmentVariable("SE_STANDIN_VERSION", "225")
@@ -89,6 +118,7 @@ Public Class ExpERPTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         _Tool.TerminateTool()
+        _Boxes.Dispose()
         _Data.Dispose()
         Environment.SetEnvironmentVariable("SE_STANDIN_VERSION", Nothing)
     End Sub
@@ -173,7 +203,7 @@ Public Class ExpERPTests
         t.StructureFields.AddRange({F("PARENT", "rev", "ParentRev"), F("BL", "id", "Child"), F("BL.OCC", "includeinbom", "InBom"), F("BL.CPROP", "Color(-)", "Color"),
                                     F("PARENT.PROP", "Title", "ParentTitle"), F("CONST", "", "Kind", , "BOM")})
         Dim parser As SEModelParser = Nothing
-        Assert.True(Export("Top.asm", t, Output(), parser))
+        Assert.True(Export("Top.asm", t, Output(), parser), parser.ErrText)
 
         Assert.Equal("ID;File;Number;Weight;Missing;Material;Mass;Const", Lines("Nodes_Top_A.erp")(0))
         Assert.Contains("Part1;Part1.par;E-001;1.50;;Steel;1.250;X1", Lines("Nodes_Top_A.erp"))
@@ -237,6 +267,8 @@ Public Class ExpERPTests
             Dim doc As Object = _App.Documents.Open(_Data.PathOf(file))
             _Tool.StartCommand(0, doc)
         Next
+        Assert.Equal("", Tool.MyNls.LangFilePath)
+        Assert.Empty(_Boxes.Messages)
         Dim names = Directory.GetFiles(_Data.Target).Select(Function(p) Path.GetFileName(p)).OrderBy(Function(n) n, StringComparer.Ordinal).ToArray
         ' the draft exports its model, Top.asm, again: its files exist already and are kept
         Assert.Equal({"Bom_Part1_B.erp", "Bom_Sheet_A.erp", "Bom_Top_A.erp", "Nodes_Part1_B.erp", "Nodes_Sheet_A.erp", "Nodes_Top_A.erp"}, names)

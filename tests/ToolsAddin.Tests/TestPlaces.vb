@@ -1,0 +1,208 @@
+Imports System.Net
+Imports System.Reflection
+Imports System.Threading
+Imports System.Windows.Forms
+Imports Microsoft.Win32
+
+''' <summary>
+''' Places the tests set up and remove again: an add-in folder (a copy of out/ with a Tools folder of
+''' the test's choice), the registry values the add-in reads, a web server on this machine for the
+''' base URLs, and message boxes read and closed.
+''' </summary>
+Friend Module TestPlaces
+
+    Friend Const LICENSED_TOOL_DLL As String = "TestLicensedTool.dll"
+    Friend Const FREE_TOOL_DLL As String = "VALRETIASEToolLngSw.dll"
+
+    ''' <summary>The repository root (the folder holding Directory.Build.props).</summary>
+    Friend Function RepoRoot() As String
+        Dim d As New DirectoryInfo(Path.GetDirectoryName(GetType(TestPlaces).Assembly.Location))
+        While d IsNot Nothing AndAlso Not File.Exists(Path.Combine(d.FullName, "Directory.Build.props"))
+            d = d.Parent
+        End While
+        Return d.FullName
+    End Function
+
+    Friend Function OutDir() As String
+        Return Path.Combine(RepoRoot(), "out")
+    End Function
+
+    Friend Function ToolDllPath(name As String) As String
+        If name = LICENSED_TOOL_DLL Then
+            Dim cfg As String = New DirectoryInfo(Path.GetDirectoryName(GetType(TestPlaces).Assembly.Location)).Name
+            Return Path.Combine(RepoRoot(), "tests", "ToolsAddin.Tests", "LicensedTool", "bin", cfg, name)
+        End If
+        Return Path.Combine(OutDir(), "Tools", name)
+    End Function
+
+    ''' <summary>
+    ''' A new folder laid out like out/ (programs, libraries, Languages, Images, Preferences) with a
+    ''' Tools folder holding only the given tool DLLs.
+    ''' </summary>
+    Friend Function MakeAddinFolder(ParamArray toolDlls() As String) As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "ToolsAddinTests_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        For Each f In Directory.GetFiles(OutDir())
+            File.Copy(f, Path.Combine(dir, Path.GetFileName(f)))
+        Next
+        For Each sub1 In {"Languages", "Images", "Preferences"}
+            Dim src As String = Path.Combine(OutDir(), sub1)
+            Directory.CreateDirectory(Path.Combine(dir, sub1))
+            If Directory.Exists(src) Then
+                For Each f In Directory.GetFiles(src)
+                    File.Copy(f, Path.Combine(dir, sub1, Path.GetFileName(f)))
+                Next
+            End If
+        Next
+        Directory.CreateDirectory(Path.Combine(dir, "Tools"))
+        For Each t In toolDlls
+            File.Copy(ToolDllPath(t), Path.Combine(dir, "Tools", t))
+        Next
+        Return dir
+    End Function
+
+    Friend Sub RemoveFolder(dir As String)
+        Try
+            If Directory.Exists(dir) AndAlso Environment.GetEnvironmentVariable("KEEP_TEST_FOLDERS") Is Nothing Then Directory.Delete(dir, True)
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Runs action and reads and closes every message box it opens; returns their texts.
+    ''' </summary>
+    Friend Function CaptureMessageBoxes(action As Action) As List(Of String)
+        Dim texts As New List(Of String)
+        Dim timer As New System.Windows.Forms.Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub(s, e)
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                                       If f.GetType().Name = "MessageBoxForm" Then
+                                           Dim fi As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
+                                           texts.Add(If(fi Is Nothing, f.Text, CStr(fi.GetValue(f))))
+                                           f.Close()
+                                       End If
+                                   Next
+                               End Sub
+        timer.Start()
+        Try
+            action()
+        Finally
+            timer.Stop()
+            timer.Dispose()
+        End Try
+        Return texts
+    End Function
+
+End Module
+
+''' <summary>
+''' Registry values a test sets, with what was there before put back at the end.
+''' </summary>
+Friend Class RegistryPlaces
+    Implements IDisposable
+
+    Private ReadOnly _Saved As New List(Of Tuple(Of String, String, Object))
+    Private ReadOnly _CreatedKeys As New List(Of Tuple(Of RegistryKey, String))
+
+    Friend Sub SetValue(keyName As String, valueName As String, value As Object)
+        Remember(keyName, valueName)
+        Registry.SetValue(keyName, valueName, value)
+        Flush(keyName)
+    End Sub
+
+    ''' <summary>Mono writes registry changes to disk a few seconds later; a host started at once must see them.</summary>
+    Friend Shared Sub Flush(keyName As String)
+        Dim root As RegistryKey = If(keyName.StartsWith("HKEY_LOCAL_MACHINE"), Registry.LocalMachine, Registry.CurrentUser)
+        Using k = root.OpenSubKey(keyName.Substring(keyName.IndexOf("\"c) + 1), True)
+            If k IsNot Nothing Then k.Flush()
+        End Using
+    End Sub
+
+    ''' <summary>Puts the value back as it is now at the end (for values the code under test writes).</summary>
+    Friend Sub Remember(keyName As String, valueName As String)
+        _Saved.Add(Tuple.Create(keyName, valueName, Registry.GetValue(keyName, valueName, Nothing)))
+    End Sub
+
+    ''' <summary>Creates HKCU\subKey when missing and deletes it (with what is below) at the end.</summary>
+    Friend Sub EnsureUserKey(subKey As String)
+        Using k = Registry.CurrentUser.OpenSubKey(subKey)
+            If k IsNot Nothing Then Return
+        End Using
+        Using k = Registry.CurrentUser.CreateSubKey(subKey)
+            k.Flush()
+        End Using
+        _CreatedKeys.Add(Tuple.Create(Registry.CurrentUser, subKey))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For i As Integer = _Saved.Count - 1 To 0 Step -1
+            Dim s = _Saved(i)
+            If s.Item3 Is Nothing Then
+                Dim root As RegistryKey = If(s.Item1.StartsWith("HKEY_LOCAL_MACHINE"), Registry.LocalMachine, Registry.CurrentUser)
+                Using k = root.OpenSubKey(s.Item1.Substring(s.Item1.IndexOf("\"c) + 1), True)
+                    If k IsNot Nothing Then k.DeleteValue(s.Item2, False)
+                End Using
+            Else
+                Registry.SetValue(s.Item1, s.Item2, s.Item3)
+            End If
+            Flush(s.Item1)
+        Next
+        For Each c In _CreatedKeys
+            Try
+                c.Item1.DeleteSubKeyTree(c.Item2)
+            Catch ex As Exception
+            End Try
+        Next
+    End Sub
+End Class
+
+''' <summary>
+''' A web server on 127.0.0.1 that the registry value BaseURLs points at: it answers 200 to the
+''' probe of its root and 404 to everything else (no version file).
+''' </summary>
+Friend Class LoopbackServer
+    Implements IDisposable
+
+    Private ReadOnly _Listener As New HttpListener
+    Friend ReadOnly Property BaseUrl As String
+
+    Friend Sub New()
+        Dim port As Integer
+        Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        port = CType(probe.LocalEndpoint, IPEndPoint).Port
+        probe.Stop()
+        BaseUrl = "http://127.0.0.1:" & port
+        _Listener.Prefixes.Add(BaseUrl & "/")
+        _Listener.Start()
+        Dim t As New Thread(AddressOf Serve) With {.IsBackground = True}
+        t.Start()
+    End Sub
+
+    Private Sub Serve()
+        While _Listener.IsListening
+            Try
+                Dim ctx = _Listener.GetContext()
+                ctx.Response.StatusCode = If(ctx.Request.Url.AbsolutePath = "/", 200, 404)
+                ctx.Response.Close()
+            Catch ex As Exception
+                Return
+            End Try
+        End While
+    End Sub
+
+    ''' <summary>Points HKLM BaseURLs of both registry bases (SE majors up to 225 and above) here.</summary>
+    Friend Sub PointBaseUrlsHere(reg As RegistryPlaces)
+        For Each base In {"VALRETIA", "TeldaVio"}
+            reg.SetValue("HKEY_LOCAL_MACHINE\Software\" & base & "\SE Tools", "BaseURLs", BaseUrl)
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            _Listener.Stop()
+            _Listener.Close()
+        Catch ex As Exception
+        End Try
+    End Sub
+End Class
