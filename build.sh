@@ -21,7 +21,7 @@ NUGET=${NUGET_PACKAGES:-$HOME/.nuget/packages}
 RUNNER="$NUGET/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
 dlls=()
 # the test projects that the solution holds
-for proj in $(grep -o 'Path="tests/[^"]*"' VALRETIA.slnx | cut -d'"' -f2); do
+for proj in $(grep -o 'Path="tests/[^"]*\.Tests\.[a-z]*proj"' VALRETIA.slnx | cut -d'"' -f2); do
   name=$(basename "${proj%.*}")
   dlls+=("$(dirname "$proj")/bin/$CONFIG/$name.dll")
 done

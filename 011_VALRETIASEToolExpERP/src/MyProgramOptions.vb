@@ -111,16 +111,52 @@ End Class
 
 ''' <summary>
 ''' Field setup of the export: the element (node) fields, the structure (BOM) fields and the fields
-''' that give an element its ID (0) and revision (1).
+''' that give an element its ID (0) and revision (1). The fields are stored as TransferFieldSetting
+''' (XmlSerializer cannot write 004's TransferField, a class nested in an interface); InitLists
+''' numbers them and hands them out as TransferFields.
 ''' </summary>
 <Category("VALRETIAToolGlobalPreferences")>
 Public Class TransferOptions
     Implements ITransferOptions
 
-    Public Property ElementFields As New List(Of ITransferOptions.TransferField) Implements ITransferOptions.ElementFields
-    Public Property StructureFields As New List(Of ITransferOptions.TransferField) Implements ITransferOptions.StructureFields
-    Public Property IDFields As New List(Of ITransferOptions.TransferField)
+    Public Property ElementFields As New List(Of TransferFieldSetting)
+    Public Property StructureFields As New List(Of TransferFieldSetting)
+    Public Property IDFields As New List(Of TransferFieldSetting)
     Public Property AllowMultipleRevisions As Boolean Implements ITransferOptions.AllowMultipleRevisions
+
+    Private _ElementFieldList As List(Of ITransferOptions.TransferField)
+    Private _StructureFieldList As List(Of ITransferOptions.TransferField)
+
+    Private Property ITransferOptions_ElementFieldList As List(Of ITransferOptions.TransferField) Implements ITransferOptions.ElementFields
+        Get
+            If _ElementFieldList Is Nothing Then _ElementFieldList = ToTransferFields(ElementFields)
+            Return _ElementFieldList
+        End Get
+        Set(value As List(Of ITransferOptions.TransferField))
+            _ElementFieldList = value
+        End Set
+    End Property
+
+    Private Property ITransferOptions_StructureFieldList As List(Of ITransferOptions.TransferField) Implements ITransferOptions.StructureFields
+        Get
+            If _StructureFieldList Is Nothing Then _StructureFieldList = ToTransferFields(StructureFields)
+            Return _StructureFieldList
+        End Get
+        Set(value As List(Of ITransferOptions.TransferField))
+            _StructureFieldList = value
+        End Set
+    End Property
+
+    Private Shared Function ToTransferFields(settings As List(Of TransferFieldSetting)) As List(Of ITransferOptions.TransferField)
+        Dim list As New List(Of ITransferOptions.TransferField)
+        If settings Is Nothing Then Return list
+        For i As Integer = 0 To settings.Count - 1
+            Dim f As ITransferOptions.TransferField = settings(i)
+            f.FieldID = i
+            list.Add(f)
+        Next
+        Return list
+    End Function
 
     ''' <summary>
     ''' Checks every field against the valid source elements and types and numbers the fields;
@@ -128,17 +164,17 @@ Public Class TransferOptions
     ''' </summary>
     Public Function InitLists(ValidNodeElements As List(Of String), ValidBOMElements As List(Of String), ValidSourceTypes As List(Of String)) As String Implements ITransferOptions.InitLists
         Dim errors As New System.Text.StringBuilder
-        CheckFields("Element", ElementFields, ValidNodeElements, ValidSourceTypes, errors)
-        CheckFields("Structure", StructureFields, ValidBOMElements, ValidSourceTypes, errors)
-        CheckFields("ID", IDFields, ValidNodeElements, ValidSourceTypes, errors)
+        _ElementFieldList = ToTransferFields(ElementFields)
+        _StructureFieldList = ToTransferFields(StructureFields)
+        CheckFields("Element", _ElementFieldList, ValidNodeElements, ValidSourceTypes, errors)
+        CheckFields("Structure", _StructureFieldList, ValidBOMElements, ValidSourceTypes, errors)
+        CheckFields("ID", ToTransferFields(IDFields), ValidNodeElements, ValidSourceTypes, errors)
         Return errors.ToString
     End Function
 
     Private Shared Sub CheckFields(kind As String, fields As List(Of ITransferOptions.TransferField), validElements As List(Of String), validTypes As List(Of String), errors As System.Text.StringBuilder)
-        If fields Is Nothing Then Return
         For i As Integer = 0 To fields.Count - 1
             Dim f As ITransferOptions.TransferField = fields(i)
-            f.FieldID = i
             If Not validElements.Contains(f.SourceElement) Then
                 errors.AppendLine(String.Format("{0} field {1}: unknown source element '{2}'", kind, i, f.SourceElement))
             End If
@@ -148,4 +184,25 @@ Public Class TransferOptions
         Next
     End Sub
 
+End Class
+
+''' <summary>
+''' One field of the preferences (element name "TransferField"): where the value comes from
+''' (SourceElement, SourceName with an optional "(default)", SourceType), its title (Name) and its
+''' output format (TargetFormat). It is used as a TransferField.
+''' </summary>
+<System.Xml.Serialization.XmlType("TransferField")>
+Public Class TransferFieldSetting
+    Public Property SourceElement As String = ""
+    Public Property SourceName As String = ""
+    Public Property SourceType As String = ""
+    Public Property Name As String = ""
+    Public Property Description As String = ""
+    Public Property TargetFormat As String = ""
+
+    Public Shared Widening Operator CType(ByVal s As TransferFieldSetting) As ITransferOptions.TransferField
+        If s Is Nothing Then Return Nothing
+        Return New ITransferOptions.TransferField With {.SourceElement = s.SourceElement, .SourceName = s.SourceName, .SourceType = s.SourceType,
+                                                         .Name = s.Name, .Description = s.Description, .TargetFormat = s.TargetFormat}
+    End Operator
 End Class

@@ -171,7 +171,7 @@ Friend Class SEModelParser
             .CollectSEDocuments = True,
             .EnableBomExclusions = True,
             .EnableUserDefinedQuantity = True,
-            .EnableOccurrenceUserProperties = _TConfig.StructureFields.Any(Function(f) f.SourceElement = "BL.USER"),
+            .EnableOccurrenceUserProperties = TConfig.StructureFields.Any(Function(f) f.SourceElement = "BL.USER"),
             .VisitEachNode = True}
         Dim parser As New SEAssemblyInfoParser(options, New OccurrenceInfoFilterEx(_OutOptions))
         If Not parser.TraverseAssembly(asmDoc) Then
@@ -207,7 +207,7 @@ Friend Class SEModelParser
     Public Function ReadInputNodeValuesForItem(ByVal Item As TransferElement) As List(Of TransferFieldData) Implements ITransferInputParser.ReadInputNodeValuesForItem
         Dim result As New List(Of TransferFieldData)
         Dim el As SETransferElement = CType(Item, SETransferElement)
-        For Each field As TransferField In _TConfig.ElementFields
+        For Each field As TransferField In TConfig.ElementFields
             Dim data As New TransferFieldData With {.FieldID = field.FieldID}
             el.GetElementValue(CopyOf(field), data)
             result.Add(data)
@@ -226,7 +226,7 @@ Friend Class SEModelParser
             Dim childEl As SETransferElement = Nothing
             If Not _ElementDict.TryGetValue(child.OccurrenceDocument, childEl) Then Continue For
             Dim row As New List(Of TransferFieldData)
-            For Each field As TransferField In _TConfig.StructureFields
+            For Each field As TransferField In TConfig.StructureFields
                 Dim data As New TransferFieldData With {.FieldID = field.FieldID}
                 childEl.GetStructureValue(node, childEl, CopyOf(field), _ElementDict, data)
                 row.Add(data)

@@ -29,7 +29,7 @@ Friend Class VersionDialog
 
         ' A CAD update takes precedence. When NewSeVersion is set, the Tools message and link
         ' lookup are skipped.
-        If Not String.IsNullOrEmpty(NewSeVersion) Then
+        If Not String.IsNullOrEmpty(NewSeVersion) AndAlso NewSeVersion <> "?" Then
             Me.LblUpdateLink.Text = SECommands.MyNLS.GetNLString("ToolsAddin.DownLoadLinkSE", outInt)
             Me.TxtVersionInfo.Text = SECommands.MyNLS.GetNLString("ToolsAddin.NewerSEVersionDetected", outInt, NewSeVersion)
             Exit Sub

@@ -97,6 +97,10 @@ Public Class DrawingFinderTests
         ModelFilter.FilterOn = False
         ModelFilter.FilterTypes.Clear()
         Assert.True(_Tool.InitializeToolEx("en-US", CObj(_App), _Data.PrefsDir))
+        ' The tool finds its language files beside the entry program (the host in out/); under the test
+        ' runner they lie beside the test assembly.
+        Tool.ToolNls.LangFilePath = Path.Combine(Path.GetDirectoryName(GetType(DrawingFinderTests).Assembly.Location), "Languages")
+        Tool.ToolNls.Language = "en-US"
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -214,6 +218,14 @@ Public Class DrawingFinderTests
         _App.Events.RaiseAfterCommandRun(4711)
         Assert.Equal({"Plate-detail.dft", "Plate.dft", "Top.asm"}, _App.DocumentsList.OpenDocs.Select(Function(d) d.Name).OrderBy(Function(n) n, StringComparer.Ordinal).ToArray)
         Assert.True(_App.DisplayAlerts)
+    End Sub
+
+    <Fact>
+    Public Sub ADrawingWithoutItsInfoFileHasNoTeamcenterData()
+        Dim ixf As New IXFReader(_Data.PathOf(_Data.DirB, "Bolt.dft"))
+        Assert.Equal("", ixf.GetImanInfo("DSName"))
+        Assert.Equal(0, ixf.FileInfo.TCTimeInSeconds)
+        Assert.False(ixf.CheckOutIn.IsCheckedOut)
     End Sub
 
     <Fact>

@@ -1,6 +1,5 @@
 Imports VALRETIA.Framework.Interfaces
 Imports Tool = VALRETIA.SETool.ExpERP.VALRETIATool
-Imports TransferField = VALRETIA.Framework.Interfaces.ITransferOptions.TransferField
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
@@ -24,20 +23,23 @@ Friend Class ErpSample
         Directory.CreateDirectory(Target)
         Directory.CreateDirectory(Prefs)
         Doc("Top.asm", "AssemblyDocument", "E-100", "A", "Top assembly", " Mass=""12.5""", "",
-            Occ("Part1.par", 2) & Occ("Sub.asm", 1) & Occ("Sheet.psm", 1) & Occ("Buy.par", 1) & Occ("Part1.par", 1, "Part1.par:2"))
+            Occ("Part1.par", 2, , "2.5") & Occ("Sub.asm", 1) & Occ("Sheet.psm", 1) & Occ("Buy.par", 1) & Occ("Part1.par", 1, "Part1.par:2", "1.5") &
+            "<AssemblyProperties><AssemblyProperty><Item Name=""Name"" Value=""Length"" /><Item Name=""PropertyBehavior"" Value=""Global"" /></AssemblyProperty></AssemblyProperties>")
         Doc("Sub.asm", "AssemblyDocument", "E-200", "A", "Sub assembly", "", Custom("Phantom", "yes"), Occ("Part1.par", 1) & Occ("Bolt.par", 4))
         Doc("Part1.par", "PartDocument", "E-001", "B", "Part one", " Mass=""1.25""",
             Custom("Weight", "1.5", "double") & Custom("Color", "red") & Glob("igPartMaterial", "Steel"), "")
         Doc("Sheet.psm", "SheetMetalDocument", "E-002", "A", "Cover sheet", " Mass=""0.8""",
-            Glob("igSheetMetalGageThickness", "0.002", "double") & "</PropertySet><PropertySet Name=""MechanicalModeling""><Property Name=""Sheet Metal Gage"" Value=""Steel 2mm"" />", "")
-        Doc("Buy.par", "PartDocument", "E-003", "A", "Bought part", "", Custom("Make", "buy"), "")
-        Doc("Bolt.par", "PartDocument", "N-912", "", "Bolt M8", " HardwareFile=""true""", "", "")
+            Glob("igSheetMetalGageThickness", "0.002", "double") & Custom("igPartMaterial", "Steel") & "</PropertySet><PropertySet Name=""MechanicalModeling""><Property Name=""Sheet Metal Gage"" Value=""Steel 2mm"" />", "")
+        Doc("Buy.par", "PartDocument", "E-003", "A", "Bought part", "", Custom("Make", "buy") & Glob("igPartMaterial", "Brass"), "")
+        Doc("Bolt.par", "PartDocument", "N-912", "", "Bolt M8", " HardwareFile=""true""", Glob("igPartMaterial", "8.8"), "")
         IO.File.WriteAllText(Path.Combine(Models, "Top.dft"), "<DraftDocument><ModelLinks><ModelLink FileName=""Top.asm"" /></ModelLinks>" &
             "<Section Type=""igWorkingSection""><Sheet Name=""Sheet1""><DrawingView Name=""Front"" ModelLink=""1"" /></Sheet></Section></DraftDocument>")
     End Sub
 
-    Private Shared Function Occ(file As String, qty As Integer, Optional name As String = Nothing) As String
-        Return String.Format("<Occurrence Name=""{0}"" OccurrenceFileName=""{1}"" Quantity=""{2}"" />", If(name, file & ":1"), file, qty)
+    ''' <summary>An occurrence, with an occurrence property Length when one is given.</summary>
+    Private Shared Function Occ(file As String, qty As Integer, Optional name As String = Nothing, Optional length As String = Nothing) As String
+        Return String.Format("<Occurrence Name=""{0}"" OccurrenceFileName=""{1}"" Quantity=""{2}"">{3}</Occurrence>", If(name, file & ":1"), file, qty,
+                             If(length Is Nothing, "", "<CustomProperty Name=""Length"" Value=""" & length & """ />"))
     End Function
 
     Private Shared Function Custom(name As String, value As String, Optional type As String = "string") As String
@@ -114,6 +116,11 @@ Public Class ExpERPTests
         _App = New SEStandIn.Application
         WritePrefs(False, ITransferOutputOptions.EOutputMode.SeparateNodesAndBOM)
         Assert.True(_Tool.InitializeToolEx("en-US", CObj(_App), _Data.Prefs))
+        ' The tool finds its language files beside the entry program (the host in out/); under the test
+        ' runner they lie beside the test assembly.
+        Tool.MyNls.LangFilePath = Path.Combine(Path.GetDirectoryName(GetType(ExpERPTests).Assembly.Location), "Languages")
+        Tool.MyNls.Language = "en-US"
+        _Boxes.Messages.Clear()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -123,8 +130,8 @@ Public Class ExpERPTests
         Environment.SetEnvironmentVariable("SE_STANDIN_VERSION", Nothing)
     End Sub
 
-    Private Shared Function F(element As String, name As String, title As String, Optional type As String = "STRING", Optional fmt As String = "") As TransferField
-        Return New TransferField With {.SourceElement = element, .SourceName = name, .SourceType = type, .Name = title, .TargetFormat = fmt}
+    Private Shared Function F(element As String, name As String, title As String, Optional type As String = "STRING", Optional fmt As String = "") As TransferFieldSetting
+        Return New TransferFieldSetting With {.SourceElement = element, .SourceName = name, .SourceType = type, .Name = title, .TargetFormat = fmt}
     End Function
 
     ''' <summary>The global preferences file: node fields ID;Rev;Title, BOM fields Parent;Child;Qty.</summary>
@@ -216,6 +223,21 @@ Public Class ExpERPTests
     End Sub
 
     <Fact>
+    Public Sub OccurrenceUserValuesAreCombinedAsTheirType()
+        Dim t As New TransferOptions
+        t.IDFields.Add(F("FILE", "namewithoutextension", "ID"))
+        t.ElementFields.Add(F("NODE", "id", "ID"))
+        t.StructureFields.AddRange({F("BL", "id", "Child"), F("BL.USER", "Length", "Length", "DOUBLE"), F("BL.USER", "Length", "Lengths")})
+        Dim parser As SEModelParser = Nothing
+
+        Assert.True(Export("Top.asm", t, Output(), parser), parser.ErrText)
+
+        ' the two occurrences of Part1 below Top: 2.5 + 1.5 as a number, the texts joined
+        Assert.Contains("Part1;4;1.5,2.5", Lines("Bom_Top_.erp"))
+        Assert.Contains("Sheet;0;", Lines("Bom_Top_.erp"))
+    End Sub
+
+    <Fact>
     Public Sub ExclusionPatternsDropElementsAndChildrenAndAreCounted()
         Dim t As New TransferOptions
         t.IDFields.Add(F("FILE", "namewithoutextension", "ID"))
@@ -267,7 +289,6 @@ Public Class ExpERPTests
             Dim doc As Object = _App.Documents.Open(_Data.PathOf(file))
             _Tool.StartCommand(0, doc)
         Next
-        Assert.Equal("", Tool.MyNls.LangFilePath)
         Assert.Empty(_Boxes.Messages)
         Dim names = Directory.GetFiles(_Data.Target).Select(Function(p) Path.GetFileName(p)).OrderBy(Function(n) n, StringComparer.Ordinal).ToArray
         ' the draft exports its model, Top.asm, again: its files exist already and are kept

@@ -57,6 +57,7 @@ Public Class AddinHostTests
                 web.PointBaseUrlsHere(reg)
                 ' the host's StartupPage key lies below the key Solid Edge's setup makes
                 reg.EnsureUserKey("Software\Siemens\Solid Edge\Version 226")
+                reg.DeleteAtEnd("HKEY_CURRENT_USER\Software\Siemens\Solid Edge\Version 226\StartupPage\CurrentLinks", "VALRETIA SE Tools")
                 File.AppendAllText(Path.Combine(dir, "Languages", "SEToolsAddin_lan_en-US.txt"),
                                    vbLf & "[ToolsAddin]" & vbLf & "CompanyHomeURL3=" & web.BaseUrl & "/home" & vbLf)
                 Dim dft As String = Path.Combine(dir, "Lang.dft")

@@ -123,6 +123,14 @@ Friend Class RegistryPlaces
         _Saved.Add(Tuple.Create(keyName, valueName, Registry.GetValue(keyName, valueName, Nothing)))
     End Sub
 
+    ''' <summary>
+    ''' Deletes the value at the end, without reading it first: Mono keeps a key it has read in
+    ''' memory, so a value another process (the host) writes later would not be seen here.
+    ''' </summary>
+    Friend Sub DeleteAtEnd(keyName As String, valueName As String)
+        _Saved.Add(Tuple.Create(keyName, valueName, CObj(Nothing)))
+    End Sub
+
     ''' <summary>Creates HKCU\subKey when missing and deletes it (with what is below) at the end.</summary>
     Friend Sub EnsureUserKey(subKey As String)
         Using k = Registry.CurrentUser.OpenSubKey(subKey)
