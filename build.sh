@@ -29,7 +29,7 @@ done
 rm -rf out/test-results; mkdir -p out/test-results
 rc=0
 for dll in "${dlls[@]}"; do
-  xvfb-run -a mono "$RUNNER" "$dll" -noappdomain -xml "out/test-results/$(basename "$dll" .dll).xml" || rc=1
+  timeout 900 xvfb-run -a mono "$RUNNER" "$dll" -noappdomain -xml "out/test-results/$(basename "$dll" .dll).xml" || rc=1
 done
 # one closing line for all assemblies
 passed=0; failed=0; skipped=0

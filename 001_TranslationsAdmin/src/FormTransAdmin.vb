@@ -203,7 +203,7 @@ Public Class FormTransAdmin
 
     cbo.Items.Clear()
     For ind As Integer = 1 To TheTrans.TranslationStorage.LanguageCount
-      ' Index is 1-based: with Languages {"EN","DE"} the items are (EN,1) and (DE,2).
+      ' Index is the language's ID (LanguageIndex), not its position in Languages.
       ' CboLang_SelectedIndexChanged copies it into SecLang.
       cbo.Items.Add(New With {.Name = TheTrans.TranslationReader.Languages(ind - 1), .Index = TheTrans.TranslationReader.LanguageIndex(TheTrans.TranslationReader.Languages(ind - 1))})
 

@@ -404,7 +404,7 @@ Public Class OutputFormatter
         If Directory.Exists(OOptions.TargetPath) Then
 
             If OOptions.OutputGeneralMode = Framework.Interfaces.ITransferOutputOptions.EOutputMode.NodesAndBOMInOneFile Then
-                ' This changes the caller's options object, the same one held in _OutOptions.
+                ' This changes the options object held in _OutOptions (InitOutput's copy).
                 ' As a result, WriteNodes and WriteBom both take their one-file branches in
                 ' this mode.
                 OOptions.OutputNodesMode = VALRETIA.Framework.Interfaces.ITransferOutputOptions.EOutputNodeMode.AllInOneFile

@@ -173,6 +173,8 @@ Friend Class FrmDrawingFinder
         For Each typeName As String In ModelFilter.DisplayTypes
             ListTypes.Items.Add(typeName, Not ModelFilter.FilterTypes.Contains(typeName))
         Next
+        ' Mono repaints only some refilled items after a click elsewhere (a checked type was drawn unchecked).
+        ListTypes.Invalidate()
         ChkFilter.Checked = ModelFilter.FilterOn
         _FillingTypes = False
     End Sub

@@ -7,7 +7,7 @@ Imports System.Collections.ObjectModel
 ''' closes; the drafts it queued are opened afterwards (VALRETIATool.AfterCommandRun).
 ''' </summary>
 Friend Class ToolCommands
-    Private _CommandDefinitions As List(Of CommandDefinition)
+    Private _CommandDefinitions As List(Of ToolInterfaceInfo)
     Private _Environments As List(Of EnvCommands)
     Private _HelpFile As String = ""
     Private WithEvents _SECommand As SolidEdgeFramework_VALRETIA.Command
@@ -18,13 +18,13 @@ Friend Class ToolCommands
         _Environments = InitEnvironmentList()
     End Sub
 
-    Private Function InitCommandList() As List(Of CommandDefinition)
-        Dim list As New List(Of CommandDefinition)
+    Private Function InitCommandList() As List(Of ToolInterfaceInfo)
+        Dim list As New List(Of ToolInterfaceInfo)
         ' One command, index 0; its language keys start at 1 ("Cmd1.cmdText" ...).
         For i As Integer = 0 To 0
             Dim rc As Integer
             Dim key As String = String.Format("Cmd{0}.", i + 1)
-            Dim Cmd As New CommandDefinition
+            Dim Cmd As New ToolInterfaceInfo
             With Cmd
                 .CommandText = VALRETIATool.ToolNls.GetNLString(key & "cmdText", rc)
                 .CommandToolTip = VALRETIATool.ToolNls.GetNLString(key & "CmdToolTip", rc)
@@ -52,7 +52,7 @@ Friend Class ToolCommands
         Return list
     End Function
 
-    Friend ReadOnly Property CommandDefinitions() As List(Of CommandDefinition)
+    Friend ReadOnly Property CommandDefinitions() As List(Of ToolInterfaceInfo)
         Get
             Return _CommandDefinitions
         End Get
@@ -114,24 +114,4 @@ Friend Class ToolCommands
         If _Dialog IsNot Nothing Then _Dialog.Close()
     End Sub
 
-End Class
-
-''' <summary>
-''' Texts and style of one command, read from the language file.
-''' </summary>
-Friend Class CommandDefinition
-    Public Property CommandText As String = ""
-    Public Property CommandToolTip As String = ""
-    Public Property CommandGroup As String = ""
-    Public Property CommandIcon As String = ""
-    Public Property CommandStyle As Integer
-    Public Property CommandStatusText As String = ""
-End Class
-
-''' <summary>
-''' The commands offered in one environment (category id in lower case).
-''' </summary>
-Friend Class EnvCommands
-    Public Property Catid As String
-    Public Property CommandIDs As Collection(Of Integer)
 End Class

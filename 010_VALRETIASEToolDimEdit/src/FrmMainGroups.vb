@@ -534,6 +534,7 @@ Friend Class FrmMainGroups
             For Each favButton As Object In fly.Controls
                 If CType(favButton, Button).Tag = btnNumber Then
                     fly.Controls.Remove(CType(favButton, Button))
+                    CType(favButton, Button).Dispose()
                     Exit For
                 End If
             Next

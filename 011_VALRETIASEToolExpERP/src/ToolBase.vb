@@ -1,5 +1,3 @@
-Imports System.Runtime.InteropServices
-
 ''' <summary>
 ''' Small helpers shared by the whole tool (written for this build from the callers in VALRETIATool,
 ''' ToolCommands, SECommand, ToolComand_ExportERP and the assembly model classes).
@@ -10,23 +8,14 @@ Friend Module ToolBase
     ''' A start folder named "tools" (any case) is replaced by its parent; "\Languages" is appended.
     ''' </summary>
     Friend Function GetLanguageSource(ByVal Startpath As String) As String
-        Dim d As New System.IO.DirectoryInfo(Startpath)
-        Dim s As String
-        If d.Name.ToLower = "tools" Then
-            s = d.Parent.FullName
-        Else
-            s = d.FullName
-        End If
-        Return s & "\Languages"
+        Return Global.VALRETIA.ToolsBase.ToolBaseFunctions.GetLanguageSource(Startpath)
     End Function
 
     ''' <summary>
     ''' Releases a COM object; managed objects (the Solid Edge stand-in) are left alone.
     ''' </summary>
     Friend Sub ReleaseCOM(ByVal this As Object)
-        If this IsNot Nothing AndAlso Marshal.IsComObject(this) Then
-            Marshal.ReleaseComObject(this)
-        End If
+        Global.VALRETIA.ToolsBase.ToolBaseFunctions.ReleaseCOM(this)
     End Sub
 
     ''' <summary>

@@ -101,7 +101,7 @@ Friend Class frmMain
         GridCellStyle.ForeColor = DataGridTol.Columns(1).DefaultCellStyle.ForeColor
 
         DataGridTol.SelectionMode = DataGridViewSelectionMode.FullColumnSelect
-        DataGridTol.Columns(0).Width = DataGridTol.Columns(0).GetPreferredWidth(DataGridViewAutoSizeColumnMode.AllCellsExceptHeader, False) + 10
+        DataGridTol.Columns(0).Width = DataGridTol.Rows.Cast(Of DataGridViewRow).Max(Function(r) r.Cells(0).PreferredSize.Width) + 10 ' = GetPreferredWidth(AllCellsExceptHeader), which Mono answers with 5
         ' The extra 4 pixels keep each class column slightly wider than its button.
         DataGridTol.Columns(1).Width = ButtonWidth + 4
         DataGridTol.Columns(2).Width = ButtonWidth + 4

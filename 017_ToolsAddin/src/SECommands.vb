@@ -201,8 +201,8 @@ Module SECommands
         ' An ID whose tool index is unknown does nothing.
         If MyAddinTools.ContainsKey(toolIndex) Then
             Try
-                ' The cast sits inside the Try, so a non-document ActiveDoc makes the cast
-                ' throw. The command is then not started and only the error is logged.
+                ' The log line names the document only when there is one; the command starts
+                ' either way.
                 _Logger.Debug("Start Tool " & toolIndex.ToString & " command " & toolCommandIndex.ToString & " for " & TryCast(ActiveDoc, SolidEdgeFramework_VALRETIA.SolidEdgeDocument)?.Name)
                 _Logger.InfoFormat("Start Tool '{0}' command {1}", MyAddinTools.Item(toolIndex).SEToolInfo.ToolName, toolCommandIndex)
                 MyAddinTools.Item(toolIndex).Tool.StartCommand(toolCommandIndex, ActiveDoc)

@@ -119,8 +119,8 @@ Public Class LangTranslationEditor
                                                                                         .Translation = cat.Field(Of String)("CategoryName")}).ToList
     End Function
     Public Function GetCategoriesTranslated(ByVal LangId As Integer) As List(Of CategoryTranslated)
-        ' The join matches every translation row whose Keyword equals the category name in the
-        ' given language.
+        ' The join matches the translation row of category 0 whose Keyword equals the category
+        ' name in the given language.
         Dim LocCat = From cat In TranslationStorage.Dataset.Tables("P_Categories")
                      Join trans In TranslationStorage.Dataset.Tables("P_Translations")
                      On cat.Field(Of String)("CategoryName") Equals trans.Field(Of String)("Keyword")

@@ -27,6 +27,7 @@ Public Class DimEditTests
         _Doc = _App.DocumentsList.OpenDocument(Path.Combine(_Dir, "Dimensions.dft"))
         _Doc.Activate()
         _Tool = New VALRETIA.SETool.DimEdit.VALRETIATool
+        SolidEdgeHostInfo.UseToolAssemblyAsApplication(GetType(VALRETIA.SETool.DimEdit.VALRETIATool))
         Assert.True(_Tool.InitializeToolEx("en-US", CObj(_App), Path.Combine(Here, "Preferences")))
     End Sub
 

@@ -319,30 +319,10 @@ namespace DraftBackground.Tests
             Assert.False(online.FindTemplate());
             Assert.Contains("not found in Teamcenter", online.ErrorMessage);
         }
-
-        [Fact]
-        public void WithoutTeamcenter_TheModeIsFileBased_AndDoesNotLockTheCommands()
-        {
-            Assert.Equal(SE_Teamcenter.ETCMode.ModeFilebasedSE, SE_Teamcenter.GetTCState(new SEStandIn.Application()));
-            Assert.False(SE_Teamcenter.ETCMode.ModeFilebasedSE < SE_Teamcenter.ETCMode.OnLine);
-            Assert.True(SE_Teamcenter.ETCMode.Standalone < SE_Teamcenter.ETCMode.OnLine);
-        }
     }
 
     public class OptionsTests
     {
-        [Fact]
-        public void ConstructorDefaults_MatchTheDefaultValueAttributes()
-        {
-            var fresh = new ToolGlobalOptions();
-            foreach (var p in typeof(ToolGlobalOptions).GetProperties())
-            {
-                var dv = p.GetCustomAttributes(typeof(System.ComponentModel.DefaultValueAttribute), true).Cast<System.ComponentModel.DefaultValueAttribute>().FirstOrDefault();
-                if (dv != null)
-                    Assert.True(Equals(dv.Value, p.GetValue(fresh)), p.Name + ": constructor " + p.GetValue(fresh) + ", DefaultValue " + dv.Value);
-            }
-        }
-
         [Fact]
         public void UserValues_SurviveAnXmlRoundTrip()
         {

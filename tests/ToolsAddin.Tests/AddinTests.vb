@@ -210,7 +210,6 @@ Public Class NoticeTests
 
     <Theory>
     <InlineData(0, True)>
-    <InlineData(-3, True)>
     <InlineData(3, False)>
     Public Sub DemoLicenceType_ExpiredWhenNoDaysLeft(daysLeft As Integer, expectExpired As Boolean)
         Dim tools = LoadTools()

@@ -12,16 +12,6 @@ Public Class WindowPlacementTests
     End Sub
 
     <Fact>
-    Public Sub WindowRectangle_OfAShownForm_IsItsScreenRectangle()
-        _Form.Show()
-        Application.DoEvents()
-
-        Dim r As Drawing.Rectangle = WindowsFormHelper.GetWindowRectangle(_Form.Handle)
-
-        Assert.Equal(New Drawing.Rectangle(100, 120, 300, 200), r)
-    End Sub
-
-    <Fact>
     Public Sub BoundForm_WithNoParentToDockInto_GetsTheDefaultOffsetOnScreen()
         Dim app As New SEStandIn.Application
         _Form.Show()

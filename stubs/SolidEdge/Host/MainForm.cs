@@ -128,6 +128,7 @@ namespace SEStandIn.Host
                             _s.RunCommand(b);
                         });
                         break;
+                    case "--help-url": Try(() => { var b = _s.FindButton(arg); if (b == null) throw new ArgumentException("No button " + arg + " (see --buttons)"); Print("Online help of button " + b.Id + ": '" + _s.AddInObject.RaiseOnCommandOnLineHelp(b.Id, "") + "'"); }); break;
                     case "--pick":
                         Try(() =>
                         {
@@ -248,6 +249,7 @@ namespace SEStandIn.Host
   --list             print the elements of the active document (numbered)
   --buttons          print the buttons the add-in registered for the active environment (with OnCommandUpdateUI)
   --command ID|TEXT  run a button (OnCommandUpdateUI, then OnCommand) by command id or caption text
+  --help-url ID|TEXT Shift+F1 over a button: OnCommandOnLineHelp, print the help URL the add-in gives ('' = none)
   --pick N|NAME      pick an element of the active document for the running command (Mouse events)
   --key K            KeyPress to the running command      --done   end the running command (Terminate)
   --activate NAME    make an open document the active one  --sheet NAME  make a draft sheet the active one
@@ -263,7 +265,7 @@ Switches run in the given order after the window has started. Without --quit the
             var steps = new List<string[]>();
             bool loadAddIn = true;
             var session = new HostSession();
-            var withArg = new HashSet<string> { "--open", "--command", "--pick", "--key", "--activate", "--save-as", "--wait", "--sheet" };
+            var withArg = new HashSet<string> { "--open", "--command", "--help-url", "--pick", "--key", "--activate", "--save-as", "--wait", "--sheet" };
             for (int i = 0; i < args.Length; i++)
             {
                 string a = args[i];

@@ -92,6 +92,15 @@ namespace SEStandIn
             return flags;
         }
 
+        /// <summary>OnCommandOnLineHelp (Shift+F1 over a button): the help URL the add-in gives back, else the one passed in.</summary>
+        public string RaiseOnCommandOnLineHelp(int id, string url)
+        {
+            foreach (var s in Sinks)
+                if (s is FW.ISEAddInEventsEx2) ((FW.ISEAddInEventsEx2)s).OnCommandOnLineHelp(id, id, ref url);
+                else if (s is FW.ISEAddInEventsEx) ((FW.ISEAddInEventsEx)s).OnCommandOnLineHelp(id, id, ref url);
+            return url;
+        }
+
         public void EnumConnectionPoints(out IEnumConnectionPoints ppEnum) { throw new NotImplementedException("EnumConnectionPoints (Solid Edge stand-in)"); }
 
         public void FindConnectionPoint(ref Guid riid, out IConnectionPoint ppCP)

@@ -101,7 +101,7 @@ namespace SEStandIn
         {
             var s = ActiveSheet as Sheet;
             if (s == null) return Enumerable.Empty<XmlObject>();
-            return s.Xml.Descendants().Where(e => e.Name.LocalName != "Layer").Select(e => For(this, e));
+            return s.Xml.Descendants().Where(e => e.Name.LocalName != "Layer" && e.Name.LocalName != "DimStyle").Select(e => For(this, e));
         }
         public override XmlObject ObjectFor(XElement e) { return For(this, e); }
     }

@@ -1,0 +1,117 @@
+Imports FS = SolidEdgeFrameworkSupport_VALRETIA
+Imports Cls = VALRETIA.SETool.GeneralTol.GenTolData.FunctionType
+
+''' <summary>
+''' General Tolerances behind the licence check: the tool is created and initialized as the add-in
+''' does, its command opens the window (frmMain, under Xvfb), and GenTolFunctions.SetDim gives
+''' dimensions of a hand-written draft the tolerance of the window's table for their size and class.
+''' </summary>
+Public Class GeneralTolTests
+    Implements IDisposable
+
+    Private ReadOnly _Dir As String
+    Private ReadOnly _App As SEStandIn.Application
+    Private ReadOnly _Doc As SEStandIn.Document
+    Private ReadOnly _Tool As VALRETIA.SETool.GeneralTol.VALRETIATool
+
+    Public Sub New()
+        _Dir = Path.Combine(Path.GetTempPath(), "GeneralTolTests-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(_Dir)
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", _Dir)
+        Dim Here As String = Path.GetDirectoryName(GetType(GeneralTolTests).Assembly.Location)
+        File.Copy(Path.Combine(Here, "Drafts", "Dimensions.dft"), Path.Combine(_Dir, "Dimensions.dft"))
+        _App = New SEStandIn.Application
+        _Doc = _App.DocumentsList.OpenDocument(Path.Combine(_Dir, "Dimensions.dft"))
+        _Doc.Activate()
+        SolidEdgeHostInfo.UseToolAssemblyAsApplication(GetType(VALRETIA.SETool.GeneralTol.VALRETIATool))
+        _Tool = New VALRETIA.SETool.GeneralTol.VALRETIATool
+        Assert.True(_Tool.InitializeToolEx("en-US", CObj(_App), Path.Combine(Here, "Preferences")))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _Tool.TerminateTool()
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Nothing)
+        Try
+            Directory.Delete(_Dir, True)
+        Catch
+        End Try
+    End Sub
+
+    Private Function Dimension(name As String) As SEStandIn.Dimension
+        Return CType(SEStandIn.XmlObject.For(_Doc, _Doc.Xml.Descendants("Dimension").First(Function(e) CStr(e.Attribute("Name")) = name)), SEStandIn.Dimension)
+    End Function
+
+    Private Function OpenWindow() As frmMain
+        _Tool.StartCommand(0, CObj(_Doc))
+        Application.DoEvents()
+        Return Application.OpenForms.OfType(Of frmMain)().Single()
+    End Function
+
+    <Fact>
+    Public Sub CommandOpensTheTableWithTheSavedClassAndKeepsTheChoice()
+        GenTolFunctions.Config.Data.LastFunction = Cls.Rough
+        GenTolFunctions.SaveUserSettings()
+        Dim Frm As frmMain = OpenWindow()
+        Assert.Equal("General Tolerances", Frm.Text)
+        Assert.Equal(8, Frm.DataGridTol.Rows.Count)
+        Assert.Equal("over 30 to 120", Frm.DataGridTol.Rows(3).Cells(0).Value)
+        Assert.True(Frm.RadioButton3.Checked)
+        ' a click on a dimension gives it the coarse tolerance of its range (stand-in pick)
+        Dim L1 = Dimension("L1")                      ' 120 mm
+        _App.Pick(L1, L1.X, L1.Y, 0)
+        Assert.Equal("+0.8", L1.PrimaryUpperTolerance)
+        ' another class, then the window closes: the class is kept for the next start
+        Frm.RadioButton1.Checked = True
+        Frm.Close()
+        Application.DoEvents()
+        Assert.Empty(Application.OpenForms.OfType(Of frmMain)())
+        GenTolFunctions.Config.Data.LastFunction = Cls.VeryRough
+        GenTolFunctions.ReadUserSettings()
+        Assert.Equal(Cls.Fine, GenTolFunctions.Config.Data.LastFunction)
+    End Sub
+
+    <Theory>
+    <InlineData(0.12, Cls.Middle, "+0.3", "-0.3")>     ' over 30 to 120
+    <InlineData(0.003, Cls.Fine, "+0.05", "-0.05")>    ' 3 mm is still "over 0,5 to 3"
+    <InlineData(0.0030001, Cls.Fine, "+0.05", "-0.05")> ' over 3 to 6
+    <InlineData(0.015, Cls.VeryRough, "+1.0", "-1.0")> ' over 6 to 30
+    <InlineData(4.0, Cls.VeryRough, "+8.0", "-8.0")>   ' over 2000 to 4000
+    <InlineData(0.45, Cls.Rough, "+2.0", "-2.0")>      ' over 400 to 1000
+    Public Sub SetDimGivesTheToleranceOfTheRangeAndClass(value As Double, cls As Cls, upper As String, lower As String)
+        Dim Frm As frmMain = OpenWindow()
+        GenTolFunctions.Config.Data.LastFunction = cls
+        Dim L3 = Dimension("L3")
+        L3.Xml.SetAttributeValue("Value", value.ToString(Globalization.CultureInfo.InvariantCulture))
+        Assert.True(GenTolFunctions.SetDim(L3, Frm.DataGridTol, VALRETIA.SETool.GeneralTol.VALRETIATool.ToolNls))
+        Assert.Equal(FS.DimDispTypeConstants.igBaseTolDisplay, L3.DisplayType)
+        Assert.Equal(upper, L3.PrimaryUpperTolerance)
+        Assert.Equal(lower, L3.PrimaryLowerTolerance)
+        Frm.Close()
+    End Sub
+
+    <Theory>
+    <InlineData(0.0005, Cls.Fine, "No general tolerance for the size 0.5 mm")>       ' not over 0,5
+    <InlineData(4.5, Cls.Middle, "No general tolerance for the size 4500 mm")>
+    <InlineData(0.002, Cls.VeryRough, "No general tolerance for over 0,5 to 3 in this class")>  ' "-"
+    <InlineData(2.5, Cls.Fine, "No general tolerance for over 2000 to 4000 in this class")>
+    Public Sub SetDimLeavesSizesWithoutToleranceAsTheyAre(value As Double, cls As Cls, status As String)
+        Dim Frm As frmMain = OpenWindow()
+        GenTolFunctions.Config.Data.LastFunction = cls
+        Dim L2 = Dimension("L2")                      ' has +0.1 / -0.05
+        L2.Xml.SetAttributeValue("Value", value.ToString(Globalization.CultureInfo.InvariantCulture))
+        Assert.False(GenTolFunctions.SetDim(L2, Frm.DataGridTol, VALRETIA.SETool.GeneralTol.VALRETIATool.ToolNls))
+        Assert.Equal("+0.1", L2.PrimaryUpperTolerance)
+        Assert.Equal(FS.DimDispTypeConstants.igDimModelValue, L2.DisplayType)
+        Assert.Equal(status, _App.StatusBar)
+        Frm.Close()
+    End Sub
+
+    <Fact>
+    Public Sub AnglesGetNoLengthTolerance()
+        Dim Frm As frmMain = OpenWindow()
+        Dim A1 = Dimension("A1")
+        Assert.False(GenTolFunctions.SetDim(A1, Frm.DataGridTol, VALRETIA.SETool.GeneralTol.VALRETIATool.ToolNls))
+        Assert.Equal("", A1.PrimaryUpperTolerance)
+        Frm.Close()
+    End Sub
+End Class
