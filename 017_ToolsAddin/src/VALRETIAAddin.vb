@@ -579,7 +579,7 @@ Public Class VALRETIAAddin : Inherits SolidEdgeAddin
 
     ''' <summary>
     ''' Decrements the runtime callable wrapper's reference count; the object must not be used
-    ''' again by this code. Nothing is skipped silently except Nothing.
+    ''' again by this code. Nothing and managed (non-COM) objects are skipped silently.
     ''' </summary>
     Private Sub ReleaseCOM(ByVal ThisObject As Object)
         If ThisObject IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(ThisObject) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(ThisObject)

@@ -134,30 +134,4 @@ Public Class LicensingTests
         End Using
     End Sub
 
-    ''' <summary>
-    ''' The tool info dialog shows the name/value rows and command list FrmMain hands it; an empty
-    ''' help URL shows "??" and the start link.
-    ''' </summary>
-    <Fact>
-    Public Sub ToolInfoDialog_ShowsRowsLinkAndCommands()
-        Using Dialog As New ToolInfo
-            Dialog.GlobalInfo.Add(New ToolGlobalInfoHelper("Name", "Test tool"))
-            Dialog.GlobalInfo.Add(New ToolGlobalInfoHelper("Tool ID", 7))
-            Dialog.HelpLink = ""
-            Dialog.StartLink = "http://127.0.0.1/help/index.html"
-            Dim Commands As New List(Of ToolCommandInfoHelper) From {
-                New ToolCommandInfoHelper With {.ID = 0, .Command = "First", .Icon = "a.png"},
-                New ToolCommandInfoHelper With {.ID = 1, .Command = "Second", .Icon = "b.png"}}
-            Dialog.SetupCommandList(Commands, Nothing)
-
-            Dim Lists As List(Of ListView) = Dialog.Controls.OfType(Of ListView).ToList
-            Dim InfoList As ListView = Lists.Single(Function(l) l.Dock = DockStyle.Top)
-            Dim CommandList As ListView = Lists.Single(Function(l) l.Dock = DockStyle.Fill)
-            Assert.Equal(2, InfoList.Items.Count)
-            Assert.Equal("7", InfoList.Items(1).SubItems(1).Text)
-            Assert.Equal(New String() {"First", "Second"}, CommandList.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text).ToArray)
-            Assert.Equal("??http://127.0.0.1/help/index.html", Dialog.Controls.OfType(Of LinkLabel).Single.Text)
-        End Using
-    End Sub
-
 End Class

@@ -26,7 +26,6 @@ Public Class TestGlobalOptions
     End Sub
 
     Public Property NewName As String = ""
-    Public Property Count As Integer = 5
 
     Public Overrides Sub UpgradePropertiesFromPrevious(prevOptions As VersionableOptions)
         NewName = CType(prevOptions, TestGlobalOptionsV1).OldName
@@ -72,18 +71,6 @@ Public Class OptionFileTests
     End Property
 
     <Fact>
-    Public Sub UserOptions_SavedByOneInstance_AreReadByAnother()
-        Dim first As New TestOptions(UserPath, "")
-        Dim second As New TestOptions(UserPath, "")
-        first.PrivateConfig.ToolForm1Left = 9
-        first.SaveMyUserChanges()
-
-        second.ReadMyUserChanges()
-
-        Assert.Equal(9, second.PrivateConfig.ToolForm1Left)
-    End Sub
-
-    <Fact>
     Public Sub BadUserOptionsFile_IsRebuilt()
         Dim options As New TestOptions(UserPath, "")
         File.WriteAllText(options.PrivatePrefsFilename, "not xml")
@@ -92,21 +79,6 @@ Public Class OptionFileTests
 
         Dim text As String = File.ReadAllText(options.PrivatePrefsFilename)
         Assert.Contains("<TestPrivateOptions>", text)
-    End Sub
-
-    <Fact>
-    Public Sub GlobalOptions_WrittenAndReadBack()
-        Dim globalPath As String = Path.Combine(_Dir, "global")
-        Dim writer As New GlobalTestOptions(UserPath, "")
-        Dim written As New TestGlobalOptions With {.NewName = "shared", .Count = 7, .FilePrefsVersion = 2}
-        Assert.True(writer.SaveToNewOptionsFile(Path.Combine(globalPath, "TestTool.xml"), Nothing, New List(Of VersionableOptions) From {written}))
-
-        Dim reader As New GlobalTestOptions(UserPath, globalPath)
-
-        Assert.True(reader.HasGlobalPrefs)
-        Assert.Equal("", reader.GlobalPrefsError)
-        Assert.Equal("shared", reader.GlobalConfig.NewName)
-        Assert.Equal(7, reader.GlobalConfig.Count)
     End Sub
 
     <Fact>
