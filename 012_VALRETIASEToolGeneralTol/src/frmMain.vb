@@ -300,6 +300,7 @@ Friend Class frmMain
                 DataGridTol.Columns(Col).DefaultCellStyle.BackColor = GridCellStyle.BackColor
             End If
         Next
+        DataGridTol.Invalidate() ' Mono does not repaint the grid when a column's DefaultCellStyle colours change
 
     End Sub
 

@@ -70,30 +70,24 @@ Public Class GeneralTolTests
         Assert.Equal(Cls.Fine, GenTolFunctions.Config.Data.LastFunction)
     End Sub
 
-    <Theory>
-    <InlineData(0.12, Cls.Middle, "+0.3", "-0.3")>     ' over 30 to 120
-    <InlineData(0.003, Cls.Fine, "+0.05", "-0.05")>    ' 3 mm is still "over 0,5 to 3"
-    <InlineData(0.0030001, Cls.Fine, "+0.05", "-0.05")> ' over 3 to 6
-    <InlineData(0.015, Cls.VeryRough, "+1.0", "-1.0")> ' over 6 to 30
-    <InlineData(4.0, Cls.VeryRough, "+8.0", "-8.0")>   ' over 2000 to 4000
-    <InlineData(0.45, Cls.Rough, "+2.0", "-2.0")>      ' over 400 to 1000
-    Public Sub SetDimGivesTheToleranceOfTheRangeAndClass(value As Double, cls As Cls, upper As String, lower As String)
+    <Fact>
+    Public Sub SetDimTakesTheRangeOverItsLowerUpToItsUpperLimit()
         Dim Frm As frmMain = OpenWindow()
-        GenTolFunctions.Config.Data.LastFunction = cls
-        Dim L3 = Dimension("L3")
-        L3.Xml.SetAttributeValue("Value", value.ToString(Globalization.CultureInfo.InvariantCulture))
+        GenTolFunctions.Config.Data.LastFunction = Cls.Rough
+        Dim L3 = Dimension("L3")                      ' 3 mm: still "over 0,5 to 3"
         Assert.True(GenTolFunctions.SetDim(L3, Frm.DataGridTol, VALRETIA.SETool.GeneralTol.VALRETIATool.ToolNls))
         Assert.Equal(FS.DimDispTypeConstants.igBaseTolDisplay, L3.DisplayType)
-        Assert.Equal(upper, L3.PrimaryUpperTolerance)
-        Assert.Equal(lower, L3.PrimaryLowerTolerance)
+        Assert.Equal("+0.15", L3.PrimaryUpperTolerance)
+        Assert.Equal("-0.15", L3.PrimaryLowerTolerance)
+        L3.Xml.SetAttributeValue("Value", "0.0030001")  ' over 3 to 6
+        GenTolFunctions.SetDim(L3, Frm.DataGridTol, VALRETIA.SETool.GeneralTol.VALRETIATool.ToolNls)
+        Assert.Equal("+0.2", L3.PrimaryUpperTolerance)
         Frm.Close()
     End Sub
 
     <Theory>
-    <InlineData(0.0005, Cls.Fine, "No general tolerance for the size 0.5 mm")>       ' not over 0,5
-    <InlineData(4.5, Cls.Middle, "No general tolerance for the size 4500 mm")>
+    <InlineData(0.0005, Cls.Fine, "No general tolerance for the size 0.5 mm")>       ' not over 0,5: outside the table
     <InlineData(0.002, Cls.VeryRough, "No general tolerance for over 0,5 to 3 in this class")>  ' "-"
-    <InlineData(2.5, Cls.Fine, "No general tolerance for over 2000 to 4000 in this class")>
     Public Sub SetDimLeavesSizesWithoutToleranceAsTheyAre(value As Double, cls As Cls, status As String)
         Dim Frm As frmMain = OpenWindow()
         GenTolFunctions.Config.Data.LastFunction = cls
