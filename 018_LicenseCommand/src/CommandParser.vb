@@ -5,16 +5,14 @@ Namespace Common
     ''' LicenseTool.Main. A switch is given as -x or --long; one that takes a value (flag
     ''' FLAG_VALUE) reads the next argument, or the text after "=" or ":" (-f=x, --filename:x).
     ''' Parse calls each given switch's action with the parser and the value ("" for plain
-    ''' switches). Unknown arguments go to UnknownCommands; a value switch without its value, and a
-    ''' FLAG_REQUIRED switch that is not given, go to MissingRequiredCommands.
+    ''' switches). Unknown arguments go to UnknownCommands; a value switch without its value goes to
+    ''' MissingRequiredCommands.
     ''' </summary>
     Public Class CommandParser
 
         ''' <summary>The switch takes a value</summary>
         Public Const FLAG_VALUE As Integer = 1
-        ''' <summary>The switch must be given</summary>
-        Public Const FLAG_REQUIRED As Integer = 2
-        ''' <summary>The switch asks for the help text</summary>
+        ''' <summary>Marks the help switch; parsing treats it as a plain switch, its action shows the help</summary>
         Public Const FLAG_HELP As Integer = 4
 
         Private Class ArgumentInfo
@@ -24,7 +22,6 @@ Namespace Common
             Public ValueName As String
             Public Flags As Integer
             Public Action As Action(Of CommandParser, String)
-            Public Found As Boolean
         End Class
 
         Private ReadOnly _Title As String
@@ -67,9 +64,6 @@ Namespace Common
         Public Sub Parse(args() As String)
             _UnknownCommands.Clear()
             _MissingCommands.Clear()
-            For Each Arg As ArgumentInfo In _Arguments
-                Arg.Found = False
-            Next
 
             Dim Index As Integer = 0
             While Index < args.Length
@@ -109,15 +103,8 @@ Namespace Common
                     _UnknownCommands.Add(Token)
                     Continue While
                 End If
-                Info.Found = True
                 Info.Action?.Invoke(Me, If(Value, ""))
             End While
-
-            For Each Arg As ArgumentInfo In _Arguments
-                If (Arg.Flags And FLAG_REQUIRED) <> 0 AndAlso Not Arg.Found AndAlso Not _MissingCommands.Contains(Usage(Arg)) Then
-                    _MissingCommands.Add(Usage(Arg))
-                End If
-            Next
         End Sub
 
         ''' <summary>The help text: an empty line, title, usage line and one line per switch.</summary>

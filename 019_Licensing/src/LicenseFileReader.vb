@@ -18,14 +18,10 @@ Friend Class LicenseFileReader
 
 #Region " Variables and definitions "
 
-    ''' <summary>Provider type for this data store </summary>
-    Private _LicenseType As ILicenseProviderReader.ELicenseProviderType
     ''' <summary>Flags whether and what kind of licenses are available</summary>
     Private _LicenseSubType As ILicenseProviderReader.ELicenseType
     ''' <summary>ProductVersion of the licenses (the file version once the header is read)</summary>
     Private _LicenseProductVersion As New Version
-    ''' <summary>Requested product version, the file version must be greater or equal</summary>
-    Private _RequestedProductVersion As New Version
     ''' <summary>Indicates whether ther are valid licenses</summary>
     Private _HasValidLicenses As Boolean
     ''' <summary>Error text when license reading failed</summary>
@@ -64,8 +60,6 @@ Friend Class LicenseFileReader
     ''' </summary>
     Public Sub New(ByVal fileName As String, ByVal productVersion As Version)
 
-        _LicenseType = ILicenseProviderReader.ELicenseProviderType.File
-        _RequestedProductVersion = productVersion
         _ToolLicenses = New List(Of ToolLicenseInfo)
         _LicenseToolsCount = ReadLicenseFile(fileName, productVersion)
 
@@ -76,7 +70,7 @@ Friend Class LicenseFileReader
 
     Public ReadOnly Property LicenseProviderType As ILicenseProviderReader.ELicenseProviderType Implements ILicenseProviderReader.LicenseProviderType
         Get
-            Return _LicenseType
+            Return ILicenseProviderReader.ELicenseProviderType.File
         End Get
     End Property
 
@@ -256,11 +250,11 @@ Friend Class LicenseFileReader
             Select Case LicForm
                 Case ILicenseProviderReader.ELicenseType.Demo
                     _LicenseCount = 1
-                    _LicenseIsValidFrom = CompactDateToDate(LicProps(2))
-                    _LicenseIsValidUntil = CompactDateToDate(LicProps(3))
+                    _LicenseIsValidFrom = LicenseRegistryReader.CompactDateToDate(LicProps(2))
+                    _LicenseIsValidUntil = LicenseRegistryReader.CompactDateToDate(LicProps(3))
                 Case ILicenseProviderReader.ELicenseType.Subscription
                     Integer.TryParse(LicProps(2), _LicenseCount)
-                    _LicenseIsValidUntil = CompactDateToDate(LicProps(3))
+                    _LicenseIsValidUntil = LicenseRegistryReader.CompactDateToDate(LicProps(3))
                 Case ILicenseProviderReader.ELicenseType.Normal
                     _LicenseCount = 1
                 Case Else
@@ -333,26 +327,5 @@ Friend Class LicenseFileReader
         If Not String.IsNullOrEmpty(_LicenseErrorText) Then _LicenseErrorText &= ", "
         _LicenseErrorText &= Err
     End Sub
-
-    ''' <summary>
-    ''' "18000101" is rearranged to "01.01.1800" and parsed, as in LicenseRegistryReader. "0", input
-    ''' up to six characters, and unparsable dates all give the null date.
-    ''' </summary>
-    Private Function CompactDateToDate(ByVal DateIn As String) As Date
-        If DateIn = "0" Then Return _NullDate
-        Dim CultureDE As New System.Globalization.CultureInfo("de-DE", True)
-        Dim StrDate As String
-        If DateIn.Length > 6 Then
-            StrDate = DateIn.Substring(6, 2) & "." & DateIn.Substring(4, 2) & "." & DateIn.Substring(0, 4)
-        Else
-            StrDate = "01.01.1800"
-        End If
-
-        Try
-            Return Date.Parse(StrDate, CultureDE, Globalization.DateTimeStyles.NoCurrentDateDefault)
-        Catch ex As Exception
-            Return _NullDate
-        End Try
-    End Function
 
 End Class

@@ -68,7 +68,7 @@ Friend Class LicenseRegistryReader
     Private _RegKeyBase As String
 
     ''' <summary>Date value without relevance</summary>
-    Private _NullDate As Date = New Date(1800, 1, 1)
+    Private Shared ReadOnly _NullDate As Date = New Date(1800, 1, 1)
     ''' <summary>Earliest date of licensed tools</summary>
     Private _LicenseIsValidFrom As Date
     ''' <summary>Latest date of licensed tools</summary>
@@ -547,7 +547,7 @@ Friend Class LicenseRegistryReader
     ''' "18000101" is rearranged to "01.01.1800" and parsed. "0", input up to six characters, and
     ''' unparsable dates all give the null date.
     ''' </summary>
-    Private Function CompactDateToDate(ByVal DateIn As String) As Date
+    Friend Shared Function CompactDateToDate(ByVal DateIn As String) As Date
         If DateIn = "0" Then Return _NullDate
         ' German culture so that the dd.MM.yyyy string parses regardless of the current culture.
         Dim CultureDE As New System.Globalization.CultureInfo("de-DE", True)

@@ -4,12 +4,11 @@ Imports VALRETIA.Framework.Config
 ''' The License Manager's own settings (window positions, last licence folder), written for this build
 ''' from its callers (FrmMain, Preferences) in the form of the tools' MyProgramOptions. They are kept
 ''' in the private options file AppData\TeldaVio\SE_Tools\Licensing.xml. The License Manager has no
-''' global options of its own, so the global path is only kept.
+''' global options of its own, so the global path it is given is not used.
 ''' </summary>
 Friend Class MyProgramOptions
     Private _Options As ProgramOptions
     Private _PrivateOptions As ToolPrivateProperties
-    Private _GlobalPath As String
 
     'private name
     Private Const MY_NAME As String = "Licensing"
@@ -21,25 +20,12 @@ Friend Class MyProgramOptions
         _Options = New ProgramOptions(MY_NAME)
         _Options.GlobalOptType = ProgramOptions.OptTypeGlobal.Single
         _Options.PrivateOptType = ProgramOptions.OptTypePrivate.Single
-        _GlobalPath = GPath
         InitProfiles()
     End Sub
-
-    Friend ReadOnly Property GlobalPath() As String
-        Get
-            Return _GlobalPath
-        End Get
-    End Property
 
     Friend ReadOnly Property PrivateConfig() As ToolPrivateProperties
         Get
             Return _PrivateOptions
-        End Get
-    End Property
-
-    Friend ReadOnly Property PrivatePrefsFilename() As String
-        Get
-            Return _Options.PrivateFileName
         End Get
     End Property
 

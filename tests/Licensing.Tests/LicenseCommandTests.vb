@@ -26,8 +26,7 @@ Public Class LicenseCommandPlace
         For Each LanFile As String In Directory.GetFiles(Path.Combine(Bin, "Languages"))
             File.Copy(LanFile, Path.Combine(AppPath, "Languages", Path.GetFileName(LanFile)))
         Next
-        BuildTool(Path.Combine(AppPath, "Tools"), "TstLic", 7, "{7A1B2C3D-0007-4E5F-8A9B-0C1D2E3F4A57}")
-        BuildTool(Path.Combine(AppPath, "Tools"), "TstFree", 0, "{7A1B2C3D-0000-4E5F-8A9B-0C1D2E3F4A50}")
+        BuildTestTools(Path.Combine(AppPath, "Tools"))
         Directory.CreateDirectory(Path.Combine(Root, "home"))
         Directory.CreateDirectory(Path.Combine(Root, "registry"))
         Dim RegSet As String = Path.Combine(Root, "RegSet.exe")

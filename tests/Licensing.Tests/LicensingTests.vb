@@ -6,6 +6,8 @@ Imports ELicenseStatus = Licensing.ILicenseProvider.ELicenseStatus
 ''' </summary>
 Public Class LicensingTests
 
+    Private Shared ReadOnly SEVersion As New Version(LoaderPlace.SE_MAJOR, 0)
+
     Private Shared Function LoadTools(place As LoaderPlace, provider As ToolLicenseProvider) As SEAddinTools
         Dim Tools As New SEAddinTools(place.ToolsPath, False)
         Assert.Equal(LoaderPlace.SE_MAJOR, Tools.SEMainVersion)
@@ -23,8 +25,7 @@ Public Class LicensingTests
     <Fact>
     Public Sub NoLicenceInRegistry_LicensedToolIsRefused_FreeToolIsUsable()
         Using Place As New LoaderPlace
-            Dim Provider As New ToolLicenseProvider(New LicenseRegistryReader(New Version(LoaderPlace.SE_MAJOR, 0)), Nothing,
-                                                    New Version(LoaderPlace.SE_MAJOR, 0))
+            Dim Provider As New ToolLicenseProvider(New LicenseRegistryReader(SEVersion), Nothing, SEVersion)
             Dim Tools As SEAddinTools = LoadTools(Place, Provider)
             Tools.IntializeTools(Nothing, Nothing, True, Nothing)
 
@@ -59,7 +60,7 @@ Public Class LicensingTests
         Using Place As New LoaderPlace
             Dim LicFile As String = Path.Combine(Place.Root, "not-a-licence.lic")
             File.WriteAllLines(LicFile, {"; comment", "This is just a text", "1:TstLic:Test tool TstLic"})
-            Dim Reader As New LicenseFileReader(LicFile, New Version(LoaderPlace.SE_MAJOR, 0))
+            Dim Reader As New LicenseFileReader(LicFile, SEVersion)
 
             Assert.False(Reader.HasValidLicenses)
             Assert.Equal("Invalid License Properties", Reader.LicenseErrorText)
@@ -71,7 +72,7 @@ Public Class LicensingTests
             Assert.Equal(LoaderPlace.SE_MAJOR, Reader.LicenseProductVersion.Major)
             Assert.Equal(ELicenseStatus.Unknown, Reader.RequestLicense(LoaderPlace.LICENSED_INDEX, "TstLic", LoaderPlace.LICENSED_KEY, New Version(0, 0)))
 
-            Dim Provider As New ToolLicenseProvider(Reader, New LicenseRegistryWriter(New Version(LoaderPlace.SE_MAJOR, 0)), New Version(LoaderPlace.SE_MAJOR, 0))
+            Dim Provider As New ToolLicenseProvider(Reader, New LicenseRegistryWriter(SEVersion), SEVersion)
             Dim Tools As SEAddinTools = LoadTools(Place, Provider)
             Assert.Equal(ELicenseStatus.LicenseInvalid, Tools.Item(LoaderPlace.LICENSED_INDEX).LicenseStatus)
             Assert.False(Tools.Item(LoaderPlace.LICENSED_INDEX).Enabled)
@@ -84,7 +85,7 @@ Public Class LicensingTests
         Dim LicFile As String = Path.GetTempFileName()
         Try
             File.WriteAllLines(LicFile, {"; SE Tools license", "; nothing else"})
-            Dim Reader As New LicenseFileReader(LicFile, New Version(LoaderPlace.SE_MAJOR, 0))
+            Dim Reader As New LicenseFileReader(LicFile, SEVersion)
             Assert.False(Reader.HasValidLicenses)
             Assert.Equal("No licenses found", Reader.LicenseErrorText)
             Assert.Equal(0, Reader.LicenseCount)
@@ -123,8 +124,7 @@ Public Class LicensingTests
     <Fact>
     Public Sub CurrentToolTexts_GiveTheIconFileBack()
         Using Place As New LoaderPlace
-            Dim Provider As New ToolLicenseProvider(New LicenseRegistryReader(New Version(LoaderPlace.SE_MAJOR, 0)), Nothing,
-                                                    New Version(LoaderPlace.SE_MAJOR, 0))
+            Dim Provider As New ToolLicenseProvider(New LicenseRegistryReader(SEVersion), Nothing, SEVersion)
             Dim Tools As SEAddinTools = LoadTools(Place, Provider)
             Dim Free As SEAddinToolInfo = Tools.Item(100)
             Dim Caption As String = "", ToolTip As String = "", Description As String = "", ImageFile As String = "old.png"

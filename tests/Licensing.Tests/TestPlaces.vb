@@ -1,7 +1,6 @@
-' Test fixtures (not product parts): small tool DLLs made for the tests, a web server on this machine
-' for the registry value BaseURLs, and the registry places the tests use and remove again.
+' Test fixtures (not product parts): small tool DLLs made for the tests and the registry places the
+' tests use and remove again (the web server for BaseURLs is in LocalServer.vb).
 Imports System.CodeDom.Compiler
-Imports System.Net
 Imports Microsoft.Win32
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
@@ -52,6 +51,12 @@ namespace TestTool_{SHORT} {
                 GetType(VALRETIATool.VALRETIAToolInterfaces.IPBUTool).Assembly.Location)
     End Sub
 
+    ''' <summary>The two tools of the test places: TstLic (LoaderPlace.LICENSED_INDEX, needs a licence) and the free TstFree.</summary>
+    Friend Sub BuildTestTools(folder As String)
+        BuildTool(folder, "TstLic", LoaderPlace.LICENSED_INDEX, LoaderPlace.LICENSED_KEY)
+        BuildTool(folder, "TstFree", 0, "{7A1B2C3D-0000-4E5F-8A9B-0C1D2E3F4A50}")
+    End Sub
+
     ''' <summary>A small program that writes one registry value: RegSet.exe key name value</summary>
     Friend Sub BuildRegSet(exeFile As String)
         Compile(REGSET_SOURCE, exeFile, True)
@@ -70,47 +75,6 @@ namespace TestTool_{SHORT} {
     End Sub
 
 End Module
-
-''' <summary>
-''' A web server on 127.0.0.1 that answers the base address with 200 and anything else with 404,
-''' so the base URL probe of the product finds it and no other address is asked.
-''' </summary>
-Friend Class LocalServer
-    Implements IDisposable
-
-    Private ReadOnly _Listener As New HttpListener
-    Public ReadOnly BaseURL As String
-
-    Public Sub New()
-        Dim Probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        Probe.Start()
-        Dim Port As Integer = CType(Probe.LocalEndpoint, IPEndPoint).Port
-        Probe.Stop()
-        BaseURL = "http://127.0.0.1:" & Port
-        _Listener.Prefixes.Add(BaseURL & "/")
-        _Listener.Start()
-        _Listener.BeginGetContext(AddressOf Answer, Nothing)
-    End Sub
-
-    Private Sub Answer(result As IAsyncResult)
-        Try
-            Dim Context As HttpListenerContext = _Listener.EndGetContext(result)
-            _Listener.BeginGetContext(AddressOf Answer, Nothing)
-            Context.Response.StatusCode = If(Context.Request.Url.AbsolutePath = "/", 200, 404)
-            Context.Response.Close()
-        Catch ex As Exception
-            ' listener stopped
-        End Try
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Try
-            _Listener.Stop()
-            _Listener.Close()
-        Catch ex As Exception
-        End Try
-    End Sub
-End Class
 
 ''' <summary>
 ''' The in-process place of the loader tests: the Solid Edge stand-in answers major 251 (a version no
@@ -135,8 +99,7 @@ Friend Class LoaderPlace
 
     Public Sub New()
         ToolsPath = Path.Combine(Root, "Tools")
-        BuildTool(ToolsPath, "TstLic", LICENSED_INDEX, LICENSED_KEY)
-        BuildTool(ToolsPath, "TstFree", 0, "{7A1B2C3D-0000-4E5F-8A9B-0C1D2E3F4A50}")
+        BuildTestTools(ToolsPath)
         _OldVersion = Environment.GetEnvironmentVariable("SE_STANDIN_VERSION")
         Environment.SetEnvironmentVariable("SE_STANDIN_VERSION", SE_MAJOR & ".00.00.000")
         RemoveVersionKeys()

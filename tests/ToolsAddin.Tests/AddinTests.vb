@@ -53,13 +53,13 @@ Public Class AddinHostTests
     Public Sub Load_FreeToolGetsItsButton_LicensedToolStaysOff_ButtonReachesStartCommand()
         Dim dir As String = MakeAddinFolder(FREE_TOOL_DLL, LICENSED_TOOL_DLL)
         Try
-            Using reg As New RegistryPlaces, web As New LoopbackServer
-                web.PointBaseUrlsHere(reg)
+            Using reg As New RegistryPlaces, web As New LocalServer
+                reg.PointBaseUrlsAt(web.BaseURL)
                 ' the host's StartupPage key lies below the key Solid Edge's setup makes
                 reg.EnsureUserKey("Software\Siemens\Solid Edge\Version 226")
                 reg.DeleteAtEnd("HKEY_CURRENT_USER\Software\Siemens\Solid Edge\Version 226\StartupPage\CurrentLinks", "VALRETIA SE Tools")
                 File.AppendAllText(Path.Combine(dir, "Languages", "SEToolsAddin_lan_en-US.txt"),
-                                   vbLf & "[ToolsAddin]" & vbLf & "CompanyHomeURL3=" & web.BaseUrl & "/home" & vbLf)
+                                   vbLf & "[ToolsAddin]" & vbLf & "CompanyHomeURL3=" & web.BaseURL & "/home" & vbLf)
                 Dim dft As String = Path.Combine(dir, "Lang.dft")
                 File.WriteAllText(dft, DRAFT)
 
@@ -74,7 +74,7 @@ Public Class AddinHostTests
                 Assert.Matches("OnCommand 10000\s+\[SE\] CreateCommand\(2\)\s+\[SE\] Command started", output)
                 Assert.Contains("OnDisconnection", output)
                 ' start-page link: the company link on the base URL, under the host's StartupPage key
-                Assert.Equal(web.BaseUrl & "/home", Registry.GetValue("HKEY_CURRENT_USER\Software\Siemens\Solid Edge\Version 226\StartupPage\CurrentLinks", "VALRETIA SE Tools", Nothing))
+                Assert.Equal(web.BaseURL & "/home", Registry.GetValue("HKEY_CURRENT_USER\Software\Siemens\Solid Edge\Version 226\StartupPage\CurrentLinks", "VALRETIA SE Tools", Nothing))
             End Using
         Finally
             RemoveFolder(dir)
@@ -92,11 +92,11 @@ Public Class NoticeTests
 
     Private ReadOnly _Dir As String = MakeAddinFolder(LICENSED_TOOL_DLL)
     Private ReadOnly _Reg As New RegistryPlaces
-    Private ReadOnly _Web As New LoopbackServer
+    Private ReadOnly _Web As New LocalServer
     Private ReadOnly _OldConfigHome As String = Environment.GetEnvironmentVariable("XDG_CONFIG_HOME")
 
     Public Sub New()
-        _Web.PointBaseUrlsHere(_Reg)
+        _Reg.PointBaseUrlsAt(_Web.BaseURL)
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(_Dir, "config"))
     End Sub
 

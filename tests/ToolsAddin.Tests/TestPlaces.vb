@@ -1,13 +1,11 @@
-Imports System.Net
 Imports System.Reflection
-Imports System.Threading
 Imports System.Windows.Forms
 Imports Microsoft.Win32
 
 ''' <summary>
 ''' Places the tests set up and remove again: an add-in folder (a copy of out/ with a Tools folder of
-''' the test's choice), the registry values the add-in reads, a web server on this machine for the
-''' base URLs, and message boxes read and closed.
+''' the test's choice), the registry values the add-in reads (the web server on this machine for the
+''' base URLs is tests/Licensing.Tests/LocalServer.vb), and message boxes read and closed.
 ''' </summary>
 Friend Module TestPlaces
 
@@ -118,6 +116,13 @@ Friend Class RegistryPlaces
         End Using
     End Sub
 
+    ''' <summary>Points HKLM BaseURLs of both registry bases (SE majors up to 225 and above) at baseUrl (a LocalServer).</summary>
+    Friend Sub PointBaseUrlsAt(baseUrl As String)
+        For Each base In {"VALRETIA", "TeldaVio"}
+            SetValue("HKEY_LOCAL_MACHINE\Software\" & base & "\SE Tools", "BaseURLs", baseUrl)
+        Next
+    End Sub
+
     ''' <summary>Puts the value back as it is now at the end (for values the code under test writes).</summary>
     Friend Sub Remember(keyName As String, valueName As String)
         _Saved.Add(Tuple.Create(keyName, valueName, Registry.GetValue(keyName, valueName, Nothing)))
@@ -161,56 +166,5 @@ Friend Class RegistryPlaces
             Catch ex As Exception
             End Try
         Next
-    End Sub
-End Class
-
-''' <summary>
-''' A web server on 127.0.0.1 that the registry value BaseURLs points at: it answers 200 to the
-''' probe of its root and 404 to everything else (no version file).
-''' </summary>
-Friend Class LoopbackServer
-    Implements IDisposable
-
-    Private ReadOnly _Listener As New HttpListener
-    Friend ReadOnly Property BaseUrl As String
-
-    Friend Sub New()
-        Dim port As Integer
-        Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        probe.Start()
-        port = CType(probe.LocalEndpoint, IPEndPoint).Port
-        probe.Stop()
-        BaseUrl = "http://127.0.0.1:" & port
-        _Listener.Prefixes.Add(BaseUrl & "/")
-        _Listener.Start()
-        Dim t As New Thread(AddressOf Serve) With {.IsBackground = True}
-        t.Start()
-    End Sub
-
-    Private Sub Serve()
-        While _Listener.IsListening
-            Try
-                Dim ctx = _Listener.GetContext()
-                ctx.Response.StatusCode = If(ctx.Request.Url.AbsolutePath = "/", 200, 404)
-                ctx.Response.Close()
-            Catch ex As Exception
-                Return
-            End Try
-        End While
-    End Sub
-
-    ''' <summary>Points HKLM BaseURLs of both registry bases (SE majors up to 225 and above) here.</summary>
-    Friend Sub PointBaseUrlsHere(reg As RegistryPlaces)
-        For Each base In {"VALRETIA", "TeldaVio"}
-            reg.SetValue("HKEY_LOCAL_MACHINE\Software\" & base & "\SE Tools", "BaseURLs", BaseUrl)
-        Next
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Try
-            _Listener.Stop()
-            _Listener.Close()
-        Catch ex As Exception
-        End Try
     End Sub
 End Class
