@@ -12,7 +12,7 @@ Public Class MyProgramOptions
 
     Public Sub New(ByVal globalPath As String)
         MyBase.New("TeldaVio\SE_Tools", globalPath, ToolBase.MY_SHORT_NAME)
-        If OptionsFilename <> "" AndAlso globalPath <> "" Then
+        If globalPath <> "" Then
             _GlobalConfig = New ToolGlobalProperties
             _Options.AddGlobalOption(_GlobalConfig)
             _GlobalPrefError = Not _Options.InitializeGlobal(False)

@@ -27,7 +27,7 @@ Public Class VALRETIAToolInfo
         Dim RC As Integer
         If _Nls Is Nothing Then _Nls = New VALRETIA.Framework.Text.NLS
         _Nls.AppName = ToolBase.MY_SHORT_NAME
-        _Nls.LangFilePath = ToolBase.GetLanguageSourceGlobal(My.Application.Info.DirectoryPath, "")
+        _Nls.LangFilePath = VALRETIA.ToolsBase.ToolBaseFunctions.GetLanguageSource(My.Application.Info.DirectoryPath)
         _Nls.Language = Language
         If _Nls.LastError <> "" Then _Nls.Language = "en-US"
         _culture = If(_Nls.LastError = "", _Nls.Language, "")

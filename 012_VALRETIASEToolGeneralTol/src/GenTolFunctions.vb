@@ -76,10 +76,8 @@ Module GenTolFunctions
         Return True
     End Function
 
+    ''' <summary>The message in Solid Edge's status bar (016 ToolBaseFunctions; no application: nothing).</summary>
     Private Sub SetStatus(Message As String)
-        Try
-            If VALRETIATool.SEApplication IsNot Nothing Then VALRETIATool.SEApplication.StatusBar = Message
-        Catch ex As Exception
-        End Try
+        VALRETIA.ToolsBase.ToolBaseFunctions.SetStatusBar(VALRETIATool.SEApplication, Message)
     End Sub
 End Module

@@ -11,20 +11,6 @@ Module ToolBase
     Public Const MY_DESC As String = "Gives dimensions the general tolerance of their size range and class"
     Public Const MY_TOOL_UID As String = "{6A0F4C2E-8B1D-4E57-9C3A-2D7E5B9F1A46}"
 
-    ''' <summary>
-    ''' "...\App\Tools" gives "...\App\Languages"; any other folder gets "\Languages" appended.
-    ''' </summary>
-    Friend Function GetLanguageSource(ByVal Startpath As String) As String
-        Dim DirInfo = New System.IO.DirectoryInfo(Startpath)
-        Dim path As String
-        If DirInfo.Name.ToLower = "tools" Then
-            path = DirInfo.Parent.FullName
-        Else
-            path = DirInfo.FullName
-        End If
-        Return path & "\Languages"
-    End Function
-
     ''' <summary>Floating or docked window at the stored position (016 WindowsFormHelper).</summary>
     Friend Sub SetFormMode(ThisForm As Form, SEAppl As SolidEdgeFramework_VALRETIA.Application, Change As Boolean, Floating As Boolean, ByRef FormLeft As Integer, ByRef FormTop As Integer)
         VALRETIA.ToolsBase.WindowsFormHelper.SetFormMode(ThisForm, SEAppl, Change, Floating, FormLeft, FormTop)
@@ -35,10 +21,8 @@ Module ToolBase
         VALRETIA.ToolsBase.WindowsFormHelper.GetCurrentLocation(ThisForm, VALRETIATool.SEApplication, Floating, FormLeft, FormTop)
     End Sub
 
-    ''' <summary>Releases a COM object; managed objects and Nothing are left alone.</summary>
+    ''' <summary>Releases a COM object; managed objects and Nothing are left alone (016 ToolBaseFunctions).</summary>
     Friend Sub ReleaseCOM(ByVal this As Object)
-        If this IsNot Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(this) Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(this)
-        End If
+        VALRETIA.ToolsBase.ToolBaseFunctions.ReleaseCOM(this)
     End Sub
 End Module

@@ -9,17 +9,6 @@ Friend Class ToolCommands
     Dim _IsDeactivated As Boolean = False
     Dim _Closing As Boolean = False
 
-    Friend ReadOnly Property ToolSECommand As SolidEdgeFramework_VALRETIA.Command
-        Get
-            Return m_SECommand
-        End Get
-    End Property
-    Friend ReadOnly Property ToolForm As frmMain
-        Get
-            Return _Form
-        End Get
-    End Property
-
     Public Sub StartCommand(CmdID As Integer)
         _IsDeactivated = False
         If VALRETIATool.SEApplication Is Nothing Then Exit Sub

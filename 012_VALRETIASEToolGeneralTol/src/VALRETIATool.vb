@@ -65,7 +65,7 @@ Public Class VALRETIATool
         End If
         If _Nls Is Nothing Then _Nls = New VALRETIA.Framework.Text.NLS
         _Nls.AppName = ToolBase.MY_SHORT_NAME
-        _Nls.LangFilePath = ToolBase.GetLanguageSource(My.Application.Info.DirectoryPath)
+        _Nls.LangFilePath = VALRETIA.ToolsBase.ToolBaseFunctions.GetLanguageSource(My.Application.Info.DirectoryPath)
         _Nls.Language = If(Language = "", "en-US", Language)
         If _Nls.LastError <> "" Then _Nls.Language = "en-US"
         If _Nls.LastError <> "" Then FoundError = True

@@ -52,7 +52,7 @@ Public Class VALRETIAToolInfo
         Dim RC As Integer
         Dim SetCulture As String
         _Nls.AppName = ToolBase.MY_SHORT_NAME
-        _Nls.LangFilePath = ToolBase.GetLanguageSource(My.Application.Info.DirectoryPath)
+        _Nls.LangFilePath = VALRETIA.ToolsBase.ToolBaseFunctions.GetLanguageSource(My.Application.Info.DirectoryPath)
         _Nls.Language = Culture
         SetCulture = _Nls.Language
         If _Nls.LastError <> "" Then

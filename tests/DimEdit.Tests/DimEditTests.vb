@@ -8,41 +8,13 @@ Imports F = VALRETIA.SETool.DimEdit.DimEdFunctions.EDimFunctions
 ''' as a click on a dimension would.
 ''' </summary>
 Public Class DimEditTests
-    Implements IDisposable
+    Inherits ToolOnDraftTests
 
-    Private ReadOnly _Dir As String
-    Private ReadOnly _App As SEStandIn.Application
-    Private ReadOnly _Doc As SEStandIn.Document
-    Private ReadOnly _Tool As VALRETIA.SETool.DimEdit.VALRETIATool
     Private ReadOnly _Options As New ToolPrivatePreferences
 
     Public Sub New()
-        _Dir = Path.Combine(Path.GetTempPath(), "DimEditTests-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(_Dir)
-        ' the user's private preferences go into this test's own folder
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", _Dir)
-        Dim Here As String = Path.GetDirectoryName(GetType(DimEditTests).Assembly.Location)
-        File.Copy(Path.Combine(Here, "Drafts", "Dimensions.dft"), Path.Combine(_Dir, "Dimensions.dft"))
-        _App = New SEStandIn.Application
-        _Doc = _App.DocumentsList.OpenDocument(Path.Combine(_Dir, "Dimensions.dft"))
-        _Doc.Activate()
-        _Tool = New VALRETIA.SETool.DimEdit.VALRETIATool
-        SolidEdgeHostInfo.UseToolAssemblyAsApplication(GetType(VALRETIA.SETool.DimEdit.VALRETIATool))
-        Assert.True(_Tool.InitializeToolEx("en-US", CObj(_App), Path.Combine(Here, "Preferences")))
+        MyBase.New(New VALRETIA.SETool.DimEdit.VALRETIATool)
     End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        _Tool.TerminateTool()
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Nothing)
-        Try
-            Directory.Delete(_Dir, True)
-        Catch
-        End Try
-    End Sub
-
-    Private Function Dimension(name As String) As SEStandIn.Dimension
-        Return CType(SEStandIn.XmlObject.For(_Doc, _Doc.Xml.Descendants("Dimension").First(Function(e) CStr(e.Attribute("Name")) = name)), SEStandIn.Dimension)
-    End Function
 
     Private Function SetDim(func As F, d As SEStandIn.Dimension, Optional subFunction As Integer = -1) As Boolean
         Return DimEdFunctions.SetDim(func, subFunction, d, _Options)

@@ -10,41 +10,11 @@ Imports F = VALRETIA.SETool.DimEdit.DimEdFunctions.EDimFunctions
 ''' and the window's layout is kept in the private options for the next start.
 ''' </summary>
 Public Class DimEditWindowTests
-    Implements IDisposable
-
-    Private ReadOnly _Dir As String
-    Private ReadOnly _App As SEStandIn.Application
-    Private ReadOnly _Doc As SEStandIn.Document
-    Private ReadOnly _Tool As VALRETIA.SETool.DimEdit.VALRETIATool
+    Inherits ToolOnDraftTests
 
     Public Sub New()
-        _Dir = Path.Combine(Path.GetTempPath(), "DimEditWindowTests-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(_Dir)
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", _Dir)
-        Dim Here As String = Path.GetDirectoryName(GetType(DimEditWindowTests).Assembly.Location)
-        File.Copy(Path.Combine(Here, "Drafts", "Dimensions.dft"), Path.Combine(_Dir, "Dimensions.dft"))
-        _App = New SEStandIn.Application
-        _Doc = _App.DocumentsList.OpenDocument(Path.Combine(_Dir, "Dimensions.dft"))
-        _Doc.Activate()
-        SolidEdgeHostInfo.UseToolAssemblyAsApplication(GetType(VALRETIA.SETool.DimEdit.VALRETIATool))
-        _Tool = New VALRETIA.SETool.DimEdit.VALRETIATool
-        Assert.True(_Tool.InitializeToolEx("en-US", CObj(_App), Path.Combine(Here, "Preferences")))
+        MyBase.New(New VALRETIA.SETool.DimEdit.VALRETIATool)
     End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        _Tool.TerminateTool()
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Nothing)
-        Try
-            Directory.Delete(_Dir, True)
-        Catch
-        End Try
-    End Sub
-
-    Private Function OpenWindow() As FrmMainGroups
-        _Tool.StartCommand(0, CObj(_Doc))
-        Application.DoEvents()
-        Return Application.OpenForms.OfType(Of FrmMainGroups)().Single()
-    End Function
 
     Private Sub EndCommand()
         VALRETIA.SETool.DimEdit.VALRETIATool.ToolCommandHandler.ToolSECommand.Done = True
@@ -55,13 +25,9 @@ Public Class DimEditWindowTests
         Return c.Controls.OfType(Of Button)().Concat(c.Controls.Cast(Of Control)().SelectMany(Function(x) Buttons(x)))
     End Function
 
-    Private Function Dimension(name As String) As SEStandIn.Dimension
-        Return CType(SEStandIn.XmlObject.For(_Doc, _Doc.Xml.Descendants("Dimension").First(Function(e) CStr(e.Attribute("Name")) = name)), SEStandIn.Dimension)
-    End Function
-
     <Fact>
     Public Sub WindowChangesPickedDimensionsAndKeepsItsLayout()
-        Dim Frm As FrmMainGroups = OpenWindow()
+        Dim Frm As FrmMainGroups = OpenWindow(Of FrmMainGroups)()
         Dim Groups = Frm.Controls.OfType(Of Guifreaks.Navisuite.NaviGroup)().ToList()
         Assert.Equal(8, Groups.Count)
         Assert.Contains("Dimension type", Groups.Select(Function(g) g.Caption))
@@ -100,7 +66,7 @@ Public Class DimEditWindowTests
         Assert.Equal(CInt(F.ValueBackground).ToString, Saved.Element("LastFunction").Value)
 
         ' next start: same width, the reset group still collapsed
-        Frm = OpenWindow()
+        Frm = OpenWindow(Of FrmMainGroups)()
         Assert.Equal(Width, Frm.Width)
         Assert.False(Frm.NaviGroup7.Expanded)
         Assert.True(Frm.NaviGroup4.Expanded)
@@ -122,7 +88,7 @@ Public Class DimEditWindowTests
 
     <Fact>
     Public Sub FavouritesAreAddedRemovedAndKept()
-        Dim Frm As FrmMainGroups = OpenWindow()
+        Dim Frm As FrmMainGroups = OpenWindow(Of FrmMainGroups)()
         Dim Favourites = Function() Buttons(Frm.NaviGroup1).Select(Function(b) CInt(b.Tag)).ToList()
         Assert.Empty(Favourites())
         RightClickMenu(Buttons(Frm).First(Function(b) CInt(b.Tag) = F.PrefixTilde), Frm.AddToolStripMenuItem)
@@ -138,7 +104,7 @@ Public Class DimEditWindowTests
         RightClickMenu(Buttons(Frm.NaviGroup1).First(Function(b) CInt(b.Tag) = F.PrefixTilde), Frm.RemoveToolStripMenuItem)
         Assert.Equal({CInt(F.ResetAll)}, Favourites())
         EndCommand()
-        Frm = OpenWindow()
+        Frm = OpenWindow(Of FrmMainGroups)()
         Assert.Equal({CInt(F.ResetAll)}, Favourites())
         EndCommand()
     End Sub

@@ -7,51 +7,17 @@ Imports Cls = VALRETIA.SETool.GeneralTol.GenTolData.FunctionType
 ''' dimensions of a hand-written draft the tolerance of the window's table for their size and class.
 ''' </summary>
 Public Class GeneralTolTests
-    Implements IDisposable
-
-    Private ReadOnly _Dir As String
-    Private ReadOnly _App As SEStandIn.Application
-    Private ReadOnly _Doc As SEStandIn.Document
-    Private ReadOnly _Tool As VALRETIA.SETool.GeneralTol.VALRETIATool
+    Inherits ToolOnDraftTests
 
     Public Sub New()
-        _Dir = Path.Combine(Path.GetTempPath(), "GeneralTolTests-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(_Dir)
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", _Dir)
-        Dim Here As String = Path.GetDirectoryName(GetType(GeneralTolTests).Assembly.Location)
-        File.Copy(Path.Combine(Here, "Drafts", "Dimensions.dft"), Path.Combine(_Dir, "Dimensions.dft"))
-        _App = New SEStandIn.Application
-        _Doc = _App.DocumentsList.OpenDocument(Path.Combine(_Dir, "Dimensions.dft"))
-        _Doc.Activate()
-        SolidEdgeHostInfo.UseToolAssemblyAsApplication(GetType(VALRETIA.SETool.GeneralTol.VALRETIATool))
-        _Tool = New VALRETIA.SETool.GeneralTol.VALRETIATool
-        Assert.True(_Tool.InitializeToolEx("en-US", CObj(_App), Path.Combine(Here, "Preferences")))
+        MyBase.New(New VALRETIA.SETool.GeneralTol.VALRETIATool)
     End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        _Tool.TerminateTool()
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Nothing)
-        Try
-            Directory.Delete(_Dir, True)
-        Catch
-        End Try
-    End Sub
-
-    Private Function Dimension(name As String) As SEStandIn.Dimension
-        Return CType(SEStandIn.XmlObject.For(_Doc, _Doc.Xml.Descendants("Dimension").First(Function(e) CStr(e.Attribute("Name")) = name)), SEStandIn.Dimension)
-    End Function
-
-    Private Function OpenWindow() As frmMain
-        _Tool.StartCommand(0, CObj(_Doc))
-        Application.DoEvents()
-        Return Application.OpenForms.OfType(Of frmMain)().Single()
-    End Function
 
     <Fact>
     Public Sub CommandOpensTheTableWithTheSavedClassAndKeepsTheChoice()
         GenTolFunctions.Config.Data.LastFunction = Cls.Rough
         GenTolFunctions.SaveUserSettings()
-        Dim Frm As frmMain = OpenWindow()
+        Dim Frm As frmMain = OpenWindow(Of frmMain)()
         Assert.Equal("General Tolerances", Frm.Text)
         Assert.Equal(8, Frm.DataGridTol.Rows.Count)
         Assert.Equal("over 30 to 120", Frm.DataGridTol.Rows(3).Cells(0).Value)
@@ -72,7 +38,7 @@ Public Class GeneralTolTests
 
     <Fact>
     Public Sub SetDimTakesTheRangeOverItsLowerUpToItsUpperLimit()
-        Dim Frm As frmMain = OpenWindow()
+        Dim Frm As frmMain = OpenWindow(Of frmMain)()
         GenTolFunctions.Config.Data.LastFunction = Cls.Rough
         Dim L3 = Dimension("L3")                      ' 3 mm: still "over 0,5 to 3"
         Assert.True(GenTolFunctions.SetDim(L3, Frm.DataGridTol, VALRETIA.SETool.GeneralTol.VALRETIATool.ToolNls))
@@ -89,7 +55,7 @@ Public Class GeneralTolTests
     <InlineData(0.0005, Cls.Fine, "No general tolerance for the size 0.5 mm")>       ' not over 0,5: outside the table
     <InlineData(0.002, Cls.VeryRough, "No general tolerance for over 0,5 to 3 in this class")>  ' "-"
     Public Sub SetDimLeavesSizesWithoutToleranceAsTheyAre(value As Double, cls As Cls, status As String)
-        Dim Frm As frmMain = OpenWindow()
+        Dim Frm As frmMain = OpenWindow(Of frmMain)()
         GenTolFunctions.Config.Data.LastFunction = cls
         Dim L2 = Dimension("L2")                      ' has +0.1 / -0.05
         L2.Xml.SetAttributeValue("Value", value.ToString(Globalization.CultureInfo.InvariantCulture))
@@ -102,7 +68,7 @@ Public Class GeneralTolTests
 
     <Fact>
     Public Sub AnglesGetNoLengthTolerance()
-        Dim Frm As frmMain = OpenWindow()
+        Dim Frm As frmMain = OpenWindow(Of frmMain)()
         Dim A1 = Dimension("A1")
         Assert.False(GenTolFunctions.SetDim(A1, Frm.DataGridTol, VALRETIA.SETool.GeneralTol.VALRETIATool.ToolNls))
         Assert.Equal("", A1.PrimaryUpperTolerance)
