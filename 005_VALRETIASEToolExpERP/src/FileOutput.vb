@@ -9,9 +9,6 @@ Public Class FileOutput
 
     Private _OutFiles As New List(Of TargetFile)
 
-    Public Sub New()
-    End Sub
-
     Public ReadOnly Property OutFiles As List(Of TargetFile)
         Get
             Return _OutFiles

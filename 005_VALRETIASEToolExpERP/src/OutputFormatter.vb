@@ -42,16 +42,15 @@ Public Class OutputFormatter
     Dim _LineCount As Integer
 
     ''' <summary>
-    ''' Written for this build (011 calls it): without node output only the BOM is written.
+    ''' Written for this build (011 calls it): without node output only the BOM is written
+    ''' (AllowMultipleRevisions is taken as 011 passes it; the output does not depend on it).
     ''' </summary>
-    Private _AllowMultipleRevisions As Boolean = False
     Private _DoNodeOutput As Boolean = True
 
     Public Sub New()
     End Sub
 
     Public Sub New(ByVal AllowMultipleRevisions As Boolean, ByVal DoNodeOutput As Boolean)
-        _AllowMultipleRevisions = AllowMultipleRevisions
         _DoNodeOutput = DoNodeOutput
     End Sub
 

@@ -30,13 +30,6 @@ Friend Class FrmDrawingFinder
         BuildLayout()
     End Sub
 
-    ''' <summary>The element data read by the dialog (for the callers that drive it).</summary>
-    Friend ReadOnly Property Elements As ElementData
-        Get
-            Return _Elements
-        End Get
-    End Property
-
     Private Function Tx(key As String, ParamArray args() As Object) As String
         Return VALRETIATool.ToolNls.NLTranslate("Cmd1", key, args)
     End Function

@@ -13,7 +13,6 @@ Friend Class CmdStepController
     Public Enum ESwitchTransition
         Abort
         NextStep
-        PreviousStep
         GotoStep
     End Enum
 
@@ -26,9 +25,6 @@ Friend Class CmdStepController
     Private _CurrentStep As Integer = 0
     Private _IsActive As Boolean = False
     Private _Command As CommandInfo
-
-    Public Sub New()
-    End Sub
 
     Public ReadOnly Property IsActive As Boolean
         Get
@@ -78,8 +74,6 @@ Friend Class CmdStepController
                 Return EStateResult.Abort
             Case ESwitchTransition.NextStep
                 NewStep = _CurrentStep + 1
-            Case ESwitchTransition.PreviousStep
-                NewStep = Math.Max(1, _CurrentStep - 1)
         End Select
         _CurrentStep = NewStep
         Dim result As EStateResult = EStateResult.Abort

@@ -1,9 +1,10 @@
 ''' <summary>
 ''' One command of the tool (written for this build from the callers in ToolCommands and SECommand):
-''' its texts, how it runs (run and terminate, dialogs, mouse and keyboard events) and its step
-''' controller.
+''' its button texts (016's ToolInterfaceInfo), how it runs (run and terminate, dialogs, mouse and
+''' keyboard events) and its step controller.
 ''' </summary>
 Friend Class CommandInfo
+    Inherits VALRETIA.ToolsBase.ToolInterfaceInfo
 
     Private _Index As Integer
     Private _Parent As ToolCommands
@@ -24,13 +25,6 @@ Friend Class CommandInfo
             Return _Parent
         End Get
     End Property
-
-    Public Property CommandText As String = ""
-    Public Property CommandToolTip As String = ""
-    Public Property CommandGroup As String = ""
-    Public Property CommandIcon As String = ""
-    Public Property CommandStatusText As String = ""
-    Public Property CommandStyle As Integer
 
     ''' <summary>The command does its whole work when it is activated.</summary>
     Public Property RunAndTerminate As Boolean

@@ -1,4 +1,5 @@
 Imports SolidEdgeFramework_VALRETIA
+Imports VALRETIA.SolidEdge.Extensions
 Imports TransferField = VALRETIA.Framework.Interfaces.ITransferOptions.TransferField
 Imports TransferFieldData = VALRETIA.Framework.Interfaces.ITransferOptions.TransferFieldData
 
@@ -8,12 +9,7 @@ Imports TransferFieldData = VALRETIA.Framework.Interfaces.ITransferOptions.Trans
 ''' </summary>
 Friend Class CustomPropertyReader
 
-    Private Const CUSTOM As String = "Custom"
-
     Public Property Formater As ValueFormater
-
-    Public Sub New()
-    End Sub
 
     ''' <summary>
     ''' Reads the custom property named by the field and formats it into FieldData. False when the
@@ -39,16 +35,11 @@ Friend Class CustomPropertyReader
         Dim seDoc As SolidEdgeDocument = TryCast(doc, SolidEdgeDocument)
         If seDoc Is Nothing Then Return False
         Try
-            Dim sets As PropertySets = TryCast(seDoc.Properties, PropertySets)
-            If sets Is Nothing Then Return False
-            Dim props As Properties = sets.Item(CUSTOM)
-            If props Is Nothing Then Return False
-            For Each p As [Property] In props
-                If p.Name = name Then
-                    value = If(p.Value Is Nothing, "", Convert.ToString(p.Value, Globalization.CultureInfo.InvariantCulture))
-                    Return True
-                End If
-            Next
+            ' the property set "Custom" as 014 enumerates it (empty when there is none)
+            Dim p As [Property] = TryCast(seDoc.Properties, PropertySets).EnumerateCustomProperties.FirstOrDefault(Function(x) x.Name = name)
+            If p Is Nothing Then Return False
+            value = If(p.Value Is Nothing, "", Convert.ToString(p.Value, Globalization.CultureInfo.InvariantCulture))
+            Return True
         Catch ex As Exception
         End Try
         Return False

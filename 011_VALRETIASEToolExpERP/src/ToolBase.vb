@@ -22,10 +22,7 @@ Friend Module ToolBase
     ''' Errors from the status bar are ignored, so a failing prompt never stops a command.
     ''' </summary>
     Friend Sub SetStatusBar(ByVal SEAppl As SolidEdgeFramework_VALRETIA.Application, ByVal text As String)
-        Try
-            SEAppl.StatusBar = text
-        Catch ex As Exception
-        End Try
+        Global.VALRETIA.ToolsBase.ToolBaseFunctions.SetStatusBar(SEAppl, text)
     End Sub
 
     ''' <summary>

@@ -13,9 +13,6 @@ Friend Class ValueFormater
 
     Public Property FormatProvider As CultureInfo = CultureInfo.InvariantCulture
 
-    Public Sub New()
-    End Sub
-
     Public Sub FormatValue(ByVal value As String, ByVal FieldData As TransferFieldData, ByVal Field As TransferField)
         FieldData.OutValue = FormatValue(value, Field)
     End Sub

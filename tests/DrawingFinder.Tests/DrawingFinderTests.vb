@@ -96,11 +96,8 @@ Public Class DrawingFinderTests
     Public Sub New()
         ModelFilter.FilterOn = False
         ModelFilter.FilterTypes.Clear()
+        SolidEdgeHostInfo.UseToolAssemblyAsApplication(GetType(Tool))
         Assert.True(_Tool.InitializeToolEx("en-US", CObj(_App), _Data.PrefsDir))
-        ' The tool finds its language files beside the entry program (the host in out/); under the test
-        ' runner they lie beside the test assembly.
-        Tool.ToolNls.LangFilePath = Path.Combine(Path.GetDirectoryName(GetType(DrawingFinderTests).Assembly.Location), "Languages")
-        Tool.ToolNls.Language = "en-US"
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -115,12 +115,8 @@ Public Class ExpERPTests
         Environment.SetEnvironmentVariable("SE_STANDIN_VERSION", "225")
         _App = New SEStandIn.Application
         WritePrefs(False, ITransferOutputOptions.EOutputMode.SeparateNodesAndBOM)
+        SolidEdgeHostInfo.UseToolAssemblyAsApplication(GetType(Tool))
         Assert.True(_Tool.InitializeToolEx("en-US", CObj(_App), _Data.Prefs))
-        ' The tool finds its language files beside the entry program (the host in out/); under the test
-        ' runner they lie beside the test assembly.
-        Tool.MyNls.LangFilePath = Path.Combine(Path.GetDirectoryName(GetType(ExpERPTests).Assembly.Location), "Languages")
-        Tool.MyNls.Language = "en-US"
-        _Boxes.Messages.Clear()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
