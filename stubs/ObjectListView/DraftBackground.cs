@@ -87,13 +87,8 @@ namespace BrightIdeasSoftware
         public enum StandardIcons { None = 0, Info = 1, Warning = 2, Error = 3 }
     }
 
-    public partial class ToolTipShowingEventArgs : EventArgs
+    public partial class ToolTipShowingEventArgs : CellEventArgs
     {
-        public ObjectListView ListView { get; set; }
-        public OLVListItem Item { get; set; }
-        public object Model { get; set; }
-        public OLVColumn Column { get; set; }
-        public int ColumnIndex { get; set; }
         public string Title { get; set; }
         public string Text { get; set; }
         public Color BackColor { get; set; }

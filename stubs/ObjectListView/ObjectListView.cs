@@ -448,16 +448,22 @@ namespace BrightIdeasSoftware
         public bool Cancel { get; set; }
     }
 
-    /// <summary>Data of a right click on a cell (Model null: below the rows).</summary>
-    public partial class CellRightClickEventArgs : EventArgs
+    /// <summary>Data of an event on a cell (Item and Model null: below the rows).</summary>
+    public partial class CellEventArgs : EventArgs
     {
+        public ObjectListView ListView { get; set; }
         public OLVListItem Item { get; set; }
         public object Model { get; set; }
         public OLVColumn Column { get; set; }
         public int ColumnIndex { get; set; }
         public int RowIndex { get; set; }
         public Point Location { get; set; }
-        public ContextMenuStrip MenuStrip { get; set; }
         public bool Handled { get; set; }
+    }
+
+    /// <summary>Data of a right click on a cell (Model null: below the rows).</summary>
+    public partial class CellRightClickEventArgs : CellEventArgs
+    {
+        public ContextMenuStrip MenuStrip { get; set; }
     }
 }

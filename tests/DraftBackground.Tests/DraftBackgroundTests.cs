@@ -41,12 +41,7 @@ namespace DraftBackground.Tests
 
         public static NLS Nls()
         {
-            var nls = new NLS();
-            nls.LangFilePath = "";
-            nls.AppName = "DftBg";
-            nls.LangFilePath = Path.Combine(Path.GetDirectoryName(typeof(Work).Assembly.Location), "Languages");
-            nls.Language = "en-US";
-            return nls;
+            return new NLS("DftBg", "en-US", Path.Combine(Path.GetDirectoryName(typeof(Work).Assembly.Location), "Languages"));
         }
 
         /// <summary>The saved file's sheets of a section, as (name, element).</summary>
@@ -63,8 +58,9 @@ namespace DraftBackground.Tests
 
     public class BackgroundUpdateTests
     {
-        static DocumentUpdater Updater(Work w, SolidEdgeDocument doc, ToolGlobalOptions opts, NLS nls)
+        static DocumentUpdater Updater(Work w, SolidEdgeDocument doc, ToolGlobalOptions opts)
         {
+            var nls = Work.Nls();
             var loader = new TemplateLoaderFileSystem(w.Template, nls);
             Assert.True(loader.FindTemplate());
             return new DocumentUpdater(doc, nls).AddUpdater(new BackgroundUpdater(true, opts)).AddUpdater(new PropertyUpdater(true, opts)).WithTemplate(loader);
@@ -75,10 +71,9 @@ namespace DraftBackground.Tests
         {
             using (var w = new Work())
             {
-                var nls = Work.Nls();
                 var doc = w.Open(w.Current);
                 var opts = new ToolGlobalOptions { SheetCompareMode = SESheetModel.ECompareMode.IgnoreSize };
-                var updater = Updater(w, doc, opts, nls);
+                var updater = Updater(w, doc, opts);
 
                 Assert.Equal(DocumentUpdater.EUpdateResult.Success, updater.GetUpdateInformation());
                 var bg = updater.GetUpdater<BackgroundUpdater>();
@@ -108,10 +103,9 @@ namespace DraftBackground.Tests
         {
             using (var w = new Work())
             {
-                var nls = Work.Nls();
                 var doc = w.Open(w.Current);
                 var opts = new ToolGlobalOptions { SheetCompareMode = SESheetModel.ECompareMode.IgnoreSheetName };
-                var updater = Updater(w, doc, opts, nls);
+                var updater = Updater(w, doc, opts);
                 Assert.Equal(DocumentUpdater.EUpdateResult.Success, updater.GetUpdateInformation());
                 var bg = updater.GetUpdater<BackgroundUpdater>();
 
@@ -146,10 +140,9 @@ namespace DraftBackground.Tests
         {
             using (var w = new Work())
             {
-                var nls = Work.Nls();
                 var doc = w.Open(w.Current);
                 var opts = new ToolGlobalOptions();
-                var updater = Updater(w, doc, opts, nls);
+                var updater = Updater(w, doc, opts);
                 File.WriteAllText(w.Template, "not a draft");
                 Assert.Equal(DocumentUpdater.EUpdateResult.NoTemplate, updater.GetUpdateInformation());
                 Assert.Contains("Template.dft", updater.ErrorMessage);

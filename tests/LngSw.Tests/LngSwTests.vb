@@ -1,5 +1,3 @@
-Imports System.Reflection
-Imports Microsoft.VisualBasic.ApplicationServices
 Imports VALRETIA.SolidEdge
 Imports VALRETIA.SETool.LngSw
 Imports FW = SolidEdgeFramework_VALRETIA
@@ -106,12 +104,9 @@ Public Class SwitchLayerCommandTests
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(_Dir, "config"))
         ' The tool finds its Languages folder beside the folder of the program it runs in
         ' (My.Application.Info). Here that is the test runner; point it at the tool's own folder.
-        Dim toolAsm As Assembly = GetType(VALRETIA.SETool.LngSw.VALRETIATool).Assembly
-        Dim myApp As Object = toolAsm.GetType("VALRETIA.SETool.LngSw.My.MyProject").GetProperty("Application", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing)
-        Dim infoField As FieldInfo = GetType(ApplicationBase).GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).First(Function(f) f.FieldType Is GetType(AssemblyInfo))
-        infoField.SetValue(myApp, New AssemblyInfo(toolAsm))
+        SolidEdgeHostInfo.UseToolAssemblyAsApplication(GetType(VALRETIA.SETool.LngSw.VALRETIATool))
 
-        Dim globalPath As String = Path.Combine(Path.GetDirectoryName(toolAsm.Location), "Preferences")
+        Dim globalPath As String = Path.Combine(Path.GetDirectoryName(GetType(VALRETIA.SETool.LngSw.VALRETIATool).Assembly.Location), "Preferences")
         Assert.True(_Tool.InitializeToolEx("en-US", _App, globalPath))
     End Sub
 
