@@ -77,7 +77,6 @@ namespace SEStandIn.Host
         {
             var running = App.RunningCommand;
             if (running != null && !running.Finished) { Out("Ending the running command"); running.Done = true; }
-            App.Events.RaiseBeforeQuit();
             if (AddIn != null && Connected)
             {
                 Out("OnDisconnection");
@@ -138,7 +137,7 @@ namespace SEStandIn.Host
 
         public void Pick(XmlObject e)
         {
-            App.Pick(e, e.GetD("X"), e.GetD("Y"), e.GetD("Z"));
+            App.Pick(e, e.X, e.Y, e.Z);
         }
 
         public void PrintDocument()

@@ -120,15 +120,8 @@ namespace SEStandIn.Host
                     case "--open": Try(() => _s.App.DocumentsList.OpenDocument(arg)); Try(() => _s.PrintDocument()); break;
                     case "--list": Try(() => _s.PrintDocument()); break;
                     case "--buttons": Try(() => _s.PrintButtons()); break;
-                    case "--command":
-                        Try(() =>
-                        {
-                            var b = _s.FindButton(arg);
-                            if (b == null) throw new ArgumentException("No button " + arg + " (see --buttons)");
-                            _s.RunCommand(b);
-                        });
-                        break;
-                    case "--help-url": Try(() => { var b = _s.FindButton(arg); if (b == null) throw new ArgumentException("No button " + arg + " (see --buttons)"); Print("Online help of button " + b.Id + ": '" + _s.AddInObject.RaiseOnCommandOnLineHelp(b.Id, "") + "'"); }); break;
+                    case "--command": Try(() => _s.RunCommand(Button(arg))); break;
+                    case "--help-url": Try(() => { var b = Button(arg); Print("Online help of button " + b.Id + ": '" + _s.AddInObject.RaiseOnCommandOnLineHelp(b.Id, "") + "'"); }); break;
                     case "--pick":
                         Try(() =>
                         {
@@ -146,12 +139,18 @@ namespace SEStandIn.Host
                     case "--close": Try(() => _s.App.ActiveDoc.Close(false)); break;
                     case "--status": Print("Status bar: " + _s.App.StatusBar); break;
                     case "--wait": Wait(int.Parse(arg)); break;
-                    case "--screenshot": break;
                     case "--quit": Print("Closing: OnDisconnection"); Close(); return;
                 }
                 Wait(100);
                 RefreshAll();
             }
+        }
+
+        CommandBarButton Button(string spec)
+        {
+            var b = _s.FindButton(spec);
+            if (b == null) throw new ArgumentException("No button " + spec + " (see --buttons)");
+            return b;
         }
 
         /// <summary>Lets the window (and modeless dialogs of a command) run for ms milliseconds.</summary>
@@ -184,14 +183,12 @@ namespace SEStandIn.Host
             foreach (var b in _s.Buttons)
             {
                 var btn = b;
-                string text = "";
-                int flags = 0;
-                try { flags = _s.UpdateUI(btn, out text); } catch (Exception) { }
-                var c = new Button { AutoSize = true, Text = string.IsNullOrEmpty(text) ? btn.Caption : text, Enabled = (flags & 1) != 0, Tag = btn };
+                var c = new Button { AutoSize = true, Tag = btn };
                 new ToolTip().SetToolTip(c, btn.Id + " [" + btn.Group + "] " + btn.TooltipText);
                 c.Click += (o, e) => Try(() => { _s.RunCommand(btn); RefreshAll(); });
                 _ribbon.Controls.Add(c);
             }
+            UpdateButtons();
 
             _elements.Items.Clear();
             int i = 1;

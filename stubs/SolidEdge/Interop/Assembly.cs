@@ -13,7 +13,6 @@ namespace SolidEdgeAssembly_VALRETIA
         bool WeldmentAssembly { get; }
         bool IsFileFamilyByDocument { get; }
         string DisplayName { get; }
-        object DimensionStyles { get; }
         AssemblyProperties AssemblyProperties { get; }
         void SeekWriteAccess(ref bool WriteAccess);
     }

@@ -27,8 +27,6 @@ namespace SolidEdgeDraft_VALRETIA
         SheetSectionTypeConstants ActiveSectionType { get; set; }
         SheetGroups SheetGroups { get; }
         ModelLinks ModelLinks { get; }
-        object DimensionStyles { get; }
-        object TextStyles { get; }
         object Layers { get; }
     }
 

@@ -20,7 +20,6 @@ namespace SolidEdgeFramework_VALRETIA
     public enum ShortCutMenuContextConstants { seShortCutForGraphicLocate = 0, seShortCutForEdgeBar = 1, seShortCutForView = 2, seShortCutForFeaturePathFinder = 3, seShortCutForCommandBar = 4 }
     public enum SeControlType { seControlTypeCommandButton = 1 }
     public enum SeUpdateMenuItemFlags { seCmdActive_Enabled = 1, seCmdActive_Checked = 2, seCmdActive_ChangeText = 4, seUpdateMenuItemTextDefined = 4 }
-    public enum SeButtonStyle { seButtonAutomatic = 0, seButtonIconAndCaption = 1, seButtonIconAndCaptionBelow = 3, seButtonCaption = 2 }
     /// <summary>Window state of the application; 016 compares Application.WindowState with 1 (minimized).</summary>
     public enum WindowState { WdwStateNormal = 0, WdwStateMinimize = 1, WdwStateMaximize = 2 }
     public enum SeWindowState { seWindowStateNormal = 0, seWindowStateMinimized = 1, seWindowStateMaximized = 2 }
@@ -33,31 +32,20 @@ namespace SolidEdgeFramework_VALRETIA
     // ---------------------------------------------------------------- event delegates
     public delegate void ISEApplicationEvents_AfterActiveDocumentChangeEventHandler(object theDocument);
     public delegate void ISEApplicationEvents_AfterCommandRunEventHandler(int theCommandID);
-    public delegate void ISEApplicationEvents_AfterDocumentOpenEventHandler(object theDocument);
     public delegate void ISEApplicationEvents_AfterDocumentSaveEventHandler(object theDocument);
     public delegate void ISEApplicationEvents_AfterEnvironmentActivateEventHandler(object theEnvironment);
-    public delegate void ISEApplicationEvents_AfterNewDocumentOpenEventHandler(object theDocument);
-    public delegate void ISEApplicationEvents_AfterWindowActivateEventHandler(object theWindow);
     public delegate void ISEApplicationEvents_BeforeCommandRunEventHandler(int theCommandID);
-    public delegate void ISEApplicationEvents_BeforeDocumentCloseEventHandler(object theDocument);
     public delegate void ISEApplicationEvents_BeforeDocumentPrintEventHandler(object theDocument, int hDC, ref double ModelToDC, ref int Rect);
     public delegate void ISEApplicationEvents_BeforeDocumentSaveEventHandler(object theDocument);
-    public delegate void ISEApplicationEvents_BeforeEnvironmentDeactivateEventHandler(object theEnvironment);
-    public delegate void ISEApplicationEvents_BeforeQuitEventHandler();
 
     public delegate void ISECommandEvents_ActivateEventHandler();
     public delegate void ISECommandEvents_DeactivateEventHandler();
     public delegate void ISECommandEvents_TerminateEventHandler();
     public delegate void ISECommandEvents_IdleEventHandler(int lCount, ref bool pbMore);
-    public delegate void ISECommandEvents_KeyDownEventHandler(ref short KeyCode, short Shift);
     public delegate void ISECommandEvents_KeyPressEventHandler(ref short KeyAscii);
-    public delegate void ISECommandEvents_KeyUpEventHandler(ref short KeyCode, short Shift);
 
     public delegate void ISEMouseEvents_MouseDownEventHandler(short sButton, short sShift, double dX, double dY, double dZ, object pWindowDispatch, int lKeyPointType, object pGraphicDispatch);
-    public delegate void ISEMouseEvents_MouseUpEventHandler(short sButton, short sShift, double dX, double dY, double dZ, object pWindowDispatch, int lKeyPointType, object pGraphicDispatch);
-    public delegate void ISEMouseEvents_MouseMoveEventHandler(short sButton, short sShift, double dX, double dY, double dZ, object pWindowDispatch, int lKeyPointType, object pGraphicDispatch);
     public delegate void ISEMouseEvents_MouseClickEventHandler(short sButton, short sShift, double dX, double dY, double dZ, object pWindowDispatch, int lKeyPointType, object pGraphicDispatch);
-    public delegate void ISEMouseEvents_MouseDblClickEventHandler(short sButton, short sShift, double dX, double dY, double dZ, object pWindowDispatch, int lKeyPointType, object pGraphicDispatch);
     public delegate void ISEMouseEvents_MouseDragEventHandler(short sButton, short sShift, double dX, double dY, double dZ, object pWindowDispatch, short DragState, int lKeyPointType, object pGraphicDispatch);
 
     // ---------------------------------------------------------------- application
@@ -67,8 +55,6 @@ namespace SolidEdgeFramework_VALRETIA
         string Version { get; }
         bool Visible { get; set; }
         bool DisplayAlerts { get; set; }
-        bool Interactive { get; set; }
-        bool ScreenUpdating { get; set; }
         object ApplicationEvents { get; }
         Documents Documents { get; }
         object ActiveDocument { get; }
@@ -76,7 +62,6 @@ namespace SolidEdgeFramework_VALRETIA
         string ActiveEnvironment { get; }
         Environments Environments { get; }
         object ActiveWindow { get; }
-        object ActiveSelectSet { get; }
         string StatusBar { get; set; }
         int WindowState { get; set; }
         int hWnd { get; }
@@ -87,7 +72,6 @@ namespace SolidEdgeFramework_VALRETIA
         object FindWhereUsedDocuments(string Filename, object SearchFolders, bool IncludeSubFolders, object FileExtensions);
         void Get_Set_UseBiDM_SEOption(bool bGet, ref bool bValue);
         void DoIdle();
-        void Quit();
         MatTable GetMaterialTable();
         object GetGlobalParameter(object Parameter);
         void SetGlobalParameter(object Parameter, object Value);
@@ -98,19 +82,12 @@ namespace SolidEdgeFramework_VALRETIA
     {
         event ISEApplicationEvents_AfterActiveDocumentChangeEventHandler AfterActiveDocumentChange;
         event ISEApplicationEvents_AfterCommandRunEventHandler AfterCommandRun;
-        event ISEApplicationEvents_AfterDocumentOpenEventHandler AfterDocumentOpen;
         event ISEApplicationEvents_AfterDocumentSaveEventHandler AfterDocumentSave;
         event ISEApplicationEvents_AfterEnvironmentActivateEventHandler AfterEnvironmentActivate;
-        event ISEApplicationEvents_AfterNewDocumentOpenEventHandler AfterNewDocumentOpen;
-        event ISEApplicationEvents_AfterWindowActivateEventHandler AfterWindowActivate;
         event ISEApplicationEvents_BeforeCommandRunEventHandler BeforeCommandRun;
-        event ISEApplicationEvents_BeforeDocumentCloseEventHandler BeforeDocumentClose;
         event ISEApplicationEvents_BeforeDocumentPrintEventHandler BeforeDocumentPrint;
         event ISEApplicationEvents_BeforeDocumentSaveEventHandler BeforeDocumentSave;
-        event ISEApplicationEvents_BeforeEnvironmentDeactivateEventHandler BeforeEnvironmentDeactivate;
-        event ISEApplicationEvents_BeforeQuitEventHandler BeforeQuit;
     }
-    public partial interface ISEApplicationEvents : ISEApplicationEvents_Event { }
 
     [DefaultMember("Item")]
     public partial interface Documents : IEnumerable
@@ -121,7 +98,6 @@ namespace SolidEdgeFramework_VALRETIA
         object Open(string Filename, object DocRelationAutoServer = null, object AltPath = null, object RecognizeFeaturesIfPartTemplate = null, object RevisionRuleOption = null, object StopFileOpenIfRevisionRuleNotApplicable = null);
         object Add(string ProgID = null, object TemplateDoc = null);
         void Close();
-        void CloseDocument(string Filename, object SaveChanges = null, object SaveAsFileName = null, object RouteWorkbook = null, object DoIdle = null);
     }
 
     /// <summary>What every document answers (draft, assembly, part, sheet metal).</summary>
@@ -141,8 +117,9 @@ namespace SolidEdgeFramework_VALRETIA
         object Variables { get; }
         object UnitsOfMeasure { get; }
         object Windows { get; }
+        /// <summary>The document's DimensionStyles (every document type has them).</summary>
+        object DimensionStyles { get; }
         void Save();
-        void SaveAs(string NewName, object ReplaceExistingFile = null, object UseDefaultTemplate = null, object LinkedDocument = null, object Password = null, object WriteReservation = null, object ReadOnlyRecommended = null, object UpdateLinkedDocuments = null, object CreateBackup = null, object Modified = null);
         void Close(object SaveChanges = null, object SaveAsFileName = null, object RouteWorkbook = null);
         void Activate();
         void GetGlobalParameter(object Parameter, ref object Value);
@@ -254,14 +231,6 @@ namespace SolidEdgeFramework_VALRETIA
         void OnDisconnection(SeDisconnectMode DisconnectMode);
     }
 
-    [Guid("CE3DE2E1-0F46-4E1F-9A3E-2C3B5F3B8E10")]
-    public partial interface ISEAddInEvents
-    {
-        void OnCommand(int CommandID);
-        void OnCommandUpdateUI(int CommandID, ref int CmdFlags, ref string MenuItemText, ref int BitmapID);
-        void OnCommandHelp(int hFrameWnd, int HelpCommandID, int CommandID);
-    }
-
     [Guid("DA7E2E3B-2A1C-4E49-8D3D-83C8B36E9A51")]
     public partial interface ISEAddInEventsEx
     {
@@ -291,9 +260,7 @@ namespace SolidEdgeFramework_VALRETIA
         event ISECommandEvents_DeactivateEventHandler Deactivate;
         event ISECommandEvents_TerminateEventHandler Terminate;
         event ISECommandEvents_IdleEventHandler Idle;
-        event ISECommandEvents_KeyDownEventHandler KeyDown;
         event ISECommandEvents_KeyPressEventHandler KeyPress;
-        event ISECommandEvents_KeyUpEventHandler KeyUp;
     }
 
     public partial interface Command : ISECommandEvents_Event
@@ -303,24 +270,17 @@ namespace SolidEdgeFramework_VALRETIA
         Mouse Mouse { get; }
         object Window { get; }
         object Application { get; }
-        int CommandType { get; }
-        bool OnEditOwnerChange { get; set; }
-        bool OnEnvironmentChange { get; set; }
     }
 
     public partial interface ISECommandEx : Command
     {
         void BeginUndoTransaction(string Name);
-        void EndUndoTransaction(bool Commit);
     }
 
     public partial interface ISEMouseEvents_Event
     {
         event ISEMouseEvents_MouseDownEventHandler MouseDown;
-        event ISEMouseEvents_MouseUpEventHandler MouseUp;
-        event ISEMouseEvents_MouseMoveEventHandler MouseMove;
         event ISEMouseEvents_MouseClickEventHandler MouseClick;
-        event ISEMouseEvents_MouseDblClickEventHandler MouseDblClick;
         event ISEMouseEvents_MouseDragEventHandler MouseDrag;
     }
 
@@ -329,14 +289,8 @@ namespace SolidEdgeFramework_VALRETIA
         double LastDownEventX { get; }
         double LastDownEventY { get; }
         double LastDownEventZ { get; }
-        double LastUpEventX { get; }
-        double LastUpEventY { get; }
-        double LastUpEventZ { get; }
         int WindowTypes { get; set; }
         int LocateMode { get; set; }
-        int ScaleMode { get; set; }
-        bool EnabledMove { get; set; }
-        bool EnabledDrag { get; set; }
         void ClearLocateFilter();
         void AddToLocateFilter(int Filter);
     }
@@ -357,7 +311,6 @@ namespace SolidEdgeFramework_VALRETIA
     {
         void ApplyMaterial(object pDocument, string bstrMatName);
         void GetCurrentGageName(object pDocument, out string bstrGageName);
-        void GetCurrentMaterialName(object pDocument, out string bstrMatName);
     }
 
     [DefaultMember("Item")]
@@ -388,7 +341,6 @@ namespace SolidEdgeFramework_VALRETIA
         object Item(object Index);
         void Add(object Dispatch);
         void Remove(object Index);
-        void RemoveAll();
     }
 
     public partial interface Window
@@ -417,7 +369,6 @@ namespace SolidEdgeFramework_VALRETIA
         string ExposeName { get; set; }
         int UnitsType { get; }
         void SetComment(string Comment);
-        string GetComment();
     }
 
     public partial interface UnitsOfMeasure : IEnumerable
@@ -436,5 +387,4 @@ namespace SolidEdgeFramework_VALRETIA.SolidEdgeConstants
 {
     /// <summary>Application.WindowState values (013 CommandHandler; 016 compares with 1 = minimized).</summary>
     public enum WindowState { igWinStateNoState = 0, igWinStateMinimized = 1, igWinStateFullScreen = 2 }
-    public enum SEFrameworkConstants { igModal = 1, igCommand = 2 }
 }

@@ -7,12 +7,8 @@ namespace SolidEdgeInstallData_VALRETIA
     {
         string GetVersion();
         int GetMajorVersion();
-        int GetMinorVersion();
-        int GetServicePackVersion();
-        int GetBuildNumber();
         int GetLanguageID();
         int GetRuntimeLanguageID();
-        string GetInstalledPath();
         string GetLanguage();
     }
 
@@ -21,12 +17,8 @@ namespace SolidEdgeInstallData_VALRETIA
     {
         public string GetVersion() { return SEStandIn.Settings.Version + " (Solid Edge stand-in)"; }
         public int GetMajorVersion() { return SEStandIn.Settings.VersionPart(0); }
-        public int GetMinorVersion() { return SEStandIn.Settings.VersionPart(1); }
-        public int GetServicePackVersion() { return SEStandIn.Settings.VersionPart(2); }
-        public int GetBuildNumber() { return SEStandIn.Settings.VersionPart(3); }
         public int GetLanguageID() { return SEStandIn.Settings.LanguageID; }
         public int GetRuntimeLanguageID() { return SEStandIn.Settings.LanguageID; }
-        public string GetInstalledPath() { return SEStandIn.Settings.InstallPath; }
         public string GetLanguage() { return System.Globalization.CultureInfo.GetCultureInfo(SEStandIn.Settings.LanguageID).Name; }
     }
 

@@ -8,12 +8,10 @@ namespace SolidEdgePart_VALRETIA
     public partial interface PartDocument : SolidEdgeFramework_VALRETIA.SolidEdgeDocument
     {
         bool HardwareFile { get; }
-        object DimensionStyles { get; }
     }
 
     public partial interface SheetMetalDocument : SolidEdgeFramework_VALRETIA.SolidEdgeDocument
     {
         bool HardwareFile { get; }
-        object DimensionStyles { get; }
     }
 }

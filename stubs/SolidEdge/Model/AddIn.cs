@@ -1,6 +1,6 @@
 // Stand-in for Solid Edge (not rebuilt): the AddIn object the host hands to an add-in's OnConnection
 // (Description, GuiVersion, GUID, SetAddInInfo, AddCommandBarButton) and its connection points, so the
-// add-in can advise its ISEAddInEvents(Ex/Ex2) sink for OnCommand / OnCommandUpdateUI.
+// add-in can advise its ISEAddInEventsEx / ISEAddInEventsEx2 sink for OnCommand / OnCommandUpdateUI.
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -17,7 +17,7 @@ namespace SEStandIn
         public AddIn(Application app, string progId, string guid)
         {
             _app = app; ProgID = progId; GUID = guid; Description = ""; Connect = true; Visible = true;
-            foreach (var t in new[] { typeof(FW.ISEAddInEventsEx2), typeof(FW.ISEAddInEventsEx), typeof(FW.ISEAddInEvents) })
+            foreach (var t in new[] { typeof(FW.ISEAddInEventsEx2), typeof(FW.ISEAddInEventsEx) })
                 _points.Add(new ConnectionPoint(this, t));
             CommandTexts = new Dictionary<int, string>();
         }
@@ -63,19 +63,14 @@ namespace SEStandIn
         public IEnumerable<object> Sinks { get { return _points.SelectMany(p => p.Sinks.Values).Distinct(); } }
 
         /// <summary>OnCommand as the host calls it, through the richest events interface a sink implements.</summary>
-        public bool RaiseOnCommand(int id)
+        public void RaiseOnCommand(int id)
         {
-            bool any = false;
             foreach (var s in Sinks)
             {
                 var d = _app.ActiveDoc;
                 if (s is FW.ISEAddInEventsEx2) ((FW.ISEAddInEventsEx2)s).OnCommand(id, FW.ShortCutMenuContextConstants.seShortCutForGraphicLocate, _app.ActiveDocumentType, d, d == null ? null : d.WindowObject, d == null ? null : d.WindowObject.SelectSet);
                 else if (s is FW.ISEAddInEventsEx) ((FW.ISEAddInEventsEx)s).OnCommand(id);
-                else if (s is FW.ISEAddInEvents) ((FW.ISEAddInEvents)s).OnCommand(id);
-                else continue;
-                any = true;
             }
-            return any;
         }
 
         /// <summary>OnCommandUpdateUI: flags (1 = enabled, 2 = checked) and the text the add-in gives.</summary>
@@ -87,7 +82,6 @@ namespace SEStandIn
                 var d = _app.ActiveDoc;
                 if (s is FW.ISEAddInEventsEx2) ((FW.ISEAddInEventsEx2)s).OnCommandUpdateUI(id, FW.ShortCutMenuContextConstants.seShortCutForGraphicLocate, _app.ActiveDocumentType, d, d == null ? null : d.WindowObject, d == null ? null : d.WindowObject.SelectSet, ref flags, ref text, ref bmp);
                 else if (s is FW.ISEAddInEventsEx) ((FW.ISEAddInEventsEx)s).OnCommandUpdateUI(id, ref flags, ref text, ref bmp);
-                else if (s is FW.ISEAddInEvents) ((FW.ISEAddInEvents)s).OnCommandUpdateUI(id, ref flags, ref text, ref bmp);
             }
             return flags;
         }

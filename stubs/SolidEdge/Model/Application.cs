@@ -18,8 +18,6 @@ namespace SEStandIn
             TCE = new SolidEdgeTCE();
             Visible = true;
             DisplayAlerts = true;
-            Interactive = true;
-            ScreenUpdating = true;
             StatusBar = "";
             Caption = "Solid Edge (stand-in)";
         }
@@ -43,8 +41,6 @@ namespace SEStandIn
         public string Version { get { return Settings.Version; } }
         public bool Visible { get; set; }
         public bool DisplayAlerts { get; set; }
-        public bool Interactive { get; set; }
-        public bool ScreenUpdating { get; set; }
         public object ApplicationEvents { get { return Events; } }
         public FW.Documents Documents { get { return DocumentsList; } }
         public object ActiveDocument { get { return ActiveDoc; } }
@@ -56,7 +52,6 @@ namespace SEStandIn
         public Environment ActiveEnv { get { return EnvironmentsList.ForDocument(ActiveDoc); } }
         public FW.Environments Environments { get { return EnvironmentsList; } }
         public object ActiveWindow { get { return ActiveDoc == null ? null : ActiveDoc.WindowObject; } }
-        public object ActiveSelectSet { get { return ActiveDoc == null ? null : ActiveDoc.WindowObject.SelectSet; } }
 
         string _statusBar;
         public string StatusBar
@@ -109,11 +104,6 @@ namespace SEStandIn
         /// <summary>Managed mode (Teamcenter): never here.</summary>
         public void Get_Set_UseBiDM_SEOption(bool bGet, ref bool bValue) { if (bGet) bValue = false; }
         public void DoIdle() { if (RunningCommand != null) RunningCommand.RaiseIdle(); }
-        public void Quit()
-        {
-            Events.RaiseBeforeQuit();
-            foreach (var d in DocumentsList.OpenDocs.ToList()) d.Close(false);
-        }
         public FW.MatTable GetMaterialTable() { return new MatTable(); }
         readonly Dictionary<string, object> _globals = new Dictionary<string, object>();
         public object GetGlobalParameter(object Parameter) { object v; return _globals.TryGetValue(Convert.ToString(Parameter), out v) ? v : null; }
@@ -124,15 +114,13 @@ namespace SEStandIn
         public void Activate(Document doc)
         {
             if (ActiveDoc == doc) return;
-            var oldEnv = ActiveEnv;
-            Events.RaiseBeforeEnvironmentDeactivate(oldEnv);
             ActiveDoc = doc;
             Say("Active document: " + (doc == null ? "(none)" : doc.FullName) + ", environment " + ActiveEnvironment);
             Events.RaiseAfterActiveDocumentChange(doc);
             Events.RaiseAfterEnvironmentActivate(ActiveEnv);
         }
 
-        /// <summary>A person picks an element for the running command: Mouse MouseDown, MouseUp, MouseClick with the element as graphic.</summary>
+        /// <summary>A person picks an element for the running command: Mouse MouseDown, MouseClick with the element as graphic.</summary>
         public bool Pick(object element, double x, double y, double z, short button = 1, short shift = 0)
         {
             if (ActiveDoc != null) ActiveDoc.WindowObject.SelectSetList.Select(element);
@@ -145,39 +133,27 @@ namespace SEStandIn
         }
     }
 
-    public partial class ApplicationEvents : FW.ISEApplicationEvents
+    public partial class ApplicationEvents : FW.ISEApplicationEvents_Event
     {
         public event FW.ISEApplicationEvents_AfterActiveDocumentChangeEventHandler AfterActiveDocumentChange;
         public event FW.ISEApplicationEvents_AfterCommandRunEventHandler AfterCommandRun;
-        public event FW.ISEApplicationEvents_AfterDocumentOpenEventHandler AfterDocumentOpen;
         public event FW.ISEApplicationEvents_AfterDocumentSaveEventHandler AfterDocumentSave;
         public event FW.ISEApplicationEvents_AfterEnvironmentActivateEventHandler AfterEnvironmentActivate;
-        public event FW.ISEApplicationEvents_AfterNewDocumentOpenEventHandler AfterNewDocumentOpen;
-        public event FW.ISEApplicationEvents_AfterWindowActivateEventHandler AfterWindowActivate;
         public event FW.ISEApplicationEvents_BeforeCommandRunEventHandler BeforeCommandRun;
-        public event FW.ISEApplicationEvents_BeforeDocumentCloseEventHandler BeforeDocumentClose;
         public event FW.ISEApplicationEvents_BeforeDocumentPrintEventHandler BeforeDocumentPrint;
         public event FW.ISEApplicationEvents_BeforeDocumentSaveEventHandler BeforeDocumentSave;
-        public event FW.ISEApplicationEvents_BeforeEnvironmentDeactivateEventHandler BeforeEnvironmentDeactivate;
-        public event FW.ISEApplicationEvents_BeforeQuitEventHandler BeforeQuit;
 
         public void RaiseAfterActiveDocumentChange(object d) { var h = AfterActiveDocumentChange; if (h != null) h(d); }
         public void RaiseAfterCommandRun(int id) { var h = AfterCommandRun; if (h != null) h(id); }
         public void RaiseBeforeCommandRun(int id) { var h = BeforeCommandRun; if (h != null) h(id); }
-        public void RaiseAfterDocumentOpen(object d) { var h = AfterDocumentOpen; if (h != null) h(d); }
-        public void RaiseAfterNewDocumentOpen(object d) { var h = AfterNewDocumentOpen; if (h != null) h(d); }
         public void RaiseAfterDocumentSave(object d) { var h = AfterDocumentSave; if (h != null) h(d); }
         public void RaiseBeforeDocumentSave(object d) { var h = BeforeDocumentSave; if (h != null) h(d); }
-        public void RaiseBeforeDocumentClose(object d) { var h = BeforeDocumentClose; if (h != null) h(d); }
-        public void RaiseBeforeDocumentPrint(object d) { var h = BeforeDocumentPrint; double m = 1; int r = 0; if (h != null) h(d, 0, ref m, ref r); }
         public void RaiseAfterEnvironmentActivate(object e) { var h = AfterEnvironmentActivate; if (h != null) h(e); }
-        public void RaiseBeforeEnvironmentDeactivate(object e) { var h = BeforeEnvironmentDeactivate; if (h != null) h(e); }
-        public void RaiseAfterWindowActivate(object w) { var h = AfterWindowActivate; if (h != null) h(w); }
-        public void RaiseBeforeQuit() { var h = BeforeQuit; if (h != null) h(); }
     }
 
     // ------------------------------------------------------------------ environments
-    public partial class Environments : ObjectList<FW.Environment>, FW.Environments
+    [System.Reflection.DefaultMember("Item")]
+    public partial class Environments : FW.Environments
     {
         /// <summary>Name and CATID of the environments (CATIDs as the add-in defines them).</summary>
         public static readonly string[,] Known =
@@ -199,16 +175,16 @@ namespace SEStandIn
         };
 
         readonly List<Environment> _all;
-        public Environments(Application app) : base(null)
+        public Environments(Application app)
         {
             _all = new List<Environment>();
             for (int i = 0; i < Known.GetLength(0); i++) _all.Add(new Environment(app, Known[i, 0], Known[i, 1].ToLowerInvariant()));
         }
         public List<Environment> All { get { return _all; } }
 
-        public new int Count { get { return _all.Count; } }
+        public int Count { get { return _all.Count; } }
         /// <summary>By 1-based index, by name or by CATID.</summary>
-        public new FW.Environment Item(object Index)
+        public FW.Environment Item(object Index)
         {
             if (Index is string)
             {
@@ -219,7 +195,7 @@ namespace SEStandIn
             }
             return _all[Convert.ToInt32(Index) - 1];
         }
-        public new IEnumerator GetEnumerator() { return _all.GetEnumerator(); }
+        public IEnumerator GetEnumerator() { return _all.GetEnumerator(); }
 
         public Environment ForDocument(Document doc)
         {
@@ -277,8 +253,7 @@ namespace SEStandIn
         public string HelpFile { get; set; }
         public int HelpContextId { get; set; }
         public bool Enabled { get; set; }
-        public string FaceFile { get; private set; }
-        public void LoadFace(string Filename) { FaceFile = Filename; }
+        public void LoadFace(string Filename) { }
         public override string ToString() { return Id + " " + (string.IsNullOrEmpty(Caption) ? CommandText : Caption) + " [" + Group + "]"; }
     }
 
@@ -289,23 +264,19 @@ namespace SEStandIn
         public Command(Application app, int type) { _app = app; CommandType = type; MouseObject = new Mouse(); }
 
         public Mouse MouseObject { get; private set; }
-        public bool Started { get; private set; }
         public bool Finished { get; private set; }
 
         public event FW.ISECommandEvents_ActivateEventHandler Activate;
         public event FW.ISECommandEvents_DeactivateEventHandler Deactivate;
         public event FW.ISECommandEvents_TerminateEventHandler Terminate;
         public event FW.ISECommandEvents_IdleEventHandler Idle;
-        public event FW.ISECommandEvents_KeyDownEventHandler KeyDown;
         public event FW.ISECommandEvents_KeyPressEventHandler KeyPress;
-        public event FW.ISECommandEvents_KeyUpEventHandler KeyUp;
 
         /// <summary>Raises Activate; the command is then the running one (picks go to its Mouse).</summary>
         public void Start()
         {
             if (_app.RunningCommand != null && _app.RunningCommand != this && !_app.RunningCommand.Finished)
                 _app.RunningCommand.Done = true;
-            Started = true;
             _app.RunningCommand = this;
             _app.Say("Command started (type " + CommandType + "): Activate");
             Dispatch(() => { var h = Activate; if (h != null) h(); });
@@ -349,10 +320,7 @@ namespace SEStandIn
         public object Window { get { return _app.ActiveWindow; } }
         public object Application { get { return _app; } }
         public int CommandType { get; private set; }
-        public bool OnEditOwnerChange { get; set; }
-        public bool OnEnvironmentChange { get; set; }
         public void BeginUndoTransaction(string Name) { _app.Say("BeginUndoTransaction " + Name); }
-        public void EndUndoTransaction(bool Commit) { _app.Say("EndUndoTransaction " + Commit); }
 
         /// <summary>Idle as Solid Edge sends it while the command waits (the host calls it on a timer and after each pick).</summary>
         public void RaiseIdle(int count = 1)
@@ -361,52 +329,30 @@ namespace SEStandIn
             Dispatch(() => { var h = Idle; bool more = false; if (h != null) h(count, ref more); });
         }
         public void RaiseKeyPress(short key) { Dispatch(() => { var h = KeyPress; if (h != null) h(ref key); }); }
-        public void RaiseKeyDown(short key, short shift) { Dispatch(() => { var h = KeyDown; if (h != null) h(ref key, shift); }); }
-        public void RaiseKeyUp(short key, short shift) { Dispatch(() => { var h = KeyUp; if (h != null) h(ref key, shift); }); }
     }
 
     public partial class Mouse : FW.Mouse
     {
         public event FW.ISEMouseEvents_MouseDownEventHandler MouseDown;
-        public event FW.ISEMouseEvents_MouseUpEventHandler MouseUp;
-        public event FW.ISEMouseEvents_MouseMoveEventHandler MouseMove;
         public event FW.ISEMouseEvents_MouseClickEventHandler MouseClick;
-        public event FW.ISEMouseEvents_MouseDblClickEventHandler MouseDblClick;
         public event FW.ISEMouseEvents_MouseDragEventHandler MouseDrag;
 
         public double LastDownEventX { get; private set; }
         public double LastDownEventY { get; private set; }
         public double LastDownEventZ { get; private set; }
-        public double LastUpEventX { get; private set; }
-        public double LastUpEventY { get; private set; }
-        public double LastUpEventZ { get; private set; }
         public int WindowTypes { get; set; }
         public int LocateMode { get; set; }
-        public int ScaleMode { get; set; }
-        public bool EnabledMove { get; set; }
-        public bool EnabledDrag { get; set; }
         public List<int> LocateFilter = new List<int>();
         public void ClearLocateFilter() { LocateFilter.Clear(); }
         public void AddToLocateFilter(int Filter) { LocateFilter.Add(Filter); }
 
-        /// <summary>A pick: MouseMove, MouseDown, MouseUp, MouseClick with the picked object as graphic.</summary>
+        /// <summary>A pick: MouseDown, MouseClick with the picked object as graphic (the events the tools observe).</summary>
         public void RaisePick(short button, short shift, double x, double y, double z, object window, object graphic)
         {
             int kp = 0;
-            var mv = MouseMove; if (mv != null) mv(0, shift, x, y, z, window, kp, graphic);
             LastDownEventX = x; LastDownEventY = y; LastDownEventZ = z;
             var dn = MouseDown; if (dn != null) dn(button, shift, x, y, z, window, kp, graphic);
-            LastUpEventX = x; LastUpEventY = y; LastUpEventZ = z;
-            var up = MouseUp; if (up != null) up(button, shift, x, y, z, window, kp, graphic);
             var cl = MouseClick; if (cl != null) cl(button, shift, x, y, z, window, kp, graphic);
-        }
-        public void RaiseDblClick(short button, short shift, double x, double y, double z, object window, object graphic)
-        {
-            var h = MouseDblClick; if (h != null) h(button, shift, x, y, z, window, 0, graphic);
-        }
-        public void RaiseDrag(short button, short shift, double x, double y, double z, object window, short dragState, object graphic)
-        {
-            var h = MouseDrag; if (h != null) h(button, shift, x, y, z, window, dragState, 0, graphic);
         }
     }
 
@@ -432,10 +378,6 @@ namespace SEStandIn
         public void GetCurrentGageName(object pDocument, out string bstrGageName)
         {
             var d = pDocument as Document; bstrGageName = d == null ? "" : Convert.ToString(d.GetPropertyValue("MechanicalModeling", "Sheet Metal Gage") ?? "");
-        }
-        public void GetCurrentMaterialName(object pDocument, out string bstrMatName)
-        {
-            var d = pDocument as Document; bstrMatName = d == null ? "" : Convert.ToString(d.GetPropertyValue("MechanicalModeling", "Material") ?? "");
         }
     }
 }

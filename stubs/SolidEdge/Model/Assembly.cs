@@ -31,13 +31,11 @@ namespace SEStandIn
         public bool IsFileFamilyByDocument { get { return GetB("IsFileFamilyByDocument"); } }
         /// <summary>Attribute DisplayName ("file!member" for a family member), else the file name.</summary>
         public string DisplayName { get { return Get("DisplayName", Name); } }
-        public object DimensionStyles { get { return new DimensionStyles(this); } }
         public A.AssemblyProperties AssemblyProperties { get { return new AssemblyProperties(this); } }
         public void SeekWriteAccess(ref bool WriteAccess) { WriteAccess = !ReadOnly; }
 
         /// <summary>Pickable elements: the occurrences (all levels below as sub-occurrences are reached through them).</summary>
         public override IEnumerable<XmlObject> Elements() { return OccurrenceList.Cast<XmlObject>(); }
-        public override XmlObject ObjectFor(XElement e) { return For(this, e); }
     }
 
     public partial class Occurrences : ObjectList<A.Occurrence>, A.Occurrences
@@ -47,7 +45,12 @@ namespace SEStandIn
 
     public partial class SubOccurrences : ObjectList<A.SubOccurrence>, A.SubOccurrences
     {
-        public SubOccurrences(Func<IEnumerable<A.SubOccurrence>> source) : base(source) { }
+        /// <summary>The occurrences of occ's sub-assembly file (none when occ is a part), seen from parent.</summary>
+        public SubOccurrences(object parent, Occurrence occ) : base(() =>
+        {
+            var sub = occ.Subassembly ? occ.OccurrenceDocument as AssemblyDocument : null;
+            return sub == null ? Enumerable.Empty<A.SubOccurrence>() : sub.OccurrenceList.Select(o => (A.SubOccurrence)new SubOccurrence(parent, o));
+        }) { }
     }
 
     /// <summary>An occurrence of the top assembly: one &lt;Occurrence&gt; element of its file.</summary>
@@ -59,17 +62,7 @@ namespace SEStandIn
         public bool Subassembly { get { return string.Equals(Path.GetExtension(Get("OccurrenceFileName")), ".asm", StringComparison.OrdinalIgnoreCase); } }
         /// <summary>The document of the occurrence's file (loaded on first use).</summary>
         public object OccurrenceDocument { get { return OwnerDocument.ReferencedDocument(Get("OccurrenceFileName")); } }
-        public A.SubOccurrences SubOccurrences
-        {
-            get
-            {
-                return new SubOccurrences(() =>
-                {
-                    var sub = Subassembly ? OccurrenceDocument as AssemblyDocument : null;
-                    return sub == null ? Enumerable.Empty<A.SubOccurrence>() : sub.OccurrenceList.Select(o => (A.SubOccurrence)new SubOccurrence(this, o));
-                });
-            }
-        }
+        public A.SubOccurrences SubOccurrences { get { return new SubOccurrences(this, this); } }
         public bool Visible { get { return GetB("Visible", true); } set { Set("Visible", value); } }
         public int Quantity { get { return GetI("Quantity", 1); } set { Set("Quantity", value); } }
         public int ItemNumber { get { return GetI("ItemNumber", Xml.ElementsBeforeSelf("Occurrence").Count() + 1); } }
@@ -123,17 +116,7 @@ namespace SEStandIn
         public bool Subassembly { get { return Inner.Subassembly; } }
         public object SubOccurrenceDocument { get { return Inner.OccurrenceDocument; } }
         public string SubOccurrenceFileName { get { return Inner.OccurrenceFileName; } }
-        public A.SubOccurrences SubOccurrences
-        {
-            get
-            {
-                return new SubOccurrences(() =>
-                {
-                    var sub = Subassembly ? Inner.OccurrenceDocument as AssemblyDocument : null;
-                    return sub == null ? Enumerable.Empty<A.SubOccurrence>() : sub.OccurrenceList.Select(o => (A.SubOccurrence)new SubOccurrence(this, o));
-                });
-            }
-        }
+        public A.SubOccurrences SubOccurrences { get { return new SubOccurrences(this, Inner); } }
         public A.Occurrence ThisAsOccurrence { get { return Inner; } }
         public bool Visible { get { return Inner.Visible; } set { Inner.Visible = value; } }
         public int ItemNumber { get { return Inner.ItemNumber; } }
@@ -188,8 +171,6 @@ namespace SEStandIn
         public override FW.DocumentTypeConstants Type { get { return GetB("Synchronous") ? FW.DocumentTypeConstants.igSyncPartDocument : FW.DocumentTypeConstants.igPartDocument; } }
         public override string EnvironmentName { get { return GetB("Synchronous") ? "DMPart" : "Part"; } }
         public bool HardwareFile { get { return GetB("HardwareFile"); } }
-        public object DimensionStyles { get { return new DimensionStyles(this); } }
-        public override IEnumerable<XmlObject> Elements() { return Xml.Elements().Where(e => e.Name.LocalName != "PropertySets").Select(e => For(this, e)); }
     }
 
     public partial class SheetMetalDocument : Document, P.SheetMetalDocument
@@ -198,7 +179,5 @@ namespace SEStandIn
         public override FW.DocumentTypeConstants Type { get { return GetB("Synchronous") ? FW.DocumentTypeConstants.igSyncSheetMetalDocument : FW.DocumentTypeConstants.igSheetMetalDocument; } }
         public override string EnvironmentName { get { return GetB("Synchronous") ? "DMSheetMetal" : "SheetMetal"; } }
         public bool HardwareFile { get { return GetB("HardwareFile"); } }
-        public object DimensionStyles { get { return new DimensionStyles(this); } }
-        public override IEnumerable<XmlObject> Elements() { return Xml.Elements().Where(e => e.Name.LocalName != "PropertySets").Select(e => For(this, e)); }
     }
 }

@@ -79,50 +79,48 @@ namespace SEStandIn
             return OwnerDocument.Xml.Descendants("DimensionStyle").FirstOrDefault(e => string.Equals((string)e.Attribute("Name"), styleName, StringComparison.OrdinalIgnoreCase));
         }
 
-        string Read(string name)
+        /// <summary>The own &lt;DimStyle&gt; attribute, else the named document style's (Name itself has no fallback).</summary>
+        public override string Get(string name, string def = "")
         {
             var own = Own;
             var a = own == null ? null : own.Attribute(name);
-            if (a != null) return a.Value;
-            if (name == "Name") return null;
-            var named = Named(Read("Name"));
-            a = named == null ? null : named.Attribute(name);
-            return a == null ? null : a.Value;
+            if (a == null && name != "Name")
+            {
+                var named = Named(Get("Name", null));
+                a = named == null ? null : named.Attribute(name);
+            }
+            return a == null ? def : a.Value;
         }
 
-        void Write(string name, object value)
+        /// <summary>Writes into the dimension's own &lt;DimStyle&gt; (made on the first change).</summary>
+        public override void Set(string name, object value)
         {
-            string s = Convert.ToString(value is bool ? ((bool)value ? "true" : "false") : value, Settings.Inv);
-            if (Read(name) == s) return;
+            string s = AttributeText(value);
+            if (Get(name, null) == s) return;
             var own = Own;
             if (own == null) { own = new XElement("DimStyle"); _dim.Xml.AddFirst(own); }
             own.SetAttributeValue(name, s);
             if (OwnerDocument != null) OwnerDocument.Dirty = true;
         }
 
-        T E<T>(string name, T def) where T : struct { T v; string s = Read(name); return s != null && Enum.TryParse(s, out v) ? v : def; }
-        bool B(string name, bool def = false) { bool b; int i; string s = Read(name); return s == null ? def : bool.TryParse(s, out b) ? b : int.TryParse(s, out i) ? i != 0 : def; }
-        double D(string name, double def) { double d; return double.TryParse(Read(name), System.Globalization.NumberStyles.Float, Settings.Inv, out d) ? d : def; }
-        string S(string name) { return Read(name) ?? ""; }
-
-        public string Name { get { return S("Name"); } set { Write("Name", value ?? ""); } }
-        public double Height { get { return D("Height", 0.0035); } set { Write("Height", value); } }
-        public FS.DimTermTypeConstants TerminatorType { get { return E("TerminatorType", FS.DimTermTypeConstants.igDimFilledArrow); } set { Write("TerminatorType", value); } }
-        public FS.DimTermTypeConstants OriginTerminatorType { get { return E("OriginTerminatorType", FS.DimTermTypeConstants.igDimFilledArrow); } set { Write("OriginTerminatorType", value); } }
-        public FS.DimTermDisplayTypeConstants TerminatorDisplay { get { return E("TerminatorDisplay", FS.DimTermDisplayTypeConstants.igDimTermDisplayOriginAndEnd); } set { Write("TerminatorDisplay", value); } }
-        public FS.DimProjDisplayTypeConstants ProjectionLineDisplay { get { return E("ProjectionLineDisplay", FS.DimProjDisplayTypeConstants.igDimProjDisplayDefault); } set { Write("ProjectionLineDisplay", value); } }
-        public FS.DimProjDisplayTypeConstants ProjectionLineDisplayForIntersectionPoint { get { return E("ProjectionLineDisplayForIntersectionPoint", FS.DimProjDisplayTypeConstants.igDimProjNone); } set { Write("ProjectionLineDisplayForIntersectionPoint", value); } }
-        public FS.DimTextOrientationConstants TextOrientation { get { return E("TextOrientation", FS.DimTextOrientationConstants.igDimTextOrientHorizontal); } set { Write("TextOrientation", value); } }
-        public bool TextAutoFillBackground { get { return B("TextAutoFillBackground"); } set { Write("TextAutoFillBackground", value); } }
-        public bool AutoSuppressDiameter { get { return B("AutoSuppressDiameter"); } set { Write("AutoSuppressDiameter", value); } }
-        public bool SuppressSymmetricDiameterSymbol { get { return B("SuppressSymmetricDiameterSymbol"); } set { Write("SuppressSymmetricDiameterSymbol", value); } }
-        public FS.DimSymbolPositionConstants SymbolPosition { get { return E("SymbolPosition", FS.DimSymbolPositionConstants.igDimSymDefault); } set { Write("SymbolPosition", value); } }
-        public FS.DimNTSTypeConstants NTSSymbol { get { return E("NTSSymbol", FS.DimNTSTypeConstants.igDimNTSNone); } set { Write("NTSSymbol", value); } }
-        public string HoleCalloutSimple { get { return S("HoleCalloutSimple"); } set { Write("HoleCalloutSimple", value ?? ""); } }
-        public string HoleCalloutCounterbore { get { return S("HoleCalloutCounterbore"); } set { Write("HoleCalloutCounterbore", value ?? ""); } }
-        public string HoleCalloutCounterdrill { get { return S("HoleCalloutCounterdrill"); } set { Write("HoleCalloutCounterdrill", value ?? ""); } }
-        public string HoleCalloutCountersink { get { return S("HoleCalloutCountersink"); } set { Write("HoleCalloutCountersink", value ?? ""); } }
-        public bool LineConnect { get { return B("LineConnect"); } set { Write("LineConnect", value); } }
+        public string Name { get { return Get("Name"); } set { Set("Name", value ?? ""); } }
+        public double Height { get { return GetD("Height", 0.0035); } set { Set("Height", value); } }
+        public FS.DimTermTypeConstants TerminatorType { get { return GetE("TerminatorType", FS.DimTermTypeConstants.igDimFilledArrow); } set { Set("TerminatorType", value); } }
+        public FS.DimTermTypeConstants OriginTerminatorType { get { return GetE("OriginTerminatorType", FS.DimTermTypeConstants.igDimFilledArrow); } set { Set("OriginTerminatorType", value); } }
+        public FS.DimTermDisplayTypeConstants TerminatorDisplay { get { return GetE("TerminatorDisplay", FS.DimTermDisplayTypeConstants.igDimTermDisplayOriginAndEnd); } set { Set("TerminatorDisplay", value); } }
+        public FS.DimProjDisplayTypeConstants ProjectionLineDisplay { get { return GetE("ProjectionLineDisplay", FS.DimProjDisplayTypeConstants.igDimProjDisplayDefault); } set { Set("ProjectionLineDisplay", value); } }
+        public FS.DimProjDisplayTypeConstants ProjectionLineDisplayForIntersectionPoint { get { return GetE("ProjectionLineDisplayForIntersectionPoint", FS.DimProjDisplayTypeConstants.igDimProjNone); } set { Set("ProjectionLineDisplayForIntersectionPoint", value); } }
+        public FS.DimTextOrientationConstants TextOrientation { get { return GetE("TextOrientation", FS.DimTextOrientationConstants.igDimTextOrientHorizontal); } set { Set("TextOrientation", value); } }
+        public bool TextAutoFillBackground { get { return GetB("TextAutoFillBackground"); } set { Set("TextAutoFillBackground", value); } }
+        public bool AutoSuppressDiameter { get { return GetB("AutoSuppressDiameter"); } set { Set("AutoSuppressDiameter", value); } }
+        public bool SuppressSymmetricDiameterSymbol { get { return GetB("SuppressSymmetricDiameterSymbol"); } set { Set("SuppressSymmetricDiameterSymbol", value); } }
+        public FS.DimSymbolPositionConstants SymbolPosition { get { return GetE("SymbolPosition", FS.DimSymbolPositionConstants.igDimSymDefault); } set { Set("SymbolPosition", value); } }
+        public FS.DimNTSTypeConstants NTSSymbol { get { return GetE("NTSSymbol", FS.DimNTSTypeConstants.igDimNTSNone); } set { Set("NTSSymbol", value); } }
+        public string HoleCalloutSimple { get { return Get("HoleCalloutSimple"); } set { Set("HoleCalloutSimple", value ?? ""); } }
+        public string HoleCalloutCounterbore { get { return Get("HoleCalloutCounterbore"); } set { Set("HoleCalloutCounterbore", value ?? ""); } }
+        public string HoleCalloutCounterdrill { get { return Get("HoleCalloutCounterdrill"); } set { Set("HoleCalloutCounterdrill", value ?? ""); } }
+        public string HoleCalloutCountersink { get { return Get("HoleCalloutCountersink"); } set { Set("HoleCalloutCountersink", value ?? ""); } }
+        public bool LineConnect { get { return GetB("LineConnect"); } set { Set("LineConnect", value); } }
     }
 
     /// <summary>Graphic data of a dimension: its two terminators, taken from the dimension's line.</summary>
@@ -158,6 +156,6 @@ namespace SEStandIn
     /// <summary>The DimensionStyles of a document (its &lt;DimensionStyle&gt; elements).</summary>
     public partial class DimensionStyles : ObjectList<FS.DimensionStyle>, FS.DimensionStyles
     {
-        public DimensionStyles(XmlObject doc) : base(() => doc.Xml.Descendants("DimensionStyle").Select(x => XmlObject.For(doc.OwnerDocument, x) as FS.DimensionStyle).Where(s => s != null)) { }
+        public DimensionStyles(Document doc) : base(() => doc.Xml.Descendants("DimensionStyle").Select(x => XmlObject.For(doc, x) as FS.DimensionStyle).Where(s => s != null)) { }
     }
 }

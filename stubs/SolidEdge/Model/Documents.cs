@@ -43,16 +43,18 @@ namespace SEStandIn
             return OpenDocument(Filename, DocRelationAutoServer);
         }
 
+        /// <summary>The open document of that full path, or null.</summary>
+        internal Document Opened(string full) { return OpenDocs.FirstOrDefault(x => string.Equals(x.FullName, full, StringComparison.OrdinalIgnoreCase)); }
+
         public Document OpenDocument(string Filename, object DocRelationAutoServer = null)
         {
             string full = Document.Norm(Filename);
-            var doc = OpenDocs.FirstOrDefault(x => string.Equals(x.FullName, full, StringComparison.OrdinalIgnoreCase));
+            var doc = Opened(full);
             if (doc == null)
             {
                 doc = Document.Load(_app, full);
                 OpenDocs.Add(doc);
                 _app.Say("Opened " + full + " (" + doc.Type + ")");
-                _app.Events.RaiseAfterDocumentOpen(doc);
             }
             bool invisible = DocRelationAutoServer != null && !(DocRelationAutoServer is bool) && (Convert.ToInt32(DocRelationAutoServer) & 8) != 0;
             if (!invisible) _app.Activate(doc);
@@ -70,16 +72,11 @@ namespace SEStandIn
             else x = new XDocument(new XElement(root));
             var doc = Document.Create(_app, root, x, null);
             OpenDocs.Add(doc);
-            _app.Events.RaiseAfterNewDocumentOpen(doc);
             _app.Activate(doc);
             return doc;
         }
 
         public void Close() { foreach (var d in OpenDocs.ToList()) d.Close(false); }
-        public void CloseDocument(string Filename, object SaveChanges = null, object SaveAsFileName = null, object RouteWorkbook = null, object DoIdle = null)
-        {
-            ((Document)Item(Filename)).Close(SaveChanges, SaveAsFileName);
-        }
         public IEnumerator GetEnumerator() { return OpenDocs.ToList().GetEnumerator(); }
 
         internal void Closed(Document d)
@@ -94,13 +91,12 @@ namespace SEStandIn
     {
         protected Document(Application app, XDocument xdoc, string fullName) : base(null, xdoc.Root)
         {
-            App = app; XDoc = xdoc; _fullName = fullName;
+            App = app; _fullName = fullName;
             Prolog = "<?xml version=\"1.0\" encoding=\"utf-8\"?>\n"; Epilog = "\n";
             WindowObject = new Window(this);
         }
 
         public Application App { get; private set; }
-        public XDocument XDoc { get; private set; }
         public string Prolog { get; set; }
         public string Epilog { get; set; }
         public Window WindowObject { get; private set; }
@@ -161,7 +157,7 @@ namespace SEStandIn
         public Document ReferencedDocument(string file)
         {
             string full = Resolve(file);
-            var d = App.DocumentsList.OpenDocs.FirstOrDefault(x => string.Equals(x.FullName, full, StringComparison.OrdinalIgnoreCase));
+            var d = App.DocumentsList.Opened(full);
             if (d != null) return d;
             Document cached;
             if (!App.Loaded.TryGetValue(full, out cached)) { cached = Load(App, full); App.Loaded[full] = cached; }
@@ -213,6 +209,7 @@ namespace SEStandIn
         Variables _vars;
         public object Variables { get { return _vars ?? (_vars = new Variables(this)); } }
         public object UnitsOfMeasure { get { return new UnitsOfMeasure(); } }
+        public object DimensionStyles { get { return new DimensionStyles(this); } }
         public object Windows { get { return new ObjectList<Window>(() => new[] { WindowObject }); } }
 
         // ---------------------------------------------------------- save / close
@@ -235,7 +232,6 @@ namespace SEStandIn
 
         public void Close(object SaveChanges = null, object SaveAsFileName = null, object RouteWorkbook = null)
         {
-            App.Events.RaiseBeforeDocumentClose(this);
             if (SaveChanges is bool && (bool)SaveChanges)
             {
                 if (SaveAsFileName is string && ((string)SaveAsFileName).Length > 0) SaveAs((string)SaveAsFileName); else Save();
@@ -255,11 +251,8 @@ namespace SEStandIn
             SetPropertyValue("GlobalParameters", Convert.ToString(Parameter, Settings.Inv), Value);
         }
 
-        /// <summary>The elements of the document a person can pick (the host lists them).</summary>
-        public virtual IEnumerable<XmlObject> Elements() { return Enumerable.Empty<XmlObject>(); }
-
-        /// <summary>The model object of an element (by element name), or null.</summary>
-        public virtual XmlObject ObjectFor(XElement e) { return null; }
+        /// <summary>The elements of the document a person can pick (the host lists them): here the root's children but the property sets.</summary>
+        public virtual IEnumerable<XmlObject> Elements() { return Xml.Elements().Where(e => e.Name.LocalName != "PropertySets").Select(e => For(this, e)); }
     }
 
     public partial class Application
@@ -306,7 +299,7 @@ namespace SEStandIn
     {
         public Properties(Document doc, XElement xml) : base(doc, xml) { }
         public string Name { get { return Get("Name"); } }
-        IEnumerable<Property> All() { return Xml.Elements("Property").Select(x => XmlObject.Wrap(x, () => new Property(OwnerDocument, x))); }
+        IEnumerable<Property> All() { return Children<Property>("Property"); }
         public int Count { get { return All().Count(); } }
         public FW.Property Item(object Index)
         {
@@ -317,7 +310,7 @@ namespace SEStandIn
         {
             var x = new XElement("Property", new XAttribute("Name", Convert.ToString(Name)));
             Xml.Add(x);
-            var p = XmlObject.Wrap(x, () => new Property(OwnerDocument, x));
+            var p = (Property)For(OwnerDocument, x);
             p.Value = Value;
             OwnerDocument.Dirty = true;
             return p;
@@ -401,7 +394,6 @@ namespace SEStandIn
         public object Item(object Index) { return Items[Convert.ToInt32(Index) - 1]; }
         public void Add(object Dispatch) { if (!Items.Contains(Dispatch)) Items.Add(Dispatch); }
         public void Remove(object Index) { Items.RemoveAt(Convert.ToInt32(Index) - 1); }
-        public void RemoveAll() { Items.Clear(); }
         /// <summary>A pick selects just that element.</summary>
         public void Select(object o) { Items.Clear(); if (o != null) Items.Add(o); }
         public IEnumerator GetEnumerator() { return Items.ToList().GetEnumerator(); }
@@ -416,7 +408,7 @@ namespace SEStandIn
         IEnumerable<Variable> All()
         {
             var e = _doc.Xml.Element("Variables");
-            return e == null ? Enumerable.Empty<Variable>() : e.Elements("Variable").Select(x => XmlObject.Wrap(x, () => new Variable(_doc, x)));
+            return e == null ? Enumerable.Empty<Variable>() : e.Elements("Variable").Select(x => (Variable)XmlObject.For(_doc, x));
         }
         public int Count { get { return All().Count(); } }
         public object Item(object Index) { return new ObjectList<Variable>(All).Item(Index); }
@@ -428,7 +420,7 @@ namespace SEStandIn
             var x = new XElement("Variable", new XAttribute("Name", pName), new XAttribute("Formula", pFormula ?? ""));
             if (UnitsType != null) x.SetAttributeValue("UnitsType", UnitsType);
             root.Add(x); _doc.Dirty = true;
-            return XmlObject.Wrap(x, () => new Variable(_doc, x));
+            return XmlObject.For(_doc, x);
         }
         public IEnumerator GetEnumerator() { return All().ToList().GetEnumerator(); }
     }
@@ -443,7 +435,6 @@ namespace SEStandIn
         public string ExposeName { get { return Get("ExposeName"); } set { Set("ExposeName", value); } }
         public int UnitsType { get { return GetI("UnitsType", 1); } }
         public void SetComment(string Comment) { Set("Comment", Comment); }
-        public string GetComment() { return Get("Comment"); }
     }
 
     public partial class UnitsOfMeasure : FW.UnitsOfMeasure

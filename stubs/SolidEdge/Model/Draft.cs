@@ -31,15 +31,21 @@ namespace SEStandIn
         /// <summary>The model object of element &lt;X&gt;: class SEStandIn.X with a (Document, XElement) constructor, else a plain XmlObject.</summary>
         public static XmlObject For(Document doc, XElement e)
         {
-            if (e == null) return null;
-            var t = typeof(XmlObject).Assembly.GetType("SEStandIn." + e.Name.LocalName, false);
-            var ctor = t != null && typeof(XmlObject).IsAssignableFrom(t) ? t.GetConstructor(new[] { typeof(Document), typeof(XElement) }) : null;
-            var box = e.Annotation<ForBox>();
-            if (box == null) { box = new ForBox(); e.AddAnnotation(box); }
-            if (box.Obj == null) box.Obj = ctor != null ? (XmlObject)ctor.Invoke(new object[] { doc, e }) : new XmlObject(doc, e);
-            return box.Obj;
+            return Wrap(e, () =>
+            {
+                var t = typeof(XmlObject).Assembly.GetType("SEStandIn." + e.Name.LocalName, false);
+                var ctor = t != null && typeof(XmlObject).IsAssignableFrom(t) ? t.GetConstructor(new[] { typeof(Document), typeof(XElement) }) : null;
+                return ctor != null ? (XmlObject)ctor.Invoke(new object[] { doc, e }) : new XmlObject(doc, e);
+            });
         }
-        class ForBox { public XmlObject Obj; }
+
+        /// <summary>A new child element &lt;kind Name="kind + number"&gt; (numbered over all below), as its model object.</summary>
+        public XmlObject AddNumbered(string kind)
+        {
+            var x = new XElement(kind, new XAttribute("Name", kind + (Xml.Descendants(kind).Count() + 1)));
+            Xml.Add(x);
+            return For(OwnerDocument, x);
+        }
 
         /// <summary>Model objects of the child elements named name.</summary>
         public IEnumerable<T> Children<T>(string name) where T : class
@@ -91,8 +97,6 @@ namespace SEStandIn
         public D.SheetSectionTypeConstants ActiveSectionType { get; set; }
         public D.SheetGroups SheetGroups { get { return new SheetGroups(this); } }
         public D.ModelLinks ModelLinks { get { return new ModelLinks(this); } }
-        public object DimensionStyles { get { return new DimensionStyles(this); } }
-        public object TextStyles { get { return new ObjectList<XmlObject>(() => Children<XmlObject>("TextStyle")); } }
         /// <summary>Layers of the active sheet.</summary>
         public object Layers { get { var s = ActiveSheet as Sheet; return s == null ? null : s.Layers; } }
 
@@ -103,7 +107,6 @@ namespace SEStandIn
             if (s == null) return Enumerable.Empty<XmlObject>();
             return s.Xml.Descendants().Where(e => e.Name.LocalName != "Layer" && e.Name.LocalName != "DimStyle").Select(e => For(this, e));
         }
-        public override XmlObject ObjectFor(XElement e) { return For(this, e); }
     }
 
     [System.Reflection.DefaultMember("Item")]
@@ -148,7 +151,7 @@ namespace SEStandIn
         {
             var sec = _d.SectionOf(SectionType);
             sec.Attach();
-            var x = new XElement("Sheet", new XAttribute("Name", Name), new XAttribute("Key", "K" + Guid.NewGuid().ToString("N").Substring(0, 8)));
+            var x = new XElement("Sheet", new XAttribute("Name", Name), new XAttribute("Key", Sheet.NewKey()));
             var before = SheetToInsertBefore as Sheet; var after = SheetToInsertAfter as Sheet;
             if (before != null && before.Xml.Parent == sec.Xml) before.Xml.AddBeforeSelf(x);
             else if (after != null && after.Xml.Parent == sec.Xml) after.Xml.AddAfterSelf(x);
@@ -165,7 +168,8 @@ namespace SEStandIn
 
         string _key;
         /// <summary>Attribute Key, else a key made once for this run (not written).</summary>
-        public string Key { get { return Get("Key", null) ?? (_key ?? (_key = "K" + Guid.NewGuid().ToString("N").Substring(0, 8))); } }
+        public string Key { get { return Get("Key", null) ?? (_key ?? (_key = NewKey())); } }
+        internal static string NewKey() { return "K" + Guid.NewGuid().ToString("N").Substring(0, 8); }
         public string Name { get { return Get("Name"); } set { KeepBackgroundReferences(value); Set("Name", value); } } // (DraftBackground.cs)
         public int Index { get { return Draft.AllSheets.ToList().IndexOf(this) + 1; } }
         public D.SheetSectionTypeConstants SectionType
@@ -174,7 +178,7 @@ namespace SEStandIn
         }
         public D.SheetSetup SheetSetup { get { return this; } }
         public D.Section Section { get { return Xml.Parent == null ? null : (Section)For(OwnerDocument, Xml.Parent); } }
-        public D.SheetGroup SheetGroup { get { return new SheetGroup(Draft, (Section)Section); } }
+        public D.SheetGroup SheetGroup { get { return new SheetGroup((Section)Section); } }
 
         /// <summary>A working sheet's background: the background-section sheet named by attribute Background.</summary>
         public D.Sheet Background
@@ -231,14 +235,14 @@ namespace SEStandIn
 
     public partial class SheetGroups : ObjectList<D.SheetGroup>, D.SheetGroups
     {
-        public SheetGroups(DraftDocument d) : base(() => d.Xml.Elements("Section").Select(s => (D.SheetGroup)new SheetGroup(d, (Section)XmlObject.For(d, s)))) { }
+        public SheetGroups(DraftDocument d) : base(() => d.Xml.Elements("Section").Select(s => (D.SheetGroup)new SheetGroup((Section)XmlObject.For(d, s)))) { }
     }
 
     /// <summary>One group per section (Key "SheetGroup_" + section type).</summary>
     public partial class SheetGroup : D.SheetGroup
     {
         readonly Section _s;
-        public SheetGroup(DraftDocument d, Section s) { _s = s; }
+        public SheetGroup(Section s) { _s = s; }
         public string Key { get { return "SheetGroup_" + (_s == null ? "" : _s.Type.ToString()); } }
         public string Name { get { return Key; } set { } }
         public override bool Equals(object obj) { var o = obj as SheetGroup; return o != null && o.Key == Key; }
@@ -363,9 +367,7 @@ namespace SEStandIn
         public TextBoxes(XmlObject owner) : base(() => owner.Children<FS.TextBox>("TextBox")) { _owner = owner; }
         public FS.TextBox AddByTwoPoints(double x1, double y1, double z1, double x2, double y2, double z2)
         {
-            var x = new XElement("TextBox", new XAttribute("Name", "TextBox" + (_owner.Xml.Descendants("TextBox").Count() + 1)));
-            _owner.Xml.Add(x);
-            var t = (TextBox)XmlObject.For(_owner.OwnerDocument, x);
+            var t = (TextBox)_owner.AddNumbered("TextBox");
             t.SetOrigin(Math.Min(x1, x2), Math.Max(y1, y2), z1);
             t.Width = Math.Abs(x2 - x1); t.Height = Math.Abs(y2 - y1);
             return t;
@@ -395,9 +397,7 @@ namespace SEStandIn
         public Balloons(XmlObject owner) : base(() => owner.Children<FS.Balloon>("Balloon")) { _owner = owner; }
         public FS.Balloon Add(double x, double y, double z)
         {
-            var e = new XElement("Balloon", new XAttribute("Name", "Balloon" + (_owner.Xml.Descendants("Balloon").Count() + 1)));
-            _owner.Xml.Add(e);
-            var b = (Balloon)XmlObject.For(_owner.OwnerDocument, e);
+            var b = (Balloon)_owner.AddNumbered("Balloon");
             b.SetKeyPoint(0, x, y, z);
             return b;
         }

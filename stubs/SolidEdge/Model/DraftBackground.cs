@@ -14,28 +14,26 @@ using FS = SolidEdgeFrameworkSupport_VALRETIA;
 namespace SEStandIn
 {
     /// <summary>The attribute sets of one element: its &lt;AttributeSet SetName=".."&gt; children.</summary>
-    [System.Reflection.DefaultMember("Item")]
-    public partial class AttributeSets : FW.AttributeSets
+    public partial class AttributeSets : ObjectList<FW.AttributeSet>, FW.AttributeSets
     {
         readonly XmlObject _owner;
-        public AttributeSets(XmlObject owner) { _owner = owner; }
-        IEnumerable<AttributeSet> All() { return _owner.Xml.Elements("AttributeSet").Select(x => XmlObject.Wrap(x, () => new AttributeSet(_owner.OwnerDocument, x))); }
-        public int Count { get { return All().Count(); } }
-        public FW.AttributeSet Item(object Index)
+        public AttributeSets(XmlObject owner) : base(() => owner.Children<FW.AttributeSet>("AttributeSet")) { _owner = owner; }
+        IEnumerable<AttributeSet> All() { return _owner.Children<AttributeSet>("AttributeSet"); }
+        /// <summary>By 1-based index, or by the exact set name.</summary>
+        public new FW.AttributeSet Item(object Index)
         {
             if (Index is string) return All().FirstOrDefault(s => s.SetName == (string)Index) ?? throw new ArgumentException("No attribute set " + Index);
-            return All().ElementAt(Convert.ToInt32(Index) - 1);
+            return base.Item(Index);
         }
         public FW.AttributeSet Add(string Name)
         {
             var x = new XElement("AttributeSet", new XAttribute("SetName", Name));
             _owner.Xml.Add(x);
             _owner.OwnerDocument.Dirty = true;
-            return XmlObject.Wrap(x, () => new AttributeSet(_owner.OwnerDocument, x));
+            return (AttributeSet)XmlObject.For(_owner.OwnerDocument, x);
         }
         public bool IsAttributeSetPresent(string Name) { return All().Any(s => s.SetName == Name); }
         public void Remove(string Name) { foreach (var s in All().Where(s => s.SetName == Name).ToList()) s.Xml.Remove(); _owner.OwnerDocument.Dirty = true; }
-        public IEnumerator GetEnumerator() { return All().ToList().GetEnumerator(); }
     }
 
     /// <summary>&lt;AttributeSet SetName="PBUTBTInfo" TemplateName="Title" /&gt;: each XML attribute but SetName is one attribute.</summary>

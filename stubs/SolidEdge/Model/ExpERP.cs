@@ -31,7 +31,8 @@ namespace SEStandIn
             out object CenterOfGravity, out object CenterOfVolume, out object GlobalMomentsOfInteria, out object PrincipalMomentsOfInteria,
             out object PrincipalAxes, out object RadiiOfGyration, out double RelativeAccuracyAchieved)
         {
-            PhysicalValues.Read(_d, out Status, out Density, out Volume, out Mass);
+            Status = _d.Xml.Attribute("Mass") == null ? 0 : 1;
+            Mass = _d.GetD("Mass"); Density = _d.GetD("Density"); Volume = _d.GetD("Volume");
             Accuracy = 0.99; Area = 0; RelativeAccuracyAchieved = 0.99;
             CenterOfGravity = new double[3]; CenterOfVolume = new double[3]; GlobalMomentsOfInteria = new double[6];
             PrincipalMomentsOfInteria = new double[3]; PrincipalAxes = new double[9]; RadiiOfGyration = new double[3];
@@ -40,25 +41,13 @@ namespace SEStandIn
 
     public partial class AssemblyDocument
     {
+        /// <summary>The same values as a part's design body, from the assembly's own root attributes.</summary>
         public void GetPhysicalProperties(out int Status, out double Density, out double Accuracy, out double Volume, out double Area, out double Mass,
             out object CenterOfGravity, out object CenterOfVolume, out object GlobalMomentsOfInteria, out object PrincipalMomentsOfInteria,
             out object PrincipalAxes, out object RadiiOfGyration, out double RelativeAccuracyAchieved)
         {
-            PhysicalValues.Read(this, out Status, out Density, out Volume, out Mass);
-            Accuracy = 0.99; Area = 0; RelativeAccuracyAchieved = 0.99;
-            CenterOfGravity = new double[3]; CenterOfVolume = new double[3]; GlobalMomentsOfInteria = new double[6];
-            PrincipalMomentsOfInteria = new double[3]; PrincipalAxes = new double[9]; RadiiOfGyration = new double[3];
-        }
-    }
-
-    static class PhysicalValues
-    {
-        public static void Read(Document d, out int status, out double density, out double volume, out double mass)
-        {
-            status = d.Xml.Attribute("Mass") == null ? 0 : 1;
-            mass = d.GetD("Mass");
-            density = d.GetD("Density");
-            volume = d.GetD("Volume");
+            new Model(this).GetPhysicalProperties(out Status, out Density, out Accuracy, out Volume, out Area, out Mass, out CenterOfGravity, out CenterOfVolume,
+                out GlobalMomentsOfInteria, out PrincipalMomentsOfInteria, out PrincipalAxes, out RadiiOfGyration, out RelativeAccuracyAchieved);
         }
     }
 }

@@ -74,7 +74,9 @@ namespace SEStandIn
         }
         class WrapperBox { public Dictionary<Type, object> ByType = new Dictionary<Type, object>(); }
 
-        public string Get(string name, string def = "")
+        /// <summary>The attribute name (def when it is missing); every Get*/Set goes through Get, so a class
+        /// that keeps its values elsewhere (DimStyle) overrides Get and Set only.</summary>
+        public virtual string Get(string name, string def = "")
         {
             var a = Xml.Attribute(name);
             return a == null ? def : a.Value;
@@ -109,12 +111,18 @@ namespace SEStandIn
         }
 
         /// <summary>Writes the attribute only when the value changes (so the file stays as it was).</summary>
-        public void Set(string name, object value)
+        public virtual void Set(string name, object value)
         {
-            string s = value == null ? null : Convert.ToString(value is bool ? ((bool)value ? "true" : "false") : value, Settings.Inv);
+            string s = AttributeText(value);
             if (Get(name, null) == s) return;
             Xml.SetAttributeValue(name, s);
             if (OwnerDocument != null) OwnerDocument.Dirty = true;
+        }
+
+        /// <summary>A value as an attribute text: invariant culture, booleans as true/false.</summary>
+        protected static string AttributeText(object value)
+        {
+            return value == null ? null : Convert.ToString(value is bool ? ((bool)value ? "true" : "false") : value, Settings.Inv);
         }
 
         /// <summary>Name used by Item("name") of a collection.</summary>
