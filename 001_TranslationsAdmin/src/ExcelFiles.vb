@@ -68,7 +68,9 @@ Namespace Global.VALRETIA.Office.Excel
             Dim ds As New DataSet()
             Using doc As SpreadsheetDocument = SpreadsheetDocument.Open(excelFilename, False)
                 Dim wbPart As WorkbookPart = doc.WorkbookPart
-                Dim sst As SharedStringTablePart = wbPart.SharedStringTablePart
+                ' the shared strings, read once: a shared-string cell holds an index into them
+                Dim sst As List(Of String) = Nothing
+                If wbPart.SharedStringTablePart IsNot Nothing Then sst = wbPart.SharedStringTablePart.SharedStringTable.Select(Function(s) s.InnerText).ToList()
                 For Each sh As Sheet In wbPart.Workbook.Sheets.Elements(Of Sheet)()
                     Dim wsPart As WorksheetPart = CType(wbPart.GetPartById(sh.Id.Value), WorksheetPart)
                     Dim rows As New Dictionary(Of Integer, Dictionary(Of Integer, String))
@@ -108,13 +110,13 @@ Namespace Global.VALRETIA.Office.Excel
             Return ds
         End Function
 
-        Private Shared Function CellText(ByVal c As Cell, ByVal sst As SharedStringTablePart) As String
+        Private Shared Function CellText(ByVal c As Cell, ByVal sst As List(Of String)) As String
             If c.DataType IsNot Nothing AndAlso c.DataType.Value = CellValues.InlineString Then
                 Return If(c.InlineString Is Nothing, "", c.InlineString.InnerText)
             End If
             Dim raw As String = If(c.CellValue Is Nothing, "", c.CellValue.Text)
             If c.DataType IsNot Nothing AndAlso c.DataType.Value = CellValues.SharedString AndAlso sst IsNot Nothing Then
-                Return sst.SharedStringTable.ElementAt(Integer.Parse(raw)).InnerText
+                Return sst(Integer.Parse(raw))
             End If
             Return raw
         End Function

@@ -149,10 +149,7 @@ Public Class BehaviorHandler
                 Dim ignored As Integer = 0
                 closing = _ToolCmdBehavior.SwitchFunction(Me, 0, ignored)
             End If
-            _CurrentStep = 0
-            _IsActive = False
-            _IsInitialized = False
-            If _Parent.CmdDefinition.DoDialog Or _Parent.CmdDefinition.DoCommandBar Then _Parent.FormSwitchDisplay(False)
+            EndSequence()
             Return closing
         End If
 
@@ -167,15 +164,22 @@ Public Class BehaviorHandler
         End If
 
         If r = EStateResult.Terminate Then
-            _IsActive = False
-            _IsInitialized = False
-            _CurrentStep = 0
-            If _Parent.CmdDefinition.DoDialog Or _Parent.CmdDefinition.DoCommandBar Then _Parent.FormSwitchDisplay(False)
+            EndSequence()
             If _Parent.IsStarted Then _Parent.TerminateCommand()
         ElseIf _Parent.CmdDefinition.DoDialog Or _Parent.CmdDefinition.DoCommandBar Then
             _Parent.FormSwitchDisplay(Not FormHiddenBySteps)
         End If
         Return r
     End Function
+
+    ''' <summary>
+    ''' Back to step 0, inactive; the command's forms are hidden.
+    ''' </summary>
+    Private Sub EndSequence()
+        _CurrentStep = 0
+        _IsActive = False
+        _IsInitialized = False
+        If _Parent.CmdDefinition.DoDialog Or _Parent.CmdDefinition.DoCommandBar Then _Parent.FormSwitchDisplay(False)
+    End Sub
 
 End Class

@@ -54,14 +54,12 @@ Public Class CommandBar
     Public Property ElementDisabledColor As Color = SystemColors.Control
 
     ''' <summary>
-    ''' A language key in the tool's language; a text that is no key comes back as it is.
+    ''' A language key in the tool's language; a text that is no key comes back as it is (NLS).
     ''' </summary>
     Public Function Translate(ByVal key As String) As String
         Dim rc As Integer = 0
         If _Parent Is Nothing OrElse _Parent.ToolNls Is Nothing OrElse String.IsNullOrEmpty(key) Then Return key
-        Dim text As String = _Parent.ToolNls.GetNLString(key, rc)
-        If rc <> 0 Then Return key
-        Return text
+        Return _Parent.ToolNls.GetNLString(key, rc)
     End Function
 
     ''' <summary>

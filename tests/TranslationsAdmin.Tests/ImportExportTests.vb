@@ -1,4 +1,6 @@
 Imports TranslationsAdmin
+Imports DocumentFormat.OpenXml.Packaging
+Imports Xl = DocumentFormat.OpenXml.Spreadsheet
 
 ''' <summary>
 ''' The import merge into a store and the export of a category to a workbook read back.
@@ -86,6 +88,33 @@ Public Class ImportExportTests
         Assert.Equal("", weight("DE"))
         Assert.Equal("Weight", weight("EN"))
     End Sub
+
+    <Fact>
+    Public Sub Import_ReadsSharedStringCells()
+        ' Excel keeps the cell texts in the workbook's shared string table; a cell holds an index into it
+        Dim file As String = Path.Combine(Folder, "shared.xlsx")
+        Using doc = SpreadsheetDocument.Create(file, DocumentFormat.OpenXml.SpreadsheetDocumentType.Workbook)
+            Dim wb = doc.AddWorkbookPart()
+            wb.Workbook = New Xl.Workbook()
+            wb.AddNewPart(Of SharedStringTablePart)().SharedStringTable =
+                New Xl.SharedStringTable({"Keyword", "EN", "Hatch", "Hatching"}.Select(Function(t) New Xl.SharedStringItem(New Xl.Text(t))))
+            Dim ws = wb.AddNewPart(Of WorksheetPart)()
+            ws.Worksheet = New Xl.Worksheet(New Xl.SheetData(
+                New Xl.Row(SharedCell("A1", 0), SharedCell("B1", 1)) With {.RowIndex = 1UI},
+                New Xl.Row(SharedCell("A2", 2), SharedCell("B2", 3)) With {.RowIndex = 2UI}))
+            wb.Workbook.AppendChild(New Xl.Sheets(New Xl.Sheet With {.Id = wb.GetIdOfPart(ws), .SheetId = 1UI, .Name = "LAYERS"}))
+        End Using
+
+        Dim dt = ImportExport.ImportExcelFileToDataset(file, 1, 2).Tables("LAYERS")
+        Assert.Equal({"Keyword", "EN"}, dt.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray)
+        Dim row = Assert.Single(dt.Rows.Cast(Of DataRow))
+        Assert.Equal("Hatch", row("Keyword"))
+        Assert.Equal("Hatching", row("EN"))
+    End Sub
+
+    Private Shared Function SharedCell(reference As String, index As Integer) As Xl.Cell
+        Return New Xl.Cell(New Xl.CellValue(index.ToString())) With {.CellReference = reference, .DataType = Xl.CellValues.SharedString}
+    End Function
 
     <Fact>
     Public Sub Import_RejectsDataRowNotBelowHeader()

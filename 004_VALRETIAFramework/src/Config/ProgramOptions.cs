@@ -299,10 +299,6 @@ namespace VALRETIA.Framework.Config
 
         private static TypeConverter TextConverter(Type type)
         {
-            if (type == typeof(string))
-            {
-                return null;
-            }
             TypeConverter converter = TypeDescriptor.GetConverter(type);
             if (converter != null && converter.CanConvertTo(typeof(string)) && converter.CanConvertFrom(typeof(string)))
             {
@@ -330,11 +326,7 @@ namespace VALRETIA.Framework.Config
                 }
                 XmlElement propNode = node.OwnerDocument.CreateElement(prop.Name);
                 TypeConverter converter = TextConverter(prop.PropertyType);
-                if (prop.PropertyType == typeof(string))
-                {
-                    propNode.InnerText = (string)value;
-                }
-                else if (converter != null)
+                if (converter != null)
                 {
                     propNode.InnerText = converter.ConvertToInvariantString(value);
                 }
@@ -374,11 +366,7 @@ namespace VALRETIA.Framework.Config
                 {
                     object value;
                     TypeConverter converter = TextConverter(prop.PropertyType);
-                    if (prop.PropertyType == typeof(string))
-                    {
-                        value = propNode.InnerText;
-                    }
-                    else if (converter != null)
+                    if (converter != null)
                     {
                         value = converter.ConvertFromInvariantString(propNode.InnerText);
                     }
