@@ -34,20 +34,12 @@ Public Class DimEditTests
 
     <Fact>
     Public Sub UnknownFunctionShowsTheCodesMessage()
-        Dim Message As String = Nothing
-        Dim Closer As New Windows.Forms.Timer With {.Interval = 100}
-        AddHandler Closer.Tick, Sub()
-                                    Dim Box = Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm")
-                                    If Box Is Nothing Then Return
-                                    Closer.Stop()
-                                    Message = CStr(Box.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(Box))   ' Mono's message box
-                                    Box.Close()
-                                End Sub
-        Closer.Start()
-        Dim L1 = Dimension("L1")
-        Assert.False(SetDim(F.Dummy1102, L1))        ' a code SetDim has no case for
-        Assert.Equal("Wat is?", Message)
-        Assert.Equal("", L1.PrefixString)
+        Using Boxes As New MessageBoxWatcher
+            Dim L1 = Dimension("L1")
+            Assert.False(SetDim(F.Dummy1102, L1))        ' a code SetDim has no case for
+            Assert.Equal("Wat is?", Boxes.Messages.FirstOrDefault())
+            Assert.Equal("", L1.PrefixString)
+        End Using
     End Sub
 
     <Fact>

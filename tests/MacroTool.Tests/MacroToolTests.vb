@@ -86,20 +86,12 @@ Public Class MacroToolTests
     <Fact>
     Public Sub AnIdWithoutTextsIsReportedAndFailsTheInitialization()
         WritePreferences({"Cmd1", "Cmd9"}, {_Program, _Program}, {"SEDraft,Cmd1,Cmd9"})
-        Dim Message As String = Nothing
-        Dim Closer As New Windows.Forms.Timer With {.Interval = 100}
-        AddHandler Closer.Tick, Sub()
-                                    Dim Box = Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm")
-                                    If Box Is Nothing Then Return
-                                    Closer.Stop()
-                                    Message = CStr(Box.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(Box))   ' Mono's message box
-                                    Box.Close()
-                                End Sub
-        Closer.Start()
-        Dim Tool As IPBUTool = New VALRETIA.SETool.MacroTool.VALRETIATool
-        Assert.False(Tool.InitializeToolEx("en-US", CObj(New SEStandIn.Application), _Dir))
-        Assert.Contains("Key: Cmd9.CmdText not found", Message)
-        Assert.Equal("Message", Tool.GetCommandText(0))
+        Using Boxes As New MessageBoxWatcher
+            Dim Tool As IPBUTool = New VALRETIA.SETool.MacroTool.VALRETIATool
+            Assert.False(Tool.InitializeToolEx("en-US", CObj(New SEStandIn.Application), _Dir))
+            Assert.Contains("Key: Cmd9.CmdText not found", Boxes.Messages.FirstOrDefault())
+            Assert.Equal("Message", Tool.GetCommandText(0))
+        End Using
     End Sub
 
     <Fact>

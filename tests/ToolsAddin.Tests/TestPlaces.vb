@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports Microsoft.Win32
 
@@ -70,25 +69,10 @@ Friend Module TestPlaces
     ''' Runs action and reads and closes every message box it opens; returns their texts.
     ''' </summary>
     Friend Function CaptureMessageBoxes(action As Action) As List(Of String)
-        Dim texts As New List(Of String)
-        Dim timer As New System.Windows.Forms.Timer With {.Interval = 100}
-        AddHandler timer.Tick, Sub(s, e)
-                                   For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                                       If f.GetType().Name = "MessageBoxForm" Then
-                                           Dim fi As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
-                                           texts.Add(If(fi Is Nothing, f.Text, CStr(fi.GetValue(f))))
-                                           f.Close()
-                                       End If
-                                   Next
-                               End Sub
-        timer.Start()
-        Try
+        Using boxes As New MessageBoxWatcher
             action()
-        Finally
-            timer.Stop()
-            timer.Dispose()
-        End Try
-        Return texts
+            Return boxes.Messages
+        End Using
     End Function
 
 End Module
