@@ -452,6 +452,7 @@ Friend Class SETransferElement
             If Not found Then
                 _Logger.WarnFormat("Property {0} not defined in Custom properties", Field.SourceNameString)
                 FieldData.InValue = Field.SourceDefault
+                FieldData.OutValue = Field.SourceDefault
             End If
         End If
     End Sub
