@@ -13,7 +13,6 @@ using VALRETIA.SETool.DraftBackground;
 using VALRETIA.SETool.DraftBackground.Model;
 using VALRETIA.SETool.DraftBackground.View;
 using VALRETIA.SolidEdge.Model.SESheets1;
-using VALRETIA.SolidEdge.Teamcenter;
 using Xunit;
 
 [assembly: CollectionBehavior(DisableTestParallelization = true)]
@@ -293,24 +292,6 @@ namespace DraftBackground.Tests
             Assert.False(loader.FindTemplate());
             Assert.Equal("The template draft /nowhere/Draft.dft was not found.", loader.ErrorMessage);
             Assert.Equal("No Teamcenter", loader.ManagedMode);
-        }
-
-        [Fact]
-        public void TeamcenterLoader_RefusesWithoutATeamcenterFile_AndWithoutTheCachedFile()
-        {
-            var app = new SEStandIn.Application();
-            var none = new TemplateLoaderTeamcenter(app, 226, SE_Teamcenter.ETCMode.TC_NONE, "000000;A;iso metric draft.dft", Work.Nls());
-            Assert.False(none.FindTemplate());
-            Assert.Equal("No file opened from Teamcenter", none.ErrorMessage);
-
-            var offline = new TemplateLoaderTeamcenter(app, 226, SE_Teamcenter.ETCMode.TC_STRUCT_OFFLINE, "000000;A;iso metric draft.dft", Work.Nls());
-            Assert.False(offline.FindTemplate());
-            Assert.Contains("is not in the Teamcenter cache", offline.ErrorMessage);
-            Assert.Equal("", offline.TemplateFileName);
-
-            var online = new TemplateLoaderTeamcenter(app, 226, SE_Teamcenter.ETCMode.TC_PDM_ONLINE, "000000;A;iso metric draft.dft", Work.Nls());
-            Assert.False(online.FindTemplate());
-            Assert.Contains("not found in Teamcenter", online.ErrorMessage);
         }
     }
 

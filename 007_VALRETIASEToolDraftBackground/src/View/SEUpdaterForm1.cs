@@ -242,6 +242,7 @@ namespace VALRETIA.SETool.DraftBackground.View
                 {
                     MessageBox.Show(Updater.ErrorMessage, _ToolCommandHandler.CmdDefinition.CommandText);
                 }
+                _Replaces = new List<IReplaceInfo>();
                 return;
             }
 
