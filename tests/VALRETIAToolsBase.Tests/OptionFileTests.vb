@@ -33,6 +33,24 @@ Public Class TestGlobalOptions
     End Sub
 End Class
 
+Public Class TestPrivateOptions
+    Public Property ToolForm1Left As Integer
+    Public Property ToolForm1Top As Integer
+End Class
+
+Public Class TestOptions
+    Inherits ToolOptions
+
+    Public Sub New(ByVal privatePath As String, ByVal globalPath As String)
+        MyBase.New(privatePath, globalPath, "TestTool")
+        PrivateConfig = New TestPrivateOptions
+        _Options.AddPrivateOption(PrivateConfig)
+        _Options.InitializePrivate()
+    End Sub
+
+    Public Property PrivateConfig As TestPrivateOptions
+End Class
+
 Public Class GlobalTestOptions
     Inherits ToolOptions
 
