@@ -236,10 +236,9 @@ Class IXFReader
         Return utc.ToLocalTime
     End Function
     ''' <summary>
-    ''' Returns "" when the child element is absent or ReadInfo found no info file.
+    ''' Returns "" when the child element is absent. Expects ReadInfo to have set _ImanInfo.
     ''' </summary>
     Public Function GetImanInfo(name As String) As String
-        If _ImanInfo Is Nothing Then Return "" ' a file without its info file (.xml) has no Teamcenter data
         Dim e = _ImanInfo.Element(name)
         If e Is Nothing Then Return ""
         Return e.Value

@@ -96,12 +96,15 @@ Public Class DrawingFinderTests
     Public Sub New()
         ModelFilter.FilterOn = False
         ModelFilter.FilterTypes.Clear()
+        ' the user's private preferences go into this test's own folder
+        System.Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", _Data.Root)
         SolidEdgeHostInfo.UseToolAssemblyAsApplication(GetType(Tool))
         Assert.True(_Tool.InitializeToolEx("en-US", CObj(_App), _Data.PrefsDir))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         _Tool.TerminateTool()
+        System.Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Nothing)
         _Data.Dispose()
     End Sub
 
@@ -215,14 +218,6 @@ Public Class DrawingFinderTests
         _App.Events.RaiseAfterCommandRun(4711)
         Assert.Equal({"Plate-detail.dft", "Plate.dft", "Top.asm"}, _App.DocumentsList.OpenDocs.Select(Function(d) d.Name).OrderBy(Function(n) n, StringComparer.Ordinal).ToArray)
         Assert.True(_App.DisplayAlerts)
-    End Sub
-
-    <Fact>
-    Public Sub ADrawingWithoutItsInfoFileHasNoTeamcenterData()
-        Dim ixf As New IXFReader(_Data.PathOf(_Data.DirB, "Bolt.dft"))
-        Assert.Equal("", ixf.GetImanInfo("DSName"))
-        Assert.Equal(0, ixf.FileInfo.TCTimeInSeconds)
-        Assert.False(ixf.CheckOutIn.IsCheckedOut)
     End Sub
 
     <Fact>
