@@ -103,6 +103,26 @@ Module PredefinedPräfixOrSuffix_1100
                 Return False
         End Select
 
+        If type = DimTypeConstants.igAngularDimension Then
+            selectedDim.PrefixString = String.Format(PrefixFormatAng, Multi, selectedDim.Value / Multi * 180 / Math.PI)
+            selectedDim.SuffixString = Suffix
+            If selectedDim.DisplayType = DimDispTypeConstants.igDimDispBasic Then selectedDim.DisplayType = DimDispTypeConstants.igDimDispNormal
+
+        ElseIf type = DimTypeConstants.igLinearDimension Then
+            selectedDim.PrefixString = String.Format(PrefixFormat, Multi, selectedDim.Value * 1000 / Multi)
+            selectedDim.SuffixString = Suffix
+            If selectedDim.DisplayType = DimDispTypeConstants.igDimDispBasic Then selectedDim.DisplayType = DimDispTypeConstants.igDimDispNormal
+
+        ElseIf (type = DimTypeConstants.igRadialDimension) Or
+                    (type = DimTypeConstants.igDiameterDimension) Or
+                    (type = DimTypeConstants.igSphericalDiameterDimension) Then
+
+            selectedDim.PrefixString = Prefix
+            If selectedDim.DisplayType = DimDispTypeConstants.igDimDispBasic Then selectedDim.DisplayType = DimDispTypeConstants.igDimDispNormal
+
+        Else
+            Return False
+        End If
         Return True
 
     End Function

@@ -3,7 +3,7 @@ Namespace Common
     ''' <summary>
     ''' Command line switches of the licence command, written for this build from its calls in
     ''' LicenseTool.Main. A switch is given as -x or --long; one that takes a value (flag
-    ''' FLAG_VALUE) reads the next argument, or the text after "=" or ":" (-f=x, --filename:x).
+    ''' FLAG_VALUE) reads the next argument.
     ''' Parse calls each given switch's action with the parser and the value ("" for plain
     ''' switches). Unknown arguments go to UnknownCommands; a value switch without its value goes to
     ''' MissingRequiredCommands.
@@ -12,8 +12,6 @@ Namespace Common
 
         ''' <summary>The switch takes a value</summary>
         Public Const FLAG_VALUE As Integer = 1
-        ''' <summary>Marks the help switch; parsing treats it as a plain switch, its action shows the help</summary>
-        Public Const FLAG_HELP As Integer = 4
 
         Private Class ArgumentInfo
             Public ShortName As String
@@ -77,21 +75,14 @@ Namespace Common
                 ElseIf Token.StartsWith("-") AndAlso Token.Length > 1 Then
                     Name = Token.Substring(1)
                 End If
-                If Name IsNot Nothing Then
-                    Dim Sep As Integer = Name.IndexOfAny({"="c, ":"c})
-                    If Sep > 0 Then
-                        Value = Name.Substring(Sep + 1)
-                        Name = Name.Substring(0, Sep)
-                    End If
-                    Info = FindArgument(Name, Token.StartsWith("--"))
-                End If
+                If Name IsNot Nothing Then Info = FindArgument(Name, Token.StartsWith("--"))
                 If Info Is Nothing Then
                     _UnknownCommands.Add(Token)
                     Continue While
                 End If
 
                 If (Info.Flags And FLAG_VALUE) <> 0 Then
-                    If Value Is Nothing AndAlso Index < args.Length AndAlso Not IsSwitch(args(Index)) Then
+                    If Index < args.Length AndAlso Not IsSwitch(args(Index)) Then
                         Value = args(Index)
                         Index += 1
                     End If
@@ -99,9 +90,6 @@ Namespace Common
                         _MissingCommands.Add(Usage(Info))
                         Continue While
                     End If
-                ElseIf Value IsNot Nothing Then
-                    _UnknownCommands.Add(Token)
-                    Continue While
                 End If
                 Info.Action?.Invoke(Me, If(Value, ""))
             End While
@@ -133,10 +121,9 @@ Namespace Common
             Return Nothing
         End Function
 
-        ''' <summary>A switch is "-" with text, but not a negative number.</summary>
+        ''' <summary>A switch is "-" with text.</summary>
         Private Shared Function IsSwitch(token As String) As Boolean
-            Dim Number As Double
-            Return token.StartsWith("-") AndAlso token.Length > 1 AndAlso Not Double.TryParse(token, Number)
+            Return token.StartsWith("-") AndAlso token.Length > 1
         End Function
 
         Private Shared Function Usage(arg As ArgumentInfo) As String

@@ -40,7 +40,6 @@ namespace BrightIdeasSoftware
         public bool UseTranslucentSelection { get; set; }
         public bool UseExplorerTheme { get; set; }
         public bool HasCollapsibleGroups { get; set; }
-        public bool UseAlternatingBackColors { get; set; }
         public Color AlternateRowBackColor { get; set; }
         public Color HighlightBackgroundColor { get; set; }
         public Color HighlightForegroundColor { get; set; }
@@ -75,12 +74,6 @@ namespace BrightIdeasSoftware
             get { return SelectedIndices.Count > 0 ? (OLVListItem)Items[SelectedIndices[0]] : null; }
         }
 
-        [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
-        public object SelectedObject
-        {
-            get { OLVListItem item = SelectedItem; return item == null ? null : item.RowObject; }
-        }
-
         /// <summary>Shows AllColumns (those with IsVisible) as the columns of the list.</summary>
         public virtual void RebuildColumns()
         {
@@ -107,8 +100,6 @@ namespace BrightIdeasSoftware
                 {
                     OLVListItem item = new OLVListItem(objects[i]);
                     FillItem(item);
-                    if (UseAlternatingBackColors && i % 2 == 1 && !AlternateRowBackColor.IsEmpty)
-                        item.BackColor = AlternateRowBackColor;
                     Items.Add(item);
                 }
             }
@@ -235,8 +226,6 @@ namespace BrightIdeasSoftware
             Focus();
         }
 
-        public bool IsCellEditing { get { return cellEditor != null; } }
-
         protected override void WndProc(ref Message m)
         {
             const int WM_CONTEXTMENU = 0x007B;
@@ -272,14 +261,6 @@ namespace BrightIdeasSoftware
     {
         private object dataSource;
 
-        public DataListView() { AutoGenerateColumns = true; }
-
-        /// <summary>Adds a column for each public property (or DataTable column) that has none yet.</summary>
-        [DefaultValue(true)]
-        public bool AutoGenerateColumns { get; set; }
-
-        public string DataMember { get; set; }
-
         [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
         public object DataSource
         {
@@ -288,7 +269,7 @@ namespace BrightIdeasSoftware
             {
                 dataSource = value;
                 IEnumerable rows = Rows(value);
-                if (AutoGenerateColumns && GenerateColumns(value, rows)) RebuildColumns();
+                if (GenerateColumns(value, rows)) RebuildColumns();
                 SetObjects(rows);
             }
         }
@@ -300,7 +281,7 @@ namespace BrightIdeasSoftware
             {
                 System.Data.DataSet ds = (System.Data.DataSet)source;
                 if (ds.Tables.Count == 0) return null;
-                source = string.IsNullOrEmpty(DataMember) ? ds.Tables[0] : ds.Tables[DataMember];
+                source = ds.Tables[0];
             }
             if (source is System.Data.DataTable) return ((System.Data.DataTable)source).DefaultView;
             if (source is IListSource) return ((IListSource)source).GetList();

@@ -20,6 +20,10 @@ Public Class MacroToolTests
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", _Dir)
         Dim Here As String = Path.GetDirectoryName(GetType(MacroToolTests).Assembly.Location)
         File.Copy(Path.Combine(Here, "Languages", "MacRun_lan_en-US.txt"), Path.Combine(_Dir, "Languages", "MacRun_lan_en-US.txt"))
+        ' the shipped file has Cmd1 only: the texts of a link (Cmd2) and a missing program (Cmd3)
+        File.AppendAllText(Path.Combine(_Dir, "Languages", "MacRun_lan_en-US.txt"), String.Join(vbLf, {"",
+            "[Cmd2]", "CmdText=Web page", "CmdToolTip=Opens a web page", "CmdStatusText=Opens a link", "CmdGroup=VALRETIA Macros", "CmdIcon=MacRun.png", "CmdStyle=0",
+            "[Cmd3]", "CmdText=Not installed", "CmdToolTip=A missing program", "CmdStatusText=Starts a program that is missing", "CmdGroup=VALRETIA Macros", "CmdIcon=MacRun.png", "CmdStyle=0", ""}))
         _Program = Path.Combine(_Dir, "report.sh")
         File.WriteAllText(_Program, "#!/bin/sh" & vbLf)
     End Sub
