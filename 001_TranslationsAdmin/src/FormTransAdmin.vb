@@ -593,6 +593,7 @@ Public Class FormTransAdmin
     'Dialog mit alten Feldwerten füllen
     formNewKey.TBoxValue1.Text = oldKey
     formNewKey.TBoxValue2.Text = oldTranslation
+    formNewKey.OldKey = oldKey
     formNewKey.ValidateType = NewValuesForm.EValidateType.Key
 
     If formNewKey.ShowDialog() = Windows.Forms.DialogResult.OK Then

@@ -19,6 +19,7 @@ Public Class NewValuesForm
     Public Property ValidateType As EValidateType = EValidateType.NoValidate
     Public Property TransEdit As LangTranslationEditor
     Public Property CurrentCategory As String
+    Public Property OldKey As String
     Public Property MyNls As NLS
 
 #End Region
@@ -50,7 +51,7 @@ Public Class NewValuesForm
             Case EValidateType.Category
                 errId = TransEdit.ValidateCategory(TBoxValue1.Text)
             Case EValidateType.Key
-                errId = TransEdit.ValidateKey(TBoxValue1.Text, CurrentCategory)
+                If TBoxValue1.Text <> OldKey Then errId = TransEdit.ValidateKey(TBoxValue1.Text, CurrentCategory)
         End Select
         If errId <> LangTranslationEditor.EEditError.Success Then
             ' Cancel keeps the focus in the box, and the text is selected so it can be typed over

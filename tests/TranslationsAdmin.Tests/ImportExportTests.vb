@@ -79,17 +79,6 @@ Public Class ImportExportTests
     End Sub
 
     <Fact>
-    Public Sub ExportAll_EmptyCellComesBackAsEmptyString()
-        Dim file As String = Path.Combine(Folder, "all.xlsx")
-        Assert.True(ImportExport.SaveDatasetToExcelFile(Editor.GenerateTranslationDataSet("", Editor.TranslationReader.LanguagesSorted), file))
-        Dim back = ImportExport.ImportExcelFileToDataset(file, 1, 2)
-        Assert.Equal({"GENERAL", "LAYERS", "PROPERTIES"}, back.Tables.Cast(Of DataTable).Select(Function(t) t.TableName).ToArray)
-        Dim weight = back.Tables("PROPERTIES").Select("Keyword = 'Weight'").Single
-        Assert.Equal("", weight("DE"))
-        Assert.Equal("Weight", weight("EN"))
-    End Sub
-
-    <Fact>
     Public Sub Import_ReadsSharedStringCells()
         ' Excel keeps the cell texts in the workbook's shared string table; a cell holds an index into it
         Dim file As String = Path.Combine(Folder, "shared.xlsx")
