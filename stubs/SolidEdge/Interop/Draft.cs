@@ -18,14 +18,11 @@ namespace SolidEdgeDraft_VALRETIA
     }
 
     public enum ModelLinkTypeConstants { igPartModel = 1, igAssemblyModel = 2, igSheetMetalModel = 3, igWeldmentModel = 4 }
-    public enum DrawingViewTypeConstants { igPartView = 0, igAuxiliaryView = 1, igPrincipalView = 2, igSectionView = 3, igDetailView = 4, igDraftView = 5, igIsometricView = 6 }
 
     /// <summary>A draft document is also a SolidEdgeFramework_VALRETIA.SolidEdgeDocument (Name, FullName, Properties ...).</summary>
     public partial interface DraftDocument : SolidEdgeFramework_VALRETIA.SolidEdgeDocument
     {
         Sheet ActiveSheet { get; }
-        SheetSectionTypeConstants ActiveSectionType { get; set; }
-        SheetGroups SheetGroups { get; }
         ModelLinks ModelLinks { get; }
         object Layers { get; }
     }
@@ -44,7 +41,6 @@ namespace SolidEdgeDraft_VALRETIA
         int Index { get; }
         bool BackgroundVisible { get; set; }
         Section Section { get; }
-        SheetGroup SheetGroup { get; }
         DrawingViews DrawingViews { get; }
         BlockOccurrences BlockOccurrences { get; }
         object TextBoxes { get; }
@@ -71,19 +67,6 @@ namespace SolidEdgeDraft_VALRETIA
     }
 
     [DefaultMember("Item")]
-    public partial interface SheetGroups : IEnumerable
-    {
-        int Count { get; }
-        SheetGroup Item(object Index);
-    }
-
-    public partial interface SheetGroup
-    {
-        string Key { get; }
-        string Name { get; set; }
-    }
-
-    [DefaultMember("Item")]
     public partial interface DrawingViews : IEnumerable
     {
         int Count { get; }
@@ -93,9 +76,6 @@ namespace SolidEdgeDraft_VALRETIA
     public partial interface DrawingView
     {
         string Name { get; set; }
-        double ScaleFactor { get; set; }
-        DrawingViewTypeConstants DrawingViewType { get; }
-        bool DisplayCaption { get; set; }
         string Caption { get; set; }
         ModelLink ModelLink { get; }
         object Parent { get; }

@@ -74,7 +74,6 @@ namespace SolidEdgeFramework_VALRETIA
         void DoIdle();
         MatTable GetMaterialTable();
         object GetGlobalParameter(object Parameter);
-        void SetGlobalParameter(object Parameter, object Value);
         void StartCommand(object CommandID);
     }
 
@@ -114,8 +113,6 @@ namespace SolidEdgeFramework_VALRETIA
         DocumentStatus Status { get; set; }
         bool ReadOnly { get; }
         bool Dirty { get; set; }
-        object Variables { get; }
-        object UnitsOfMeasure { get; }
         object Windows { get; }
         /// <summary>The document's DimensionStyles (every document type has them).</summary>
         object DimensionStyles { get; }
@@ -123,7 +120,6 @@ namespace SolidEdgeFramework_VALRETIA
         void Close(object SaveChanges = null, object SaveAsFileName = null, object RouteWorkbook = null);
         void Activate();
         void GetGlobalParameter(object Parameter, ref object Value);
-        void SetGlobalParameter(object Parameter, object Value);
     }
 
     [DefaultMember("Item")]
@@ -309,7 +305,6 @@ namespace SolidEdgeFramework_VALRETIA
     // ---------------------------------------------------------------- misc
     public partial interface MatTable
     {
-        void ApplyMaterial(object pDocument, string bstrMatName);
         void GetCurrentGageName(object pDocument, out string bstrGageName);
     }
 
@@ -349,31 +344,6 @@ namespace SolidEdgeFramework_VALRETIA
         object SelectSet { get; }
         bool ShowDimensions { get; set; }
         int hWnd { get; }
-    }
-
-    [DefaultMember("Item")]
-    public partial interface Variables : IEnumerable
-    {
-        int Count { get; }
-        object Item(object Index);
-        object Translate(string Name);
-        object Add(string pName, string pFormula, object UnitsType = null);
-    }
-
-    public partial interface variable
-    {
-        string Name { get; }
-        double Value { get; set; }
-        string Formula { get; set; }
-        int Expose { get; set; }
-        string ExposeName { get; set; }
-        int UnitsType { get; }
-        void SetComment(string Comment);
-    }
-
-    public partial interface UnitsOfMeasure : IEnumerable
-    {
-        int Count { get; }
     }
 }
 

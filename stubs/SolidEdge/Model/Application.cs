@@ -71,7 +71,7 @@ namespace SEStandIn
             return new Command(this, CmdFlags);
         }
 
-        /// <summary>Paths of the documents (.asm .dft files in the folders) whose XML names Filename; a non-array (null) when none.</summary>
+        /// <summary>Paths of the documents (.asm .dft files in the folders) whose XML links to Filename (resolved against their folder); a non-array (null) when none.</summary>
         public object FindWhereUsedDocuments(string Filename, object SearchFolders, bool IncludeSubFolders, object FileExtensions)
         {
             var dirs = new List<string>();
@@ -81,7 +81,7 @@ namespace SEStandIn
             if (FileExtensions is string) exts.Add((string)FileExtensions);
             else if (FileExtensions is IEnumerable) foreach (var e in (IEnumerable)FileExtensions) if (e != null) exts.Add(e.ToString());
             if (exts.Count == 0) exts.AddRange(new[] { ".asm", ".dft" });
-            string target = System.IO.Path.GetFileName(Filename);
+            string target = Document.Norm(Filename);
             var found = new List<object>();
             foreach (var dir in dirs)
             {
@@ -92,7 +92,7 @@ namespace SEStandIn
                     if (!exts.Any(x => string.Equals(x.TrimStart('*'), ext, StringComparison.OrdinalIgnoreCase) || string.Equals("." + x.TrimStart('*', '.'), ext, StringComparison.OrdinalIgnoreCase))) continue;
                     try
                     {
-                        if (Document.ReferencedFiles(f).Any(r => string.Equals(System.IO.Path.GetFileName(r), target, StringComparison.OrdinalIgnoreCase)))
+                        if (Document.ReferencedFiles(f).Any(r => string.Equals(Document.Norm(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(f), r)), target, StringComparison.OrdinalIgnoreCase)))
                             found.Add(f);
                     }
                     catch (Exception) { }
@@ -105,9 +105,7 @@ namespace SEStandIn
         public void Get_Set_UseBiDM_SEOption(bool bGet, ref bool bValue) { if (bGet) bValue = false; }
         public void DoIdle() { if (RunningCommand != null) RunningCommand.RaiseIdle(); }
         public FW.MatTable GetMaterialTable() { return new MatTable(); }
-        readonly Dictionary<string, object> _globals = new Dictionary<string, object>();
-        public object GetGlobalParameter(object Parameter) { object v; return _globals.TryGetValue(Convert.ToString(Parameter), out v) ? v : null; }
-        public void SetGlobalParameter(object Parameter, object Value) { _globals[Convert.ToString(Parameter)] = Value; }
+        public object GetGlobalParameter(object Parameter) { return null; }
         public void StartCommand(object CommandID) { Say("StartCommand(" + CommandID + ") (Solid Edge command, nothing done)"); }
 
         /// <summary>Makes a document the active one and raises the change and environment events.</summary>
@@ -368,13 +366,9 @@ namespace SEStandIn
         public string GetPDMCachePath() { return ""; }
     }
 
-    /// <summary>Material table: the material is the document's property "Material" (PropertySet MechanicalModeling).</summary>
+    /// <summary>Material table: the gage is the document's property "Sheet Metal Gage" (PropertySet MechanicalModeling).</summary>
     public partial class MatTable : FW.MatTable
     {
-        public void ApplyMaterial(object pDocument, string bstrMatName)
-        {
-            var d = pDocument as Document; if (d != null) d.SetPropertyValue("MechanicalModeling", "Material", bstrMatName);
-        }
         public void GetCurrentGageName(object pDocument, out string bstrGageName)
         {
             var d = pDocument as Document; bstrGageName = d == null ? "" : Convert.ToString(d.GetPropertyValue("MechanicalModeling", "Sheet Metal Gage") ?? "");

@@ -206,9 +206,6 @@ namespace SEStandIn
             if (p == null) s.Add(name, value); else p.Value = value;
         }
 
-        Variables _vars;
-        public object Variables { get { return _vars ?? (_vars = new Variables(this)); } }
-        public object UnitsOfMeasure { get { return new UnitsOfMeasure(); } }
         public object DimensionStyles { get { return new DimensionStyles(this); } }
         public object Windows { get { return new ObjectList<Window>(() => new[] { WindowObject }); } }
 
@@ -245,10 +242,6 @@ namespace SEStandIn
         public void GetGlobalParameter(object Parameter, ref object Value)
         {
             Value = GetPropertyValue("GlobalParameters", Convert.ToString(Parameter, Settings.Inv));
-        }
-        public void SetGlobalParameter(object Parameter, object Value)
-        {
-            SetPropertyValue("GlobalParameters", Convert.ToString(Parameter, Settings.Inv), Value);
         }
 
         /// <summary>The elements of the document a person can pick (the host lists them): here the root's children but the property sets.</summary>
@@ -397,49 +390,5 @@ namespace SEStandIn
         /// <summary>A pick selects just that element.</summary>
         public void Select(object o) { Items.Clear(); if (o != null) Items.Add(o); }
         public IEnumerator GetEnumerator() { return Items.ToList().GetEnumerator(); }
-    }
-
-    /// <summary>&lt;Variables&gt;&lt;Variable Name="V1" Value="0.01" Formula="" Expose="0" ExposeName="" Comment="" UnitsType="1" /&gt;</summary>
-    [System.Reflection.DefaultMember("Item")]
-    public partial class Variables : FW.Variables
-    {
-        readonly Document _doc;
-        public Variables(Document doc) { _doc = doc; }
-        IEnumerable<Variable> All()
-        {
-            var e = _doc.Xml.Element("Variables");
-            return e == null ? Enumerable.Empty<Variable>() : e.Elements("Variable").Select(x => (Variable)XmlObject.For(_doc, x));
-        }
-        public int Count { get { return All().Count(); } }
-        public object Item(object Index) { return new ObjectList<Variable>(All).Item(Index); }
-        public object Translate(string Name) { return All().FirstOrDefault(v => v.Name == Name); }
-        public object Add(string pName, string pFormula, object UnitsType = null)
-        {
-            var root = _doc.Xml.Element("Variables");
-            if (root == null) { root = new XElement("Variables"); _doc.Xml.Add(root); }
-            var x = new XElement("Variable", new XAttribute("Name", pName), new XAttribute("Formula", pFormula ?? ""));
-            if (UnitsType != null) x.SetAttributeValue("UnitsType", UnitsType);
-            root.Add(x); _doc.Dirty = true;
-            return XmlObject.For(_doc, x);
-        }
-        public IEnumerator GetEnumerator() { return All().ToList().GetEnumerator(); }
-    }
-
-    public partial class Variable : XmlObject, FW.variable
-    {
-        public Variable(Document doc, XElement xml) : base(doc, xml) { }
-        public string Name { get { return Get("Name"); } }
-        public double Value { get { return GetD("Value"); } set { Set("Value", value); } }
-        public string Formula { get { return Get("Formula"); } set { Set("Formula", value); } }
-        public int Expose { get { return GetI("Expose"); } set { Set("Expose", value); } }
-        public string ExposeName { get { return Get("ExposeName"); } set { Set("ExposeName", value); } }
-        public int UnitsType { get { return GetI("UnitsType", 1); } }
-        public void SetComment(string Comment) { Set("Comment", Comment); }
-    }
-
-    public partial class UnitsOfMeasure : FW.UnitsOfMeasure
-    {
-        public int Count { get { return 0; } }
-        public IEnumerator GetEnumerator() { return new object[0].GetEnumerator(); }
     }
 }

@@ -7,7 +7,7 @@
 //         <Layer Name="EN" Show="true" Locatable="true" />
 //         <TextBox Name="Text1" Layer="EN" Text="..." X="0.1" Y="0.05" Z="0" Width="0.05" Height="0.01" />
 //         <Balloon Name="Balloon1" BalloonText="1" X=".." Y=".." />  <Dimension Name="D1" Value="0.05" X=".." Y=".." />
-//         <DrawingView Name="View1" ModelLink="1" ScaleFactor="1" DrawingViewType="igPartView" />
+//         <DrawingView Name="View1" ModelLink="1" />
 //         <Group UserDefinedName="G1"><TextBox .../></Group>  <BlockOccurrence Name="Title" Block="TitleBlock"><TextBox .../></BlockOccurrence>
 //       </Sheet>
 //     </Section>
@@ -66,7 +66,7 @@ namespace SEStandIn
 
     public partial class DraftDocument : Document, D.DraftDocument
     {
-        public DraftDocument(Application app, XDocument x, string full) : base(app, x, full) { ActiveSectionType = D.SheetSectionTypeConstants.igWorkingSection; }
+        public DraftDocument(Application app, XDocument x, string full) : base(app, x, full) { }
 
         public override FW.DocumentTypeConstants Type { get { return FW.DocumentTypeConstants.igDraftDocument; } }
         public override string EnvironmentName { get { return "Detail"; } }
@@ -93,9 +93,7 @@ namespace SEStandIn
                 return work.FirstOrDefault(s => n != null && s.Name == n) ?? work.FirstOrDefault() ?? AllSheets.FirstOrDefault();
             }
         }
-        public void ActivateSheet(Sheet s) { _active = s; ActiveSectionType = s.SectionType; }
-        public D.SheetSectionTypeConstants ActiveSectionType { get; set; }
-        public D.SheetGroups SheetGroups { get { return new SheetGroups(this); } }
+        public void ActivateSheet(Sheet s) { _active = s; }
         public D.ModelLinks ModelLinks { get { return new ModelLinks(this); } }
         /// <summary>Layers of the active sheet.</summary>
         public object Layers { get { var s = ActiveSheet as Sheet; return s == null ? null : s.Layers; } }
@@ -178,7 +176,6 @@ namespace SEStandIn
         }
         public D.SheetSetup SheetSetup { get { return this; } }
         public D.Section Section { get { return Xml.Parent == null ? null : (Section)For(OwnerDocument, Xml.Parent); } }
-        public D.SheetGroup SheetGroup { get { return new SheetGroup((Section)Section); } }
 
         /// <summary>A working sheet's background: the background-section sheet named by attribute Background.</summary>
         public D.Sheet Background
@@ -233,35 +230,16 @@ namespace SEStandIn
         public void Delete() { Xml.Remove(); OwnerDocument.Dirty = true; }
     }
 
-    public partial class SheetGroups : ObjectList<D.SheetGroup>, D.SheetGroups
-    {
-        public SheetGroups(DraftDocument d) : base(() => d.Xml.Elements("Section").Select(s => (D.SheetGroup)new SheetGroup((Section)XmlObject.For(d, s)))) { }
-    }
-
-    /// <summary>One group per section (Key "SheetGroup_" + section type).</summary>
-    public partial class SheetGroup : D.SheetGroup
-    {
-        readonly Section _s;
-        public SheetGroup(Section s) { _s = s; }
-        public string Key { get { return "SheetGroup_" + (_s == null ? "" : _s.Type.ToString()); } }
-        public string Name { get { return Key; } set { } }
-        public override bool Equals(object obj) { var o = obj as SheetGroup; return o != null && o.Key == Key; }
-        public override int GetHashCode() { return Key.GetHashCode(); }
-    }
-
     public partial class DrawingViews : ObjectList<D.DrawingView>, D.DrawingViews
     {
         public DrawingViews(Sheet s) : base(() => s.Children<D.DrawingView>("DrawingView")) { }
     }
 
-    /// <summary>&lt;DrawingView Name="" ModelLink="1 or file name" ScaleFactor="1" DrawingViewType="igPartView" DisplayCaption="false" Caption="" /&gt;</summary>
+    /// <summary>&lt;DrawingView Name="" ModelLink="1 or file name" Caption="" /&gt;</summary>
     public partial class DrawingView : XmlObject, D.DrawingView
     {
         public DrawingView(Document doc, XElement xml) : base(doc, xml) { }
         public string Name { get { return Get("Name"); } set { Set("Name", value); } }
-        public double ScaleFactor { get { return GetD("ScaleFactor", 1); } set { Set("ScaleFactor", value); } }
-        public D.DrawingViewTypeConstants DrawingViewType { get { return GetE("DrawingViewType", D.DrawingViewTypeConstants.igPartView); } }
-        public bool DisplayCaption { get { return GetB("DisplayCaption"); } set { Set("DisplayCaption", value); } }
         public string Caption { get { return Get("Caption"); } set { Set("Caption", value); } }
         public D.ModelLink ModelLink
         {
