@@ -73,7 +73,6 @@ namespace SolidEdgeFramework_VALRETIA
         void Get_Set_UseBiDM_SEOption(bool bGet, ref bool bValue);
         void DoIdle();
         MatTable GetMaterialTable();
-        object GetGlobalParameter(object Parameter);
         void StartCommand(object CommandID);
     }
 

@@ -105,7 +105,6 @@ namespace SEStandIn
         public void Get_Set_UseBiDM_SEOption(bool bGet, ref bool bValue) { if (bGet) bValue = false; }
         public void DoIdle() { if (RunningCommand != null) RunningCommand.RaiseIdle(); }
         public FW.MatTable GetMaterialTable() { return new MatTable(); }
-        public object GetGlobalParameter(object Parameter) { return null; }
         public void StartCommand(object CommandID) { Say("StartCommand(" + CommandID + ") (Solid Edge command, nothing done)"); }
 
         /// <summary>Makes a document the active one and raises the change and environment events.</summary>
