@@ -1,9 +1,10 @@
 Imports System.Diagnostics
+Imports Microsoft.Win32
 
 ''' <summary>
-''' A copy of LicenseCommand.exe with its libraries, language file and two test tools in a temporary
-''' folder, run with a registry of its own (HOME and MONO_REGISTRY_PATH point into the folder) whose
-''' BaseURLs name a web server on this machine.
+''' A copy of LicenseCommand.exe with its libraries, language files and two built tools in a temporary
+''' folder, run with a user registry of its own (HOME points into the folder); while it runs, BaseURLs
+''' of the machine registry name a web server on this machine.
 ''' </summary>
 Public Class LicenseCommandPlace
     Implements IDisposable
@@ -11,6 +12,7 @@ Public Class LicenseCommandPlace
     Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "liccmd_" & Guid.NewGuid.ToString("N"))
     Public ReadOnly AppPath As String
     Private ReadOnly _Server As New LocalServer
+    Private ReadOnly _OldBaseURLs As Object = Registry.GetValue("HKEY_LOCAL_MACHINE\" & LoaderPlace.BASE, "BaseURLs", Nothing)
 
     Public Sub New()
         AppPath = Path.Combine(Root, "app")
@@ -22,16 +24,9 @@ Public Class LicenseCommandPlace
                 File.Copy(BinFile, Path.Combine(AppPath, Path.GetFileName(BinFile)))
             End If
         Next
-        Directory.CreateDirectory(Path.Combine(AppPath, "Languages"))
-        For Each LanFile As String In Directory.GetFiles(Path.Combine(Bin, "Languages"))
-            File.Copy(LanFile, Path.Combine(AppPath, "Languages", Path.GetFileName(LanFile)))
-        Next
-        BuildTestTools(Path.Combine(AppPath, "Tools"))
+        CopyBuiltTools(AppPath)
         Directory.CreateDirectory(Path.Combine(Root, "home"))
-        Directory.CreateDirectory(Path.Combine(Root, "registry"))
-        Dim RegSet As String = Path.Combine(Root, "RegSet.exe")
-        BuildRegSet(RegSet)
-        Assert.Equal(0, Run(RegSet, "HKEY_LOCAL_MACHINE\Software\TeldaVio\SE Tools", "BaseURLs", _Server.BaseURL).ExitCode)
+        LoaderPlace.WriteValue(Registry.LocalMachine, "BaseURLs", _Server.BaseURL)
     End Sub
 
     Public Function LicenseCommand(ParamArray args() As String) As (ExitCode As Integer, Output As String)
@@ -43,7 +38,6 @@ Public Class LicenseCommandPlace
             .RedirectStandardError = True, .WorkingDirectory = Root}
         Info.Arguments = """" & exe & """ " & String.Join(" ", args.Select(Function(a) """" & a & """"))
         Info.EnvironmentVariables("HOME") = Path.Combine(Root, "home")
-        Info.EnvironmentVariables("MONO_REGISTRY_PATH") = Path.Combine(Root, "registry")
         Info.EnvironmentVariables("MONO_IOMAP") = "all"
         Info.EnvironmentVariables.Remove("SE_STANDIN_VERSION")
         Using Proc As Process = Process.Start(Info)
@@ -55,6 +49,7 @@ Public Class LicenseCommandPlace
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        LoaderPlace.WriteValue(Registry.LocalMachine, "BaseURLs", _OldBaseURLs)
         _Server.Dispose()
         Try
             Directory.Delete(Root, True)

@@ -68,8 +68,8 @@ Public Class AddinHostTests
                 ' the free tool's one button in the draft environment, nothing of the licensed tool
                 Assert.Contains("Buttons of environment Detail: 1", output)
                 Assert.Matches("10000 \[Draft\] Language", output)
-                Assert.DoesNotContain("Licensed", output)
-                Assert.Contains("TstLic is disabled", File.ReadAllText(Path.Combine(dir, "Logs", "SEToolsAddin.log")))
+                Assert.DoesNotContain("VALRETIA Macros", output)
+                Assert.Contains("MacRun is disabled", File.ReadAllText(Path.Combine(dir, "Logs", "SEToolsAddin.log")))
                 ' the button reaches LngSw's StartCommand with the draft: it creates and starts its command
                 Assert.Matches("OnCommand 10000\s+\[SE\] CreateCommand\(2\)\s+\[SE\] Command started", output)
                 Assert.Contains("OnDisconnection", output)

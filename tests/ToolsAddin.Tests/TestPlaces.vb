@@ -8,7 +8,7 @@ Imports Microsoft.Win32
 ''' </summary>
 Friend Module TestPlaces
 
-    Friend Const LICENSED_TOOL_DLL As String = "TestLicensedTool.dll"
+    Friend Const LICENSED_TOOL_DLL As String = "VALRETIASEToolMacroTool.dll"
     Friend Const FREE_TOOL_DLL As String = "VALRETIASEToolLngSw.dll"
 
     ''' <summary>The repository root (the folder holding Directory.Build.props).</summary>
@@ -22,14 +22,6 @@ Friend Module TestPlaces
 
     Friend Function OutDir() As String
         Return Path.Combine(RepoRoot(), "out")
-    End Function
-
-    Friend Function ToolDllPath(name As String) As String
-        If name = LICENSED_TOOL_DLL Then
-            Dim cfg As String = New DirectoryInfo(Path.GetDirectoryName(GetType(TestPlaces).Assembly.Location)).Name
-            Return Path.Combine(RepoRoot(), "tests", "ToolsAddin.Tests", "LicensedTool", "bin", cfg, name)
-        End If
-        Return Path.Combine(OutDir(), "Tools", name)
     End Function
 
     ''' <summary>
@@ -53,7 +45,7 @@ Friend Module TestPlaces
         Next
         Directory.CreateDirectory(Path.Combine(dir, "Tools"))
         For Each t In toolDlls
-            File.Copy(ToolDllPath(t), Path.Combine(dir, "Tools", t))
+            File.Copy(Path.Combine(OutDir(), "Tools", t), Path.Combine(dir, "Tools", t))
         Next
         Return dir
     End Function
