@@ -1,5 +1,4 @@
 Imports System.Diagnostics
-Imports Microsoft.Win32
 
 ''' <summary>
 ''' A copy of LicenseCommand.exe with its libraries, language files and two built tools in a temporary
@@ -9,28 +8,17 @@ Imports Microsoft.Win32
 Public Class LicenseCommandPlace
     Implements IDisposable
 
-    Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "liccmd_" & Guid.NewGuid.ToString("N"))
-    Public ReadOnly AppPath As String
+    Public ReadOnly Root As String = MakeAddinFolder(FREE_TOOL_DLL, LICENSED_TOOL_DLL)
     Private ReadOnly _Server As New LocalServer
-    Private ReadOnly _OldBaseURLs As Object = Registry.GetValue("HKEY_LOCAL_MACHINE\" & LoaderPlace.BASE, "BaseURLs", Nothing)
+    Private ReadOnly _Registry As New RegistryPlaces
 
     Public Sub New()
-        AppPath = Path.Combine(Root, "app")
-        Directory.CreateDirectory(AppPath)
-        Dim Bin As String = Path.GetDirectoryName(GetType(LicenseCommandPlace).Assembly.Location)
-        For Each BinFile As String In Directory.GetFiles(Bin)
-            Dim Ext As String = Path.GetExtension(BinFile).ToLower
-            If (Ext = ".dll" OrElse Ext = ".exe" OrElse Ext = ".config") AndAlso Not Path.GetFileName(BinFile).StartsWith("xunit") Then
-                File.Copy(BinFile, Path.Combine(AppPath, Path.GetFileName(BinFile)))
-            End If
-        Next
-        CopyBuiltTools(AppPath)
         Directory.CreateDirectory(Path.Combine(Root, "home"))
-        LoaderPlace.WriteValue(Registry.LocalMachine, "BaseURLs", _Server.BaseURL)
+        _Registry.SetValue("HKEY_LOCAL_MACHINE\" & LoaderPlace.BASE, "BaseURLs", _Server.BaseURL)
     End Sub
 
     Public Function LicenseCommand(ParamArray args() As String) As (ExitCode As Integer, Output As String)
-        Return Run(Path.Combine(AppPath, "LicenseCommand.exe"), args)
+        Return Run(Path.Combine(Root, "LicenseCommand.exe"), args)
     End Function
 
     Private Function Run(exe As String, ParamArray args() As String) As (ExitCode As Integer, Output As String)
@@ -49,12 +37,9 @@ Public Class LicenseCommandPlace
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        LoaderPlace.WriteValue(Registry.LocalMachine, "BaseURLs", _OldBaseURLs)
+        _Registry.Dispose()
         _Server.Dispose()
-        Try
-            Directory.Delete(Root, True)
-        Catch ex As Exception
-        End Try
+        RemoveFolder(Root)
     End Sub
 End Class
 
