@@ -43,12 +43,9 @@ Public Class TestOptions
 
     Public Sub New(ByVal privatePath As String, ByVal globalPath As String)
         MyBase.New(privatePath, globalPath, "TestTool")
-        PrivateConfig = New TestPrivateOptions
-        _Options.AddPrivateOption(PrivateConfig)
+        _Options.AddPrivateOption(New TestPrivateOptions)
         _Options.InitializePrivate()
     End Sub
-
-    Public Property PrivateConfig As TestPrivateOptions
 End Class
 
 Public Class GlobalTestOptions
