@@ -74,9 +74,13 @@ namespace VALRETIA.SETool.CamModeler.CAM
                 foreach(SolidEdgePart_VALRETIA.Hole hole in partModel.Holes)
                 {
                     // GetSimpleHoleInfos returns null when reading the hole throws, and iterating
-                    // null here would throw. The pattern loop below guards against null; this loop
-                    // does not.
+                    // null here would throw. Like the pattern loop below, such a hole is skipped.
                     List<ITolerance> seHoleTolInfos = GetSimpleHoleInfos(tolerancesIn, hole, _modelOptions, userMessages );
+
+                    if (seHoleTolInfos == null)
+                    {
+                        continue;
+                    }
 
                     foreach(HoleTolerance seHoleTolInfo  in seHoleTolInfos )
                     {
