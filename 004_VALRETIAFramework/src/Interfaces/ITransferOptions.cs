@@ -247,15 +247,15 @@ namespace VALRETIA.Framework.Interfaces
                     else
                     {
                         // without a parenthesised default, the default depends on the type,
-                        // compared case-insensitively after ToUpper: DOUBLE gives "0", BOOL gives
-                        // "False", and every other type, including an empty one, gives an empty
+                        // compared case-insensitively after ToUpper: DOUBLE gives "0", BOOL or
+                        // BOOLEAN gives "False", and every other type, including an empty one, gives an empty
                         // string
                         string TypeName = SourceType.ToUpper();
                         if(Operators.CompareString(TypeName, "DOUBLE", false) == 0)
                         {
                             str = "0";
                         }
-                        else if(Operators.CompareString(TypeName, "BOOL", false) == 0)
+                        else if(Operators.CompareString(TypeName, "BOOL", false) == 0 || Operators.CompareString(TypeName, "BOOLEAN", false) == 0)
                         {
                             str = "False";
                         }
