@@ -26,10 +26,9 @@ namespace VALRETIA.SETool.DraftBackground.View
         }
 
         /// <summary>
-        /// Leaves Enabled false, Replacements null and CurrentKey/CurrentDescription null, because
-        /// the private default constructor is not chained.
+        /// Starts from the private default constructor's values, then sets the names and default value.
         /// </summary>
-        public PropertyUpdateInfo(string propertyName, string newPropertyName, string defaultValue)
+        public PropertyUpdateInfo(string propertyName, string newPropertyName, string defaultValue) : this()
         {
             CurrentName = propertyName;
             ReplaceName = newPropertyName;
