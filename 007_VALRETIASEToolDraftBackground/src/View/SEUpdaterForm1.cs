@@ -256,13 +256,13 @@ namespace VALRETIA.SETool.DraftBackground.View
         }
 
         /// <summary>
-        /// Returns the updater's own list, so template-only sheets are appended to that list
-        /// itself; repeated calls can add them again.
+        /// Returns a copy of the updater's list, so template-only sheets are appended to the copy
+        /// only and repeated calls do not add them again.
         /// </summary>
         private List<IReplaceInfo> GetReplaceViewModel(BackgroundUpdater BGUpdater)
         {
             List<IReplaceInfo> allRows = null;
-            allRows = BGUpdater.ReplaceList;
+            allRows = new List<IReplaceInfo>(BGUpdater.ReplaceList);
             if (BGUpdater.AddNewSheets)
             {
                 foreach (var newname in BGUpdater.NewNamesInTemplate)
