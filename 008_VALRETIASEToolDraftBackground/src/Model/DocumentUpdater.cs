@@ -208,8 +208,8 @@ namespace VALRETIA.SETool.DraftBackground.Model
             if (templateFileName == null)
                 return EUpdateResult.NoTemplate;
 
-            // Every updater runs even after a failure, and only the last result is returned, so
-            // earlier errors are hidden.
+            // Every updater runs even after a failure, and the first error is kept as the
+            // result.
             for (int index = 0; index < _TemplateUpdaters.Count; index++)
             {
                 var updater = _TemplateUpdaters[index];
@@ -218,7 +218,9 @@ namespace VALRETIA.SETool.DraftBackground.Model
                 // never Count.
                 UpdateStatus(updater.GetType().Name, index, _TemplateUpdaters.Count);
 
-                retcode = updater.UpdateDocumentFromTemplate(CurrentDocument, templateFileName);
+                var result = updater.UpdateDocumentFromTemplate(CurrentDocument, templateFileName);
+                if (retcode <= EUpdateResult.NoUpdate)
+                    retcode = result;
             }
 
             return retcode;
