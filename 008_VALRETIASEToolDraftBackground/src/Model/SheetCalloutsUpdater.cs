@@ -226,7 +226,7 @@ namespace VALRETIA.SETool.DraftBackground.Model
 			else
 			{
 				//### DrawingBalloons
-				_Logger.Debug("Get Callouts on background sheet '" + bgSheet.Name + "'");
+				_Logger.Debug("Get Callouts on background sheet '" + bgSheet?.Name + "'");
 				describeText = " on sheet";
 				balloons = bgSheet?.Balloons as Balloons;
 			}
