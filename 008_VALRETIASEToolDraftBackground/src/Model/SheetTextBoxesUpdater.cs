@@ -205,7 +205,7 @@ namespace VALRETIA.SETool.DraftBackground.Model
             }
             else
             {
-				_Logger.Debug( $"Get TextBoxes on background sheet '{backgroundSheet.Name}'" );
+				_Logger.Debug( $"Get TextBoxes on background sheet '{backgroundSheet?.Name}'" );
 				label = " on sheet";
                 backgroundTextBoxes = backgroundSheet?.TextBoxes as TextBoxes;
             }
@@ -224,14 +224,13 @@ namespace VALRETIA.SETool.DraftBackground.Model
             Sheet backgroundSheet = sheet.Background;
             Groups backgroundGroups = null;
 
-            _Logger.Debug( $"Get Groups on background sheet '{backgroundSheet.Name}'" );
+            _Logger.Debug( $"Get Groups on background sheet '{backgroundSheet?.Name}'" );
             backgroundGroups = backgroundSheet?.Groups as Groups;
 
-            // Items that are not TextBox become null through the "as" cast and are still added, so
-            // later code can meet null entries in this list.
+            // Only items that are TextBox instances are added, so this list holds no null entries.
             foreach ( var item in elementFilter.FilterElements( backgroundGroups, sheet.Name ) )
             {
-                if ( item != null )
+                if ( item is TextBox )
                     backgroundElements.Add( item as TextBox );
             }
             return backgroundElements;
