@@ -314,9 +314,15 @@ namespace VALRETIA.SETool.DraftBackground.Model
                 return templatePath;
             }
 
-            // Only the first dataset name is compared, by ordinal and case sensitive match; a
-            // revision holding the template in a later dataset is rejected.
-            if (names[0].CompareTo(fileName) != 0)
+            // Every dataset name of the revision is compared with the template file name.
+            bool found = false;
+            for (int i = 0; i < names.Count; i++)
+            {
+                if (names[i].CompareTo(fileName) == 0)
+                    found = true;
+            }
+
+            if (!found)
             {
                 ErrorMessage = _NLS.NLTranslate("MessageText", "TCTemplateFileNotFound", _ItemID + "/" + revID, _FileName, _TCMode.ToString());
                 return templatePath;
