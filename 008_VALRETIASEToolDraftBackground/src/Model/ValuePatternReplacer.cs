@@ -95,9 +95,9 @@ namespace VALRETIA.SETool.DraftBackground.Model
 
             List<string> _valueSourceKeys = new List<string>();
 
-            // Throws when the element is neither a text box nor a balloon, because the key list is
+            // Gives an empty list when the element is neither a text box nor a balloon, because the key list is
             // then null.
-            foreach (string token in keys)
+            foreach (string token in keys ?? new List<string>())
                 _valueSourceKeys.Add(KeyToValueSourceKey(token, sheetName));
 
             return _valueSourceKeys;
