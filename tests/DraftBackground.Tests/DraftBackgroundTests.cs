@@ -263,6 +263,22 @@ namespace DraftBackground.Tests
         }
 
         [Fact]
+        public void SheetWithoutBackground_IsPassedOver_AndTheOtherSheetIsFilled()
+        {
+            using (var w = new Work())
+            {
+                string file = Path.Combine(w.Dir, "Texts.dft");
+                File.WriteAllText(file, Draft.Replace("<Sheet Name=\"Sheet1\"", "<Sheet Name=\"Sheet0\" Key=\"W0\" />\n    <Sheet Name=\"Sheet1\""));
+                var doc = w.Open(file);
+                TextUpdater(new ToolGlobalOptions { EnableTextBoxProcessing = true, EnableCalloutProcessing = true }, doc).UpdateSheetTexts();
+                doc.Save();
+                var sheets = Work.Sheets(file, "igWorkingSection");
+                Assert.Empty(sheets[0].Elements("TextBox"));
+                Assert.Equal("Title: Bracket ([???])", (string)sheets[1].Element("TextBox").Attribute("Text"));
+            }
+        }
+
+        [Fact]
         public void WorkingCopies_WhoseTemplateIsGone_AreDeleted()
         {
             using (var w = new Work())
