@@ -6,7 +6,7 @@ using Xunit;
 
 namespace VALRETIAFramework.Tests
 {
-    // Option classes like the tools' own: one not public (as 011/013 ToolPrivateOptions are Friend).
+    // Option classes like the tools' own: one not public (as the ExpERP/LngSw ToolPrivateOptions are Friend).
     internal class PrivateSettings
     {
         public bool Floating { get; set; }

@@ -1,5 +1,6 @@
 // VALRETIA.Framework.Config.ProgramOptions, written for this build from its callers
-// (016 ToolOptions/VersionableOptions, 008/010/011/013 MyProgramOptions, 019 Preferences).
+// (ToolsBase ToolOptions/VersionableOptions, DraftBackground/DimEdit/ExpERP/LngSw MyProgramOptions,
+// Licensing Preferences).
 //
 // Keeps registered option objects in XML files: one global file (GlobalFileName, normally
 // <GlobalPath>\<name>.xml) and one private file (<PrivatePath>\<ProgramName>.xml).

@@ -1,10 +1,10 @@
-// Tool interfaces, version 0 (written for this build from their implementers and the loader in 019/017).
+// Tool interfaces, version 0 (written for this build from their implementers and the loader in Licensing/ToolsAddin).
 // One assembly shared by the add-in's loader and every tool DLL.
 using System.Collections.ObjectModel;
 
 namespace VALRETIATool.VALRETIAToolInterfaces
 {
-    /// <summary>Tool identity, read by the loader (019 SEToolProperties).</summary>
+    /// <summary>Tool identity, read by the loader (Licensing SEToolProperties).</summary>
     public interface IPBUToolInfo
     {
         string GetLanguage();

@@ -1,4 +1,5 @@
-// Tool interfaces, version 1 (written for this build from their implementers 002, 010, 011, 013 and the loader in 019/017).
+// Tool interfaces, version 1 (written for this build from their implementers MacroTool, DimEdit, ExpERP, LngSw and the
+// loader in Licensing/ToolsAddin).
 // One assembly shared by the add-in's loader and every tool DLL.
 using System.Collections.ObjectModel;
 
@@ -11,7 +12,7 @@ namespace VALRETIATool.VALRETIAToolInterfaces1
         Enable = 1
     }
 
-    /// <summary>Tool identity, read by the loader (019 SEToolProperties).</summary>
+    /// <summary>Tool identity, read by the loader (Licensing SEToolProperties).</summary>
     public interface IPBUToolInfo
     {
         string GetLanguage();

@@ -1,10 +1,11 @@
-// Tool interfaces, version 2 (written for this build from their implementers 008, 009 and the loader in 019/017).
+// Tool interfaces, version 2 (written for this build from their implementers DraftBackground, DrawingFinder and the
+// loader in Licensing/ToolsAddin).
 // One assembly shared by the add-in's loader and every tool DLL.
 using System.Collections.ObjectModel;
 
 namespace VALRETIATool.VALRETIAToolInterfaces2
 {
-    /// <summary>Tool identity, read by the loader (019 SEToolProperties).</summary>
+    /// <summary>Tool identity, read by the loader (Licensing SEToolProperties).</summary>
     public interface IPBUToolInfo
     {
         string GetLanguage();
