@@ -1,4 +1,4 @@
-// Written for this build (missing from the repo), from its caller 014 SESheetModel.
+// Written for this build (missing from the repo), from its caller SESheetModel.
 namespace VALRETIA.Framework.Math
 {
     public static class DoubleExtensions

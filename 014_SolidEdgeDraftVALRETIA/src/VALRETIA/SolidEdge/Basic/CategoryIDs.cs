@@ -1,6 +1,6 @@
-// VALRETIA.SolidEdge.Basic.CategoryIDs, written for this build from its caller (002 MacroTool,
+// VALRETIA.SolidEdge.Basic.CategoryIDs, written for this build from its caller (MacroTool,
 // ToolGlobalProperties): the category IDs (CATIDs) of the Solid Edge environments, with the values
-// 017 ToolsAddin registers its environments under (SECommands.vb DefineEnvironments).
+// ToolsAddin registers its environments under (SECommands.vb DefineEnvironments).
 using System;
 
 namespace VALRETIA.SolidEdge.Basic

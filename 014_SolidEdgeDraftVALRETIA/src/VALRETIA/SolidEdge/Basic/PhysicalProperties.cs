@@ -1,4 +1,4 @@
-// Written for this build (missing from the repo), from its caller 011 ExpERP (SETransferElement, field
+// Written for this build (missing from the repo), from its caller ExpERP (SETransferElement, field
 // source MAT mass): the physical properties (mass) of parts, sheet metal parts and assemblies.
 using System;
 

@@ -1,4 +1,4 @@
-// Written for this build (missing from the repo), from its callers (008 DraftBackground, 011 ExpERP, ...).
+// Written for this build (missing from the repo), from its callers (DraftBackground, ExpERP, ...).
 // One class for all parts: it is partial, so a part that needs more members adds them in its own file.
 namespace VALRETIA.SolidEdge.Basic
 {

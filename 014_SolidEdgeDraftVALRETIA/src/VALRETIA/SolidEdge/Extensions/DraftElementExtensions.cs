@@ -1,4 +1,4 @@
-// Written for this build (missing from the repo), from its callers in 008 (same style as SheetExtensions).
+// Written for this build (missing from the repo), from its callers in DraftBackground (same style as SheetExtensions).
 namespace VALRETIA.SolidEdge.Extensions
 {
     using System.Collections.Generic;

@@ -1,4 +1,5 @@
-// Written for this build (missing from the repo), from its callers (008 SheetTextBoxesUpdater, SheetCalloutsUpdater).
+// Written for this build (missing from the repo), from its callers (DraftBackground's SheetTextBoxesUpdater,
+// SheetCalloutsUpdater).
 namespace VALRETIA.SolidEdge.Model
 {
     using Microsoft.VisualBasic;

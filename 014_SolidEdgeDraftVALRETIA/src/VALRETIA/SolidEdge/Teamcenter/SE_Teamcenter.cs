@@ -1,4 +1,4 @@
-// Written for this build (missing from the repo), from its callers 008 (DraftBackground) and 009 (DrawingFinder).
+// Written for this build (missing from the repo), from its callers DraftBackground and DrawingFinder.
 // One class for all parts: it is partial, so a part that needs more members adds them in its own file.
 namespace VALRETIA.SolidEdge.Teamcenter
 {
@@ -12,11 +12,11 @@ namespace VALRETIA.SolidEdge.Teamcenter
     public static partial class SE_Teamcenter
     {
         /// <summary>
-        /// Connection mode. The parts name the same modes in four families (008: ModeUnknown /
-        /// ModeFilebasedSE / OnLine and TC_*; 009: Standalone / Offline / Online / ConceptOnline;
-        /// 007: ENTERPRISE); the aliases point them at one value each. Order matters: callers
-        /// compare with &lt; OnLine and &gt;= Online; the file-based mode sorts above them, so it
-        /// does not lock commands.
+        /// Connection mode. The parts name the same modes in four families (DraftBackground:
+        /// ModeUnknown / ModeFilebasedSE / OnLine, TC_* and ENTERPRISE; DrawingFinder: Standalone /
+        /// Offline / Online / ConceptOnline); the aliases point them at one value each. Order
+        /// matters: callers compare with &lt; OnLine and &gt;= Online; the file-based mode sorts
+        /// above them, so it does not lock commands.
         /// </summary>
         public enum ETCMode
         {
