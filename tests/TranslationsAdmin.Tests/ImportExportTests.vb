@@ -4,7 +4,7 @@ Imports Xl = DocumentFormat.OpenXml.Spreadsheet
 
 ''' <summary>
 ''' The import merge into a store and the export of a category to a workbook read back.
-''' The store is the default Preferences/Translations.xml that ships with 001 (EN=1, DE=2; LAYERS, PROPERTIES).
+''' The store is the default Preferences/Translations.xml that ships with TranslationsAdmin (EN=1, DE=2; LAYERS, PROPERTIES).
 ''' </summary>
 Public Class ImportExportTests
     Implements IDisposable
