@@ -36,7 +36,7 @@ Public Class FormTransAdmin
 
   Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-    Dim CurrentDefaultCulture As String = ""
+    Dim PrefFolder As String = ""
 
     ' Must run first: it sets Culture for MyNLS and also SE_Version, which GetToolsGlobalPath uses
     ' to build the version-specific machine key.
@@ -64,20 +64,19 @@ Public Class FormTransAdmin
     ' Zuerst im Registry nach globaler Pref suchen
     ' =============================================================
     Dim PathTransFile As String = ""
-    ' Despite the variable name, this holds a folder path, not a culture.
-    CurrentDefaultCulture = GetToolsGlobalPath()
-    PathTransFile = Path.Combine(CurrentDefaultCulture, TransFile)
+    PrefFolder = GetToolsGlobalPath()
+    PathTransFile = Path.Combine(PrefFolder, TransFile)
     ' The global folder is used only if it is set and actually contains the translation file.
     ' Otherwise the relative "Preferences" folder is tried, and it is resolved against the current
     ' working directory.
-    If CurrentDefaultCulture <> "" AndAlso File.Exists(PathTransFile) Then
-      TranslationFileFrom = MyNLS.NLTranslate("TransAdmForm", "GlobalPath", TransFile, CurrentDefaultCulture)
+    If PrefFolder <> "" AndAlso File.Exists(PathTransFile) Then
+      TranslationFileFrom = MyNLS.NLTranslate("TransAdmForm", "GlobalPath", TransFile, PrefFolder)
     Else
       ' Locale preferences suchen
-      CurrentDefaultCulture = "Preferences"
-      PathTransFile = Path.Combine(CurrentDefaultCulture, TransFile)
+      PrefFolder = "Preferences"
+      PathTransFile = Path.Combine(PrefFolder, TransFile)
       If File.Exists(PathTransFile) Then
-        TranslationFileFrom = MyNLS.NLTranslate("TransAdmForm", "LocalPath", TransFile, CurrentDefaultCulture)
+        TranslationFileFrom = MyNLS.NLTranslate("TransAdmForm", "LocalPath", TransFile, PrefFolder)
       Else
         ' Shows the full path so the user can see which working directory was searched. End then
         ' stops the application.
@@ -472,9 +471,8 @@ Public Class FormTransAdmin
 
   '------------------------------------------------
   ' setup of contextmenu is done here
-  Private Sub TranslationList_CellRightClick(ByVal sender As Object, ByVal e As BrightIdeasSoftware.CellRightClickEventArgs) Handles LangKeyList.CellRightClick
+  Private Sub LangKeyList_CellRightClick(ByVal sender As Object, ByVal e As BrightIdeasSoftware.CellRightClickEventArgs) Handles LangKeyList.CellRightClick
 
-    ' Despite its name, this handles right-clicks on LangKeyList, not TranslationList.
     e.MenuStrip = DecideRightClickMenu(e.Model, e.Column)
 
   End Sub

@@ -62,7 +62,7 @@ Public Class NewValuesForm
         End If
     End Sub
 
-    Private Sub NewValuesForm_Validated(sender As Object, e As EventArgs) Handles TBoxValue1.Validated
+    Private Sub TBoxValue1_Validated(sender As Object, e As EventArgs) Handles TBoxValue1.Validated
         ErrorProvider1.SetError(TBoxValue1, "")
     End Sub
 
