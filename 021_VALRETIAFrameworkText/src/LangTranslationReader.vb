@@ -205,12 +205,12 @@ Public Class LangTranslationReader
             ' missing key, so it cannot tell them apart.
             Return ""
         Else
-            Dim str As EnumerableRowCollection(Of DataRow) = (From L As DataRow In Me._LangTrans.Dataset.Tables("P_Translations") _
+            Dim rows As EnumerableRowCollection(Of DataRow) = (From L As DataRow In Me._LangTrans.Dataset.Tables("P_Translations") _
                           Where L.Field(Of Integer)("CategoryID") = CatID And L.Field(Of Integer)("LangID") = LangID And L.Field(Of String)("Keyword") = Key)
-            If (str.Count > 0) Then
+            If (rows.Count > 0) Then
                 ' If the same key appears more than once, only the first row's text is
                 ' returned.
-                Return str.First.Field(Of String)("LocalText")
+                Return rows.First.Field(Of String)("LocalText")
             Else
                 Return ""
             End If
