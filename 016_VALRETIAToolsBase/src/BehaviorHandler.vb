@@ -1,7 +1,7 @@
 ''' <summary>
-''' Step machine of a running command (written for this build from 013's older BehaviorHandler and
-''' the callers in 016, 007 and 008). Step 0 is idle; the behaviour's SwitchFunction does the work of
-''' each step.
+''' Step machine of a running command (written for this build from LngSw's older BehaviorHandler and
+''' the callers in ToolsBase and DraftBackground). Step 0 is idle; the behaviour's SwitchFunction does
+''' the work of each step.
 ''' </summary>
 Public Class BehaviorHandler
 

@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Holds both the ribbon button description and the runtime settings of one command (written for
-''' this build from 013's CommandDefinition and the callers in 008/016).
+''' this build from LngSw's CommandDefinition and the callers in DraftBackground/ToolsBase).
 ''' </summary>
 Public Class CommandDefinition
     Inherits ToolInterfaceInfo

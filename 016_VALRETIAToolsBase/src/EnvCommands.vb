@@ -1,8 +1,8 @@
 Imports System.Collections.ObjectModel
 
 ''' <summary>
-''' The command ids a tool shows in one Solid Edge environment (written for this build from 013's
-''' EnvCommands and the callers in 008/016).
+''' The command ids a tool shows in one Solid Edge environment (written for this build from LngSw's
+''' EnvCommands and the callers in DraftBackground/ToolsBase).
 ''' </summary>
 Public Class EnvCommands
 

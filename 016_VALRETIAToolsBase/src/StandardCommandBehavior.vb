@@ -1,8 +1,8 @@
 ''' <summary>
-''' Base of the command behaviours (written for this build from 013's CommandBehavior and the
-''' callers in 016 and 008). A command without a behaviour of its own gets this one: InitStep moves
-''' to step 1, steps do nothing, mouse and key events are not implemented. Tools override the members
-''' they need.
+''' Base of the command behaviours (written for this build from LngSw's CommandBehavior and the
+''' callers in ToolsBase and DraftBackground). A command without a behaviour of its own gets this
+''' one: InitStep moves to step 1, steps do nothing, mouse and key events are not implemented. Tools
+''' override the members they need.
 ''' </summary>
 Public Class StandardCommandBehavior
 

@@ -1,6 +1,6 @@
 ''' <summary>
-''' Button description of a command (written for this build from 013's ToolInterfaceInfo; 008 casts
-''' its command definitions to it).
+''' Button description of a command (written for this build from LngSw's ToolInterfaceInfo;
+''' DraftBackground casts its command definitions to it).
 ''' </summary>
 Public Class ToolInterfaceInfo
 

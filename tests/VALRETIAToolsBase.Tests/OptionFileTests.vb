@@ -2,7 +2,7 @@ Imports VALRETIA.Framework.Config
 
 ''' <summary>
 ''' The option files of a tool: ToolOptions over ProgramOptions, with an upgrade of an older global
-''' file through VersionableOptions (as 008's MyProgramOptions does it).
+''' file through VersionableOptions (as DraftBackground's MyProgramOptions does it).
 ''' </summary>
 Public Class TestGlobalOptionsV1
     Inherits VersionableOptions
@@ -61,7 +61,7 @@ Public Class GlobalTestOptions
     Public Property GlobalConfig As TestGlobalOptions
 
     ''' <summary>
-    ''' The upgrade of 008 (InitMyProfiles): detach, upgrade from the file's version, write a new file.
+    ''' The upgrade of DraftBackground (InitMyProfiles): detach, upgrade from the file's version, write a new file.
     ''' </summary>
     Public Function UpgradeTo(ByVal fileName As String) As Boolean
         _Options.RemoveGlobalOption(GlobalConfig)
