@@ -5,7 +5,7 @@ Option Infer On
 
 ''' <summary>
 ''' Reads the licences of a licence file (*.lic) once, in the constructor, in the shape of
-''' LicenseRegistryReader. Written for this build from the older reading code (015
+''' LicenseRegistryReader. Written for this build from the older reading code (LicenseCommandVB's
 ''' LicenseTool.ReadLicenseFile and SETools_Licenses.EvaluateLicenseString).
 ''' The file holds leading ";" comment lines, then one encrypted header line (MOD_Crypt) of the form
 ''' "FileVersion:Type:D1:D2:UID1:UID2:...", then one clear line "index:ShortName:Name" for each UID

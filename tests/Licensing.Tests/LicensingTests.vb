@@ -1,7 +1,7 @@
 Imports ELicenseStatus = Licensing.ILicenseProvider.ELicenseStatus
 
 ''' <summary>
-''' The licence layer of 019 as the add-in, the License Manager and the licence command use it.
+''' The licence layer of Licensing as the add-in, the License Manager and the licence command use it.
 ''' Every test shows a refusal or what happens around it; none makes a licence that passes.
 ''' </summary>
 Public Class LicensingTests
