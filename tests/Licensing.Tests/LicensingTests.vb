@@ -74,7 +74,7 @@ Public Class LicensingTests
 
     ''' <summary>
     ''' Setting and resetting the global preferences folder (License Manager and -g): the default
-    ''' folder stays "Preferences" beside the Tools folder after a save (map 019 §5 item 7).
+    ''' folder stays "Preferences" beside the Tools folder after a save.
     ''' </summary>
     <Fact>
     Public Sub GlobalPreferencesFolder_SetAndReset_DefaultStaysBesideTools()
@@ -95,7 +95,7 @@ Public Class LicensingTests
     End Sub
 
     ''' <summary>
-    ''' The live command texts the add-in asks for carry the icon file back (map 019 §5 item 8).
+    ''' The live command texts the add-in asks for carry the icon file back.
     ''' </summary>
     <Fact>
     Public Sub CurrentToolTexts_GiveTheIconFileBack()
