@@ -213,7 +213,7 @@ Partial Public Class CommandHandler
                 Me.CreateForms(_MyOptions)
 
                 ''2. create the Solid Edge command
-                _SECommand = _SEApp.CreateCommand(2)
+                _SECommand = _SEApp.CreateCommand(SolidEdgeConstants.SEFrameworkConstants.igCommand)
 
                 ''3. build the Commandevents needed
                 Me.AddAllHandlers(True, _CmdDefinition.DoMouseEvents, _CmdDefinition.DoKeyboardEvents)
@@ -236,9 +236,9 @@ Partial Public Class CommandHandler
             ''there is no dialog command button to control the tools actions
             ''adhoc start and stop - no 
             If Me._CmdDefinition.RunAndTerminate Then
-                _SECommand = _SEApp.CreateCommand(1)
+                _SECommand = _SEApp.CreateCommand(SolidEdgeConstants.SEFrameworkConstants.igModal)
             Else
-                _SECommand = _SEApp.CreateCommand(2)
+                _SECommand = _SEApp.CreateCommand(SolidEdgeConstants.SEFrameworkConstants.igCommand)
             End If
 
 
@@ -537,14 +537,14 @@ Partial Public Class CommandHandler
         '' Justlike Forms to be on top, if the window is active 
 
         If Me.CmdDefinition.DoDialog AndAlso Me.ActiveDialog IsNot Nothing AndAlso Me.ActiveDialog.DialogFloating Then
-            If _SEApp.WindowState = 1 Then
+            If _SEApp.WindowState = WindowState.WdwStateMinimize Then
                 Me.FormSwitchDisplay(False)
             Else
                 Me.FormSwitchDisplay(True)
                 Me.FormToTop()
             End If
         ElseIf Me.CmdDefinition.DoCommandBar Then
-            If _SEApp.WindowState = 1 Then
+            If _SEApp.WindowState = WindowState.WdwStateMinimize Then
                 Me.FormSwitchDisplay(False)
             Else
                 Me.FormToTop()

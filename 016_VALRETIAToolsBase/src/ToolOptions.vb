@@ -233,7 +233,7 @@ Public MustInherit Class ToolOptions
     ''' -----------------------------------------------------------------------------
     Private Sub InitCommonProfiles()
         'Init Private commonbar
-        _OptionsCommon.PrivateOptType = 3  'case ProgramOptions.PrivateType.Path : raise by 1 if new enum is implemented
+        _OptionsCommon.PrivateOptType = ProgramOptions.OptTypePrivate.ToolPrivateOptions
         _OptionsCommon.PrivatePath = UserPreferencesPath
         _PrivateCommandBarOptions = New ToolCommonCommandBarOptions
         ' The command bar option must be added before InitializePrivate so that it is part of the
@@ -242,9 +242,9 @@ Public MustInherit Class ToolOptions
         _OptionsCommon.InitializePrivate()
 
         'Init Global commonbar
-        _Options.PrivateOptType = 3  'case ProgramOptions.PrivateType.Path : raise by 1 if new enum is implemented
+        _Options.PrivateOptType = ProgramOptions.OptTypePrivate.ToolPrivateOptions
         _Options.PrivatePath = UserPreferencesPath
-        _Options.GlobalOptType = 2   ' Global Path
+        _Options.GlobalOptType = ProgramOptions.OptTypeGlobal.ToolGlobalOptions   ' Global Path
         ' With an empty GlobalPath no global file name is set, and HasGlobalPrefs is False.
         If GlobalPath <> "" Then
             _Options.GlobalFileName = IO.Path.Combine(GlobalPath, OptionsFilename)
