@@ -126,10 +126,8 @@ Public Class CommandBarComboBox
     Public Overrides ReadOnly Property YOffset() As Integer
         Get
             If _WindowsControl IsNot Nothing Then
-                Dim cmb As ComboBox = CType(_WindowsControl, ComboBox)
                 ' The combobox always sits 8 pixels down, whatever its contents.
-                Dim yoff As Integer = 8
-                Return yoff
+                Return 8
             Else
                 Return 0
             End If
