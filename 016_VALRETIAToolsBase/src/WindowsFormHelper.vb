@@ -451,11 +451,11 @@ Public NotInheritable Class WindowsFormHelper
       'If a unbound window is asked to be placed partially off screen...then at lease try the TL corner off screen
       'Actual window update can hand this
       If Not AppRect.Contains(FormScreenPoint) Then
-        tRect = FormScreenPoint.X
-        lRect = FormScreenPoint.Y
-        MoveBackToWorkingArea(tRect, lRect, AppRect, FormRect.Width, FormRect.Height)
-        FormScreenPoint.Y = lRect
-        FormScreenPoint.X = tRect
+        lRect = FormScreenPoint.X
+        tRect = FormScreenPoint.Y
+        MoveBackToWorkingArea(lRect, tRect, AppRect, FormRect.Width, FormRect.Height)
+        FormScreenPoint.Y = tRect
+        FormScreenPoint.X = lRect
       End If
 
       xInAppWindow = FormScreenPoint.X - AppRect.Left
