@@ -47,8 +47,8 @@ Module ToolRegistryHelper
 
     Friend Function GetBaseKey(ByVal fromUserRoot As Boolean, ByVal currentSEVersion As System.Version) As String
         ' A missing version is treated as major 0, which selects the older base path.
-        If currentSEVersion Is Nothing Then Return GetBaseKey(fromUserRoot, CInt(0))
-        Return GetBaseKey(fromUserRoot, CInt(currentSEVersion.Major))
+        If currentSEVersion Is Nothing Then Return GetBaseKey(fromUserRoot, 0)
+        Return GetBaseKey(fromUserRoot, currentSEVersion.Major)
     End Function
 
     Friend Function GetBaseKey(ByVal fromUserRoot As Boolean, ByVal currentSEVersion As Integer) As String

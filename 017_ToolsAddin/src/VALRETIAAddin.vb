@@ -571,7 +571,7 @@ Public Class VALRETIAAddin : Inherits SolidEdgeAddin
         ' The resource name is namespace, dot, file name; namespace "A.B" with
         ' "log4netConfig.xml" gives "A.B.log4netConfig.xml". The name must match the embedded
         ' resource exactly, including case.
-        Dim stream As System.IO.Stream = asm.GetManifestResourceStream(Convert.ToString(assemblyNamespace + Convert.ToString(".")) + configFileName)
+        Dim stream As System.IO.Stream = asm.GetManifestResourceStream(assemblyNamespace + "." + configFileName)
         If stream Is Nothing Then Exit Sub
         log4net.Config.XmlConfigurator.Configure(stream)
         stream.Close()
