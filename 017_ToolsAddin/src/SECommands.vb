@@ -305,12 +305,12 @@ Module SECommands
     ''' gives "C:\Tools".
     ''' </summary>
     Private Function GetExternalProgramPath(StatusBarText As String) As String
-        Dim a2 As String()
+        Dim statusBarLines As String()
         Dim FileDir$ = ""
 
-        a2 = StatusBarText.Split(vbLf)
-        If a2.Count >= 3 Then
-            FileDir = System.IO.Path.GetDirectoryName(a2(2))
+        statusBarLines = StatusBarText.Split(vbLf)
+        If statusBarLines.Count >= 3 Then
+            FileDir = System.IO.Path.GetDirectoryName(statusBarLines(2))
             If System.IO.Directory.Exists(FileDir) Then
                 GetExternalProgramPath = FileDir
             Else
