@@ -59,16 +59,16 @@ Module LicenseTool
         Dim valretiaNLS As VALRETIA.Framework.Text.NLS
 
         Dim myParser = New CommandParser(My.Application.Info.Title)
-        Dim ExitCode As EExitCode = 0
+        Dim ExitCode As EExitCode = EExitCode.Success
         Dim installedTools As SEAddinTools = Nothing
 
-        myParser.Argument("f", "filename", "License File Name", "Path to license file", 1,
+        myParser.Argument("f", "filename", "License File Name", "Path to license file", CommandParser.FLAG_VALUE,
                           Sub(p, v) LicenseFile = v)
         myParser.Argument("q", "query", "Query existing licenses", Sub(p, v) query = True)
         myParser.Argument("o", "off", "Switch off tools, format <x>[:<y>:...] (x, y are tool numbers or tool short names)",
-                         "switch off tool", 1,
+                         "switch off tool", CommandParser.FLAG_VALUE,
                          Sub(p, v) SwitchOff = v)
-        myParser.Argument("g", "global", "Path to global preference files", "global preferences path", 1,
+        myParser.Argument("g", "global", "Path to global preference files", "global preferences path", CommandParser.FLAG_VALUE,
                           Sub(p, v) globalPath = v)
         myParser.Argument("v", "Verbose", "Verbose output", Sub(p, v) verbose = True)
         myParser.Argument("?", "help", "Shows the help screen.", 4,
