@@ -73,7 +73,7 @@ Module LicenseTool
                         backToNormal = True
                     Else
                         Console.WriteLine("Global preference path not found!!  " & globalPath)
-                        Environment.ExitCode = 7
+                        Environment.ExitCode = EExitCode.InvalidGlobalPath
                         Exit Sub
                     End If
                 End If
@@ -94,13 +94,13 @@ Module LicenseTool
 
                     If VALRETIATools.ToolErrors <> "" Then
                         Console.WriteLine("Errors while loading VALRETIA SE Tools" & vbCrLf & VALRETIATools.ToolErrors)
-                        Environment.ExitCode = 10
+                        Environment.ExitCode = EExitCode.VALRETIAToolsLoadError
                         Exit Sub
                     End If
                 End If
             Else
                 Console.WriteLine("Install Solid Edge first")
-                Environment.ExitCode = 8
+                Environment.ExitCode = EExitCode.NoSolidEdge
                 Exit Sub
             End If
             If query Then
