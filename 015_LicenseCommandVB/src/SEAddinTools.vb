@@ -117,8 +117,7 @@ Friend Class SEAddinTools
 
 	Public ReadOnly Property Tools As List(Of SEAddinToolInfo)
 		Get
-			Dim aList = _SEAddinTools.Values.ToList
-			Return aList
+			Return _SEAddinTools.Values.ToList
 		End Get
 	End Property
 
@@ -161,8 +160,7 @@ Friend Class SEAddinTools
 
 	Public ReadOnly Property ToolPath As String
 		Get
-			Dim aValue = _ToolPath
-			Return aValue
+			Return _ToolPath
 		End Get
 	End Property
 
