@@ -66,7 +66,7 @@ Friend Class InternetHelper
         Try
             System.Net.ServicePointManager.Expect100Continue = True
             ' This replaces the protocol set for the whole process, not just for this request.
-            System.Net.ServicePointManager.SecurityProtocol = CType(3072, SecurityProtocolType) '#Type "3072" is TLS 1.2, just use "Tls12" '#
+            System.Net.ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
             Dim request As HttpWebRequest = DirectCast(WebRequest.Create(url), HttpWebRequest)
             request.Method = "HEAD"
             Dim response As HttpWebResponse = DirectCast(request.GetResponse(), HttpWebResponse)
@@ -91,7 +91,7 @@ Friend Class InternetHelper
         End Try
         Dim clsWebClient As System.Net.WebClient = New System.Net.WebClient()
         System.Net.ServicePointManager.Expect100Continue = True
-        System.Net.ServicePointManager.SecurityProtocol = CType(3072, System.Net.SecurityProtocolType) '#Type "3072" is TLS 1.2, just use "Tls12" '#
+        System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12
 
         Try
             logger.InfoFormat($"Download file: {fileURL}")

@@ -761,7 +761,7 @@ Friend Class SEAddinToolInfo
                 ' context is fixed at 1.
                 _StatusBarTexts.Add(v0Tool.GetCommandDescription(c))
                 _ToolTipTexts.Add(v0Tool.GetCommandText(c))
-                _HelpContexts.Add(1)
+                _HelpContexts.Add(DEFAULT_HELP_CONTEXT)
 
             Catch ex As Exception
                 'error in read command info
