@@ -119,7 +119,7 @@ Friend Class ToolHelp
             toolHelpFile = addinTools.Item(ToolID).ToolHelpFile
             ' IDs of 100 and above use their own help file under the local help path instead of
             ' the versioned help tree.
-            isLocal = CBool(ToolID >= 100)
+            isLocal = ToolID >= 100
             ' Only the Build part is used below, as the number in the tool folder name.
             toolVersion = New Version(addinTools.Item(ToolID).AsmVersionNumber)
             toolCmdName = ""
