@@ -29,7 +29,7 @@ Public Class FrmMain
 	Private _WaitForUserChanges As Boolean
 
     Private _MyPreferencesForm As Preferences
-	Private _MyTooInfoForm As ToolInfo
+	Private _MyToolInfoForm As ToolInfo
 
 	Private _LangToolStripItems As List(Of ToolStripMenuItem)
 
@@ -228,26 +228,26 @@ HandleErr:
 		Dim TheToolKey As Integer, TheTool As SEAddinToolInfo, HelpURL As String, StartLink As String = ""
         Dim commandCount As Short, cmdInfoList As List(Of ToolCommandInfoHelper), cmdInfo As ToolCommandInfoHelper
 
-        If _MyTooInfoForm Is Nothing Then
-            _MyTooInfoForm = New ToolInfo
+        If _MyToolInfoForm Is Nothing Then
+            _MyToolInfoForm = New ToolInfo
         End If
 
-        _MyTooInfoForm.GlobalInfo.Clear()
-		_MyTooInfoForm.ProgramOptions = _ProgOptions
+        _MyToolInfoForm.GlobalInfo.Clear()
+		_MyToolInfoForm.ProgramOptions = _ProgOptions
 		If lvwProducts.SelectedItems.Count > 0 Then
 			TheToolKey = lvwProducts.SelectedItems(0).Tag
 			If _MyTools.ContainsKey(TheToolKey) Then
 				TheTool = _MyTools.Item(TheToolKey)
 
-				_MyTooInfoForm.Text = _MyNLS.GetNLString("ToolsInfo.ToolInfo", NLSErr, TheTool.AsmName)
-				_MyTooInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.ToolName", NLSErr), TheTool.SEToolInfo.ToolName))
+				_MyToolInfoForm.Text = _MyNLS.GetNLString("ToolsInfo.ToolInfo", NLSErr, TheTool.AsmName)
+				_MyToolInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.ToolName", NLSErr), TheTool.SEToolInfo.ToolName))
 
-				_MyTooInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.FileVersion", NLSErr), TheTool.FileVersion))
-				_MyTooInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.ToolInternalName", NLSErr), TheTool.SEToolInfo.ToolShortName))
-				_MyTooInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.ToolDescription", NLSErr), TheTool.SEToolInfo.ToolDescription))
-				_MyTooInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.ToolID", NLSErr), TheTool.SEToolInfo.ToolIndex.ToString))
-				_MyTooInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.ToolLanguage", NLSErr), TheTool.SEToolInfo.DefaultLanguage))
-				_MyTooInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.ToolLicense", NLSErr), GetLicenseString(TheTool)))
+				_MyToolInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.FileVersion", NLSErr), TheTool.FileVersion))
+				_MyToolInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.ToolInternalName", NLSErr), TheTool.SEToolInfo.ToolShortName))
+				_MyToolInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.ToolDescription", NLSErr), TheTool.SEToolInfo.ToolDescription))
+				_MyToolInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.ToolID", NLSErr), TheTool.SEToolInfo.ToolIndex.ToString))
+				_MyToolInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.ToolLanguage", NLSErr), TheTool.SEToolInfo.DefaultLanguage))
+				_MyToolInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.ToolLicense", NLSErr), GetLicenseString(TheTool)))
 
 				' The tool is initialized with the preferences and local help paths before its
 				' help file and command lists are read below.
@@ -270,15 +270,15 @@ HandleErr:
                 ' An empty help URL is shown as "??" followed by the start link.
                 If HelpURL = "" Then
                     ' Maybe beta version then
-                    _MyTooInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.GlobalNameHelp", NLSErr), "??" & StartLink))
+                    _MyToolInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.GlobalNameHelp", NLSErr), "??" & StartLink))
                 Else
-                    _MyTooInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.GlobalNameHelp", NLSErr), HelpURL))
+                    _MyToolInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.GlobalNameHelp", NLSErr), HelpURL))
                 End If
-                _MyTooInfoForm.HelpLink = HelpURL
-                _MyTooInfoForm.StartLink = StartLink
+                _MyToolInfoForm.HelpLink = HelpURL
+                _MyToolInfoForm.StartLink = StartLink
 
                 commandCount = TheTool.CommandCount
-                _MyTooInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.ToolCommands", NLSErr), commandCount.ToString))
+                _MyToolInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.ToolCommands", NLSErr), commandCount.ToString))
 
                 cmdInfoList = New List(Of ToolCommandInfoHelper)
                 If TheTool.Commands.Count > 0 Then
@@ -299,33 +299,33 @@ HandleErr:
                 End If
 
                 If TheTool.SEToolInfo.HasValidID = False Then
-                    _MyTooInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.WrongToolID", NLSErr, ""), TheTool.SEToolInfo.ToolIndex))
+                    _MyToolInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.WrongToolID", NLSErr, ""), TheTool.SEToolInfo.ToolIndex))
                 End If
                 If TheTool.SEToolInfo.HasValidVersion = False Then
-                    _MyTooInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.WrongToolVersion", NLSErr, ""), TheTool.SEToolInfo.ToolSEVersion))
+                    _MyToolInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.WrongToolVersion", NLSErr, ""), TheTool.SEToolInfo.ToolSEVersion))
 
                 End If
 
-                _MyTooInfoForm.SetupCommandList(cmdInfoList, _MyNLS)
-                _MyTooInfoForm.ShowDialog()
+                _MyToolInfoForm.SetupCommandList(cmdInfoList, _MyNLS)
+                _MyToolInfoForm.ShowDialog()
 
 
             Else
                 MsgBox(_MyNLS.GetNLString("ToolsInfo.ToolNotFound", NLSErr), MsgBoxStyle.Exclamation)
             End If
         Else
-            _MyTooInfoForm.Text = _MyNLS.GetNLString("ToolsInfo.ToolsInfo", NLSErr, "")
+            _MyToolInfoForm.Text = _MyNLS.GetNLString("ToolsInfo.ToolsInfo", NLSErr, "")
             If _MyTools.Count > 0 Then
-                _MyTooInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.GlobalNamePath", NLSErr), _MyTools.ToolPath))
-                _MyTooInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.GlobalNamePreferences", NLSErr), _MyTools.GlobalPathInfos.PreferencesPath))
+                _MyToolInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.GlobalNamePath", NLSErr), _MyTools.ToolPath))
+                _MyToolInfoForm.GlobalInfo.Add(New ToolGlobalInfoHelper(_MyNLS.GetNLString("ToolsInfo.GlobalNamePreferences", NLSErr), _MyTools.GlobalPathInfos.PreferencesPath))
 
                 HelpURL = _MyTools.ToolHelp.GetReleaseHelpURL(StartLink)
-                _MyTooInfoForm.HelpLink = HelpURL
-                _MyTooInfoForm.StartLink = StartLink
+                _MyToolInfoForm.HelpLink = HelpURL
+                _MyToolInfoForm.StartLink = StartLink
 
-                _MyTooInfoForm.SetupToolList(_MyTools.Tools, _MyNLS)
+                _MyToolInfoForm.SetupToolList(_MyTools.Tools, _MyNLS)
 
-                _MyTooInfoForm.ShowDialog()
+                _MyToolInfoForm.ShowDialog()
             Else
                 MsgBox(_MyNLS.GetNLString("ToolsInfo.NoTools", NLSErr), MsgBoxStyle.Information)
             End If
