@@ -253,11 +253,10 @@ HandleErr:
 				' help file and command lists are read below.
 				TheTool.DoInitialize(Nothing, Nothing, _MyTools.GlobalPathInfos.PreferencesPath, _MyTools.ToolHelp.LocalHelpPath)
 
-				Dim ITest As Integer = TheTool.ToolKeyIndex
 				' Keys of 100 and above are the VAR tools added by DisplayLicenseModel. Here they
 				' take the local help path, and SaveToolChecksToReg does not require a license for
 				' them.
-				Dim HasLocalHtmlHelp As Boolean = (ITest >= 100)
+				Dim HasLocalHtmlHelp As Boolean = (TheTool.ToolKeyIndex >= 100)
 
 				HelpURL = ""
 				Dim SetupVersion As New Version(TheTool.FileVersion)
