@@ -2,7 +2,7 @@ Option Strict On
 Option Explicit On
 
 ''' <summary>
-''' Options of the macro tool, written for this build from its callers: the commands configured in
+''' Options of the macro tool: the commands configured in
 ''' the global preferences GlobalPath\MacRun.xml (GlobalConfig); the tool keeps no private settings.
 ''' </summary>
 Public Class MyProgramOptions

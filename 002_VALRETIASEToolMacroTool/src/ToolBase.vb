@@ -2,7 +2,7 @@ Option Strict On
 Option Explicit On
 
 ''' <summary>
-''' Helpers of the macro tool, written for this build from their callers in ToolClass.vb.
+''' Helpers of the macro tool.
 ''' </summary>
 Module ToolBase
     Public Const MY_SHORT_NAME As String = "MacRun"

@@ -3,8 +3,8 @@ Option Explicit On
 Imports VALRETIATool
 
 ''' <summary>
-''' Identity of the macro tool reported to the host, written for this build from its own code
-''' (short name MacRun, texts VALRETIATool.ToolName/ToolDesc of its language file). The tool needs a
+''' Identity of the macro tool reported to the host (short name MacRun, texts
+''' VALRETIATool.ToolName/ToolDesc of its language file). The tool needs a
 ''' licence (index 23, taken by no other tool); no Solid Edge version is required (its version check
 ''' passes any version).
 ''' </summary>
