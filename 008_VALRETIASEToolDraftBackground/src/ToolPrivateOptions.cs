@@ -1,4 +1,3 @@
-// Written for this build (missing from the repo), from its callers (ToolBehavior_Updater, the replace viewers).
 using System.Collections.Generic;
 using System.ComponentModel;
 

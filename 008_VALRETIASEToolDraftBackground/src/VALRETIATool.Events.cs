@@ -1,4 +1,4 @@
-// Written for this build: the missing half of the partial class VALRETIATool (the event handlers are in VALRETIATool.cs).
+// The event registration of the partial class VALRETIATool (the event handlers are in VALRETIATool.cs).
 namespace VALRETIA.SETool.DraftBackground
 {
     public partial class VALRETIATool

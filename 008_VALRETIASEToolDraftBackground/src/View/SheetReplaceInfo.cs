@@ -1,4 +1,3 @@
-// Written for this build (missing from the repo), from its callers (BackgroundUpdater, the replace viewers, the info report).
 using System.Collections.Generic;
 using System.Linq;
 using VALRETIA.SolidEdge.Model.SESheets1;
