@@ -1,8 +1,8 @@
 Imports BrightIdeasSoftware
 
 ''' <summary>
-''' The drawing finder dialog in its plainest working form (written for this build from the helpers
-''' that serve it: ElementData, ObjectListViewHelper, ModelFilter, ToolHelper). It reads the active
+''' The drawing finder dialog on the helpers that serve it (ElementData, ObjectListViewHelper,
+''' ModelFilter, ToolHelper). It reads the active
 ''' part, sheet metal part or assembly, lists every model with its drawings, filters the list by
 ''' element type, shows only the checked occurrences in the assembly and queues the checked drawings,
 ''' which VALRETIATool.AfterCommandRun opens after the command.

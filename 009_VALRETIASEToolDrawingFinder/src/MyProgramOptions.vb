@@ -1,8 +1,7 @@
 Imports System.ComponentModel
 
 ''' <summary>
-''' Options of the tool (written for this build from the callers in VALRETIATool, ModelInfoFactory
-''' and ObjectListViewHelper): the private options under AppData\TeldaVio\SE_Tools and the global
+''' Options of the tool: the private options under AppData\TeldaVio\SE_Tools and the global
 ''' preferences file DftMgr.xml in the folder given by the add-in, on 016's ToolOptions.
 ''' </summary>
 Friend Class MyProgramOptions

@@ -1,6 +1,5 @@
 ''' <summary>
-''' Constants and small helpers shared by the whole tool (written for this build from the callers in
-''' VALRETIATool, ElementData and SEAssemblyBaseParser).
+''' Constants and small helpers shared by the whole tool.
 ''' </summary>
 Friend Module ToolBase
 

@@ -1,10 +1,9 @@
 Imports System.Collections.ObjectModel
 
 ''' <summary>
-''' The command list, the environment mapping and the running command of the tool (written for this
-''' build from VALRETIATool's calls, after 013's and 010's ToolCommands). The one command shows the
-''' drawing finder dialog while the Solid Edge command is active and ends the command when the dialog
-''' closes; the drafts it queued are opened afterwards (VALRETIATool.AfterCommandRun).
+''' The command list, the environment mapping and the running command of the tool. The one command
+''' shows the drawing finder dialog while the Solid Edge command is active and ends the command when
+''' the dialog closes; the drafts it queued are opened afterwards (VALRETIATool.AfterCommandRun).
 ''' </summary>
 Friend Class ToolCommands
     Private _CommandDefinitions As List(Of ToolInterfaceInfo)

@@ -1,8 +1,8 @@
 Imports VALRETIATool.VALRETIAToolInterfaces2
 
 ''' <summary>
-''' Identity and language texts of the tool reported to the loader (written for this build from the
-''' tool's own code: short name DftMgr, texts from its NLS keys). The name and description start in
+''' Identity and language texts of the tool reported to the loader (short name DftMgr, texts from its
+''' NLS keys). The name and description start in
 ''' English and are replaced by the translated texts whenever a language is set.
 ''' </summary>
 Public Class VALRETIAToolInfo
