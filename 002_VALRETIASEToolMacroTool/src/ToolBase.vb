@@ -15,7 +15,7 @@ Module ToolBase
     ''' <summary>
     ''' The language folder of the tool. The commands are configured per site in the global
     ''' preferences, so their texts may lie there too: GlobalPath\Languages or GlobalPath when one
-    ''' of them holds a MacRun language file, else the add-in's Languages folder (016 ToolBaseFunctions).
+    ''' of them holds a MacRun language file, else the add-in's Languages folder (ToolsBase's ToolBaseFunctions).
     ''' </summary>
     Friend Function GetLanguageSourceGlobal(ByVal Startpath As String, ByVal GlobalPath As String) As String
         If GlobalPath <> "" Then
