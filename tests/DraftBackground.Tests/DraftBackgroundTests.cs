@@ -1,4 +1,4 @@
-// Tests of the DraftBackground tool (008 + 007) on the SE stand-in, with hand-written drafts (Data/*.dft).
+// Tests of the DraftBackground tool on the SE stand-in, with hand-written drafts (Data/*.dft).
 using System;
 using System.Collections.Generic;
 using System.IO;
