@@ -2,7 +2,7 @@ Imports System.ComponentModel
 
 ''' <summary>
 ''' Options of the tool: the private options under AppData\TeldaVio\SE_Tools and the global
-''' preferences file DftMgr.xml in the folder given by the add-in, on 016's ToolOptions.
+''' preferences file DftMgr.xml in the folder given by the add-in, on ToolsBase's ToolOptions.
 ''' </summary>
 Friend Class MyProgramOptions
     Inherits VALRETIA.ToolsBase.ToolOptions

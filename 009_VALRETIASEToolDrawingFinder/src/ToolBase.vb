@@ -33,7 +33,7 @@ Friend Module ToolBase
 End Module
 
 ''' <summary>
-''' The post actions of this tool: 016's PostActionInfo plus the list of drafts to open after the
+''' The post actions of this tool: ToolsBase's PostActionInfo plus the list of drafts to open after the
 ''' command.
 ''' </summary>
 Friend Class PostActionInfo
