@@ -183,7 +183,7 @@ namespace VALRETIA.SETool.DraftBackground.View
 
             // Rebuilds the rows from the updater after the edits were pushed in, then hands them
             // to the viewer.
-            _Replaces = _Replaces = GetReplaceViewModel(Updater.GetUpdater<BackgroundUpdater>());
+            _Replaces = GetReplaceViewModel(Updater.GetUpdater<BackgroundUpdater>());
             _ReplaceViewer.SetModelData(_Replaces);
 
         }
