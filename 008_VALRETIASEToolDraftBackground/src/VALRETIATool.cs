@@ -120,7 +120,7 @@ namespace VALRETIA.SETool.DraftBackground
             if ((SEAddin == null) && (SEAppl == null))
                 _CommandsUnlocked = true;
             else
-                _CommandsUnlocked = CheckSEVersion(_SEApplication, 226, 226);
+                _CommandsUnlocked = CheckSEVersion(_SEApplication, ToolBase.MY_SE_VERSION, ToolBase.MY_SE_MAX_VERSION);
 
             //   get nls utility for debug output
             if (_Nls == null)

@@ -191,7 +191,7 @@ namespace VALRETIA.SETool.DraftBackground.View
         // Private Methods
         private void FormInitialization(NLS toolNLS, MyProgramOptions options)
         {
-            this.MinimumSize = new Size(400, 300);
+            this.MinimumSize = new Size(ToolBase.FORM_MIN_WIDTH, ToolBase.FORM_MIN_HEIGHT);
 
             toolStrip1.ShowItemToolTips = true;
 
@@ -361,8 +361,8 @@ namespace VALRETIA.SETool.DraftBackground.View
 
             // Default offsets for SetFormMode, which may change left and top; the results are
             // written back to the dialog info.
-            WindowsFormHelper.DefaultLeftOffset = 10;
-            WindowsFormHelper.DefaultTopOffset = 120;
+            WindowsFormHelper.DefaultLeftOffset = ToolBase.FORM_DEF_X;
+            WindowsFormHelper.DefaultTopOffset = ToolBase.FORM_DEF_Y;
             WindowsFormHelper.SetFormMode(this, toolCommandHandler.SEApplication, changePosition, dialogInfo.DialogFloating, ref left, ref top);
 
             dialogInfo.Left = left;
