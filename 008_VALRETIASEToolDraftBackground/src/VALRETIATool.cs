@@ -226,32 +226,32 @@ namespace VALRETIA.SETool.DraftBackground
 
         public string GetCommandText(short i)
         {
-            return ((ToolInterfaceInfo)_ToolCommands.CommandDefinitions[i]).CommandText;
+            return _ToolCommands.CommandDefinitions[i].CommandText;
         }
 
         public string GetCommandDescription(short i)
         {
-            return ((ToolInterfaceInfo)_ToolCommands.CommandDefinitions[i]).CommandToolTip;
+            return _ToolCommands.CommandDefinitions[i].CommandToolTip;
         }
 
         public string GetCommandStatusBar(short i)
         {
-            return ((ToolInterfaceInfo)_ToolCommands.CommandDefinitions[i]).CommandStatusText;
+            return _ToolCommands.CommandDefinitions[i].CommandStatusText;
         }
 
         public string GetCommandGroup(short i)
         {
-            return ((ToolInterfaceInfo)_ToolCommands.CommandDefinitions[i]).CommandGroup;
+            return _ToolCommands.CommandDefinitions[i].CommandGroup;
         }
 
         public string GetCommandIconFile(short i)
         {
-            return ((ToolInterfaceInfo)_ToolCommands.CommandDefinitions[i]).CommandIcon;
+            return _ToolCommands.CommandDefinitions[i].CommandIcon;
         }
 
         public int GetCommandStyle(short i)
         {
-            return ((ToolInterfaceInfo)_ToolCommands.CommandDefinitions[i]).CommandStyle;
+            return _ToolCommands.CommandDefinitions[i].CommandStyle;
         }
 
         public int GetHelpContext(short i)
