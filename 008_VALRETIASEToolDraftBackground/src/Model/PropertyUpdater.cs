@@ -1,8 +1,8 @@
 using System.Collections.Generic;
-using The = global::System.Reflection.MethodBase;
-using log = global::log4net.LogManager;
+using MethodBase = global::System.Reflection.MethodBase;
+using LogManager = global::log4net.LogManager;
 using global::VALRETIA.SolidEdge.Basic;
-using Collection = global::SolidEdgeFramework_VALRETIA.PropertySets;
+using PropertySets = global::SolidEdgeFramework_VALRETIA.PropertySets;
 using Prop = global::SolidEdgeFramework_VALRETIA.Property;
 using base_helper = VALRETIA.ToolsBase.ToolBaseFunctions;
 using SE_Doc = SolidEdgeFramework_VALRETIA.SolidEdgeDocument;
@@ -26,7 +26,7 @@ namespace VALRETIA.SETool.DraftBackground.Model
 		private PropertyUpdater () { }
 		public PropertyUpdater( bool enabled, ToolGlobalOptions opts )
 		{
-			_Logger = log.GetLogger(The.GetCurrentMethod().DeclaringType);
+			_Logger = LogManager.GetLogger(MethodBase.GetCurrentMethod().DeclaringType);
 			_IsEnabled = enabled;
 			_ReadNamesFromTemplate = true;
 			_RequiredPropNames = opts.CustomProperties;
@@ -54,7 +54,7 @@ namespace VALRETIA.SETool.DraftBackground.Model
 			_TemplatePropNames = new List<string>();
 			if ( _ReadNamesFromTemplate )
 			{
-				Collection templateProperties = templateDocument.Properties as Collection;
+				PropertySets templateProperties = templateDocument.Properties as PropertySets;
 				SolidEdgeFramework_VALRETIA.Properties properties = templateProperties.Item( "Custom" );
 				foreach ( Prop p in properties )
 				{
