@@ -302,19 +302,19 @@ namespace VALRETIA.SETool.DraftBackground.View
 
         private void olv_FormatRow(object sender, FormatRowEventArgs e)
         {
-            SheetReplaceInfo trainedForRecord = e.Model as SheetReplaceInfo;
+            SheetReplaceInfo replaceInfo = e.Model as SheetReplaceInfo;
 
-            if(trainedForRecord == null) return;
+            if(replaceInfo == null) return;
 
             // Rows with several candidates turn on cell format events, so FormatCell can colour
             // just the template cells.
-            if (trainedForRecord.Replacements.Count > 1)
+            if (replaceInfo.Replacements.Count > 1)
             {
                 e.UseCellFormatEvents = true;
             }
 
             // A missing template match colours the whole row, so unmatched sheets stand out.
-            if (string.IsNullOrEmpty(trainedForRecord.ReplaceName))
+            if (string.IsNullOrEmpty(replaceInfo.ReplaceName))
             {
                 e.Item.BackColor = Color.MistyRose;
                 return;
@@ -329,11 +329,11 @@ namespace VALRETIA.SETool.DraftBackground.View
                 && e.Column.Name != Enum.GetName(typeof(ListColumnInfo.EColumns), ListColumnInfo.EColumns.TemplateDescription))
             { return; }
 
-            SheetReplaceInfo trainedForRecord = e.Model as SheetReplaceInfo;
+            SheetReplaceInfo replaceInfo = e.Model as SheetReplaceInfo;
 
-            if (trainedForRecord == null) return;
+            if (replaceInfo == null) return;
 
-            if (trainedForRecord.Replacements.Count > 1)
+            if (replaceInfo.Replacements.Count > 1)
             {
                 e.SubItem.BackColor = Color.YellowGreen;
                 e.SubItem.ForeColor = Color.Black;

@@ -254,16 +254,16 @@ namespace VALRETIA.SETool.DraftBackground.View
 
         private void olv_FormatRow(object sender, FormatRowEventArgs e)
         {
-            SheetReplaceInfo trainedForRecord = e.Model as SheetReplaceInfo;
+            SheetReplaceInfo replaceInfo = e.Model as SheetReplaceInfo;
 
-            if (trainedForRecord == null) return;
+            if (replaceInfo == null) return;
 
-            if (trainedForRecord.Replacements.Count > 1)
+            if (replaceInfo.Replacements.Count > 1)
             {
                 e.UseCellFormatEvents = true;
             }
 
-            if (string.IsNullOrEmpty(trainedForRecord.ReplaceName))
+            if (string.IsNullOrEmpty(replaceInfo.ReplaceName))
             {
                 // In this viewer an unmatched row is shown light blue rather than in the warning
                 // colour.
@@ -280,11 +280,11 @@ namespace VALRETIA.SETool.DraftBackground.View
                 && e.Column.Name != Enum.GetName(typeof(ListColumnInfo.EColumns), ListColumnInfo.EColumns.TemplateDescription))
             { return; }
 
-            SheetReplaceInfo trainedForRecord = e.Model as SheetReplaceInfo;
+            SheetReplaceInfo replaceInfo = e.Model as SheetReplaceInfo;
 
-            if (trainedForRecord == null) return;
+            if (replaceInfo == null) return;
 
-            if (trainedForRecord.Replacements.Count > 1)
+            if (replaceInfo.Replacements.Count > 1)
             {
                 e.SubItem.BackColor = Color.YellowGreen;
                 e.SubItem.ForeColor = Color.Black;
