@@ -132,7 +132,7 @@ Friend Class ElementData
             ' ===========================================================================================================
             ' Variante mit TraverseByOcc und One-Go ( Achtung vor Performance + Visibility TRUE !!!!! )
             ' ===========================================================================================================
-            AsmParser.ParserOptions.SEVersion = 226
+            AsmParser.ParserOptions.SEVersion = ToolBase.MY_SE_VERSION
 
             Dim BaseParser As SEAssemblyBaseParser = TryCast(AsmParser, SEAssemblyBaseParser)
             BaseParser.ParserOptions.MaximumAssemblyLevel = Me.MaximalAsmLevelToRead

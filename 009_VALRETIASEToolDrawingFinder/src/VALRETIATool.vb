@@ -155,7 +155,7 @@ Public Class VALRETIATool
             ' TestVersion is not zero, so the main version must equal 226 exactly and MaxVersion
             ' is not used. The events are assigned only when the check passes, because assigning
             ' the WithEvents field subscribes the BeforeCommandRun and AfterCommandRun handlers.
-            _CommandsUnlocked = CheckSEVersion(_SEApplication, 226, 226)
+            _CommandsUnlocked = CheckSEVersion(_SEApplication, ToolBase.MY_SE_VERSION, 226)
             If _CommandsUnlocked Then _EdgeAppEvents = _SEApplication.ApplicationEvents
         End If
         'create information for post command actions
