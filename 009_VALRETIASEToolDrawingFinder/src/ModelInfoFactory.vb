@@ -86,16 +86,14 @@ Class ModelInfoFactory
         Select Case MgmMode
             Case BaseModelInfo.EManagedMode.Unmanaged,
                  BaseModelInfo.EManagedMode.BuildIn
-                Dim moi As BaseModelInfo = New FileSystemModelInfo(OccDocInfo, MgmMode, UnmangedDirectoryList, TopDoc)
-                Return moi
+                Return New FileSystemModelInfo(OccDocInfo, MgmMode, UnmangedDirectoryList, TopDoc)
             Case BaseModelInfo.EManagedMode.TeamcenterOffline,
                  BaseModelInfo.EManagedMode.TeamcenterLoggedIn, BaseModelInfo.EManagedMode.TeamcenterConcept
                 ' The Teamcenter connection comes from the top document's application. Sub-level
                 ' calls reuse oTC and CachePath from the last top-level call, so in Teamcenter
                 ' modes a top-level call must come first.
                 InitTeamcenter(TopDoc.Application)
-                Dim moi As BaseModelInfo = New TeamcenterModelInfo(OccDocInfo, MgmMode, oTC, CachePath)
-                Return moi
+                Return New TeamcenterModelInfo(OccDocInfo, MgmMode, oTC, CachePath)
             Case Else
                 Return Nothing
         End Select
@@ -106,12 +104,10 @@ Class ModelInfoFactory
         Select Case MgmMode
             Case BaseModelInfo.EManagedMode.Unmanaged,
                  BaseModelInfo.EManagedMode.BuildIn
-                Dim moi As BaseModelInfo = New FileSystemModelInfo(OccDocInfo, MgmMode, UnmangedDirectoryList, SubDoc)
-                Return moi
+                Return New FileSystemModelInfo(OccDocInfo, MgmMode, UnmangedDirectoryList, SubDoc)
             Case BaseModelInfo.EManagedMode.TeamcenterOffline,
                  BaseModelInfo.EManagedMode.TeamcenterLoggedIn, BaseModelInfo.EManagedMode.TeamcenterConcept
-                Dim moi As BaseModelInfo = New TeamcenterModelInfo(OccDocInfo, MgmMode, oTC, CachePath)
-                Return moi
+                Return New TeamcenterModelInfo(OccDocInfo, MgmMode, oTC, CachePath)
             Case Else
                 Return Nothing
         End Select
