@@ -145,7 +145,7 @@ Friend Class OccurrenceNodeInfo
                             ' non-graphic even if those reads throw. The exception is swallowed
                             ' and value and description keep their defaults.
                             _QuantityNonGraphic = True
-                            'DRF-24  Use the volume quanity information if set
+                            'Use the volume quanity information if set
                             If occDoc.HasNonGraphicQuantity Then
                                 _QuantityValue = thisOcc.NongraphicQuantity
                                 _QuantityDescription = thisOcc.NongraphicDescription
@@ -236,7 +236,7 @@ Friend Class OccurrenceNodeInfo
                     If occDoc.IsNonGraphic Then
                         _QuantityCount = 0
                         Try
-                            'DRF-24  Use the volume quanity information if set
+                            'Use the volume quanity information if set
                             If occDoc.HasNonGraphicQuantity Then
                                 ' SubOccurrence quantities are read through ThisAsOccurrence.
                                 ' Failures are swallowed as in the Occurrence constructor.
