@@ -59,7 +59,7 @@ Public Class VALRETIATool
         Else
             ' With TestVersion 0 CheckSEVersion returns True without reading the version, so any
             ' application unlocks the commands.
-            _CommandsUnlocked = CheckSEVersion(m_SEApplication, 0)
+            _CommandsUnlocked = CheckSEVersion(m_SEApplication, ToolBase.MY_SE_VERSION)
         End If
 
 
