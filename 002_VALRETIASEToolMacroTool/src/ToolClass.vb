@@ -225,8 +225,8 @@ Public Class VALRETIATool
         m_CommandGroups = Nothing
         m_CommandIcons = Nothing
         m_CommandStyles = Nothing
-        For RC As Integer = 0 To m_Environments.Length - 1
-            m_Environments(RC).CommandIdxs = Nothing
+        For i As Integer = 0 To m_Environments.Length - 1
+            m_Environments(i).CommandIdxs = Nothing
         Next
         m_Environments = Nothing
         m_Nls = Nothing
@@ -310,11 +310,11 @@ Public Class VALRETIATool
     ''' </summary>
     Public Function GetEnvironmentCommands(ByVal EnvCatid As String) As System.Collections.ObjectModel.Collection(Of Integer) Implements VALRETIAToolInterfaces1.IPBUTool.GetEnvironmentCommands
         Dim l As System.Collections.ObjectModel.Collection(Of Integer) = Nothing
-        For RC As Integer = 0 To m_Environments.Length - 1
-            If EnvCatid.ToLower = m_Environments(RC).EnvCatid Then
+        For i As Integer = 0 To m_Environments.Length - 1
+            If EnvCatid.ToLower = m_Environments(i).EnvCatid Then
                 l = New System.Collections.ObjectModel.Collection(Of Integer)
-                If m_Environments(RC).CommandIdxs Is Nothing Then Exit For
-                For Each ci As Integer In m_Environments(RC).CommandIdxs
+                If m_Environments(i).CommandIdxs Is Nothing Then Exit For
+                For Each ci As Integer In m_Environments(i).CommandIdxs
                     l.Add(ci)
                 Next
                 Exit For
