@@ -2,7 +2,7 @@ Option Strict On
 Option Explicit On
 
 ''' <summary>
-''' Helpers of the macro tool, written for this build from their callers in ToolClass.vb.
+''' Helpers of the macro tool.
 ''' </summary>
 Module ToolBase
     Public Const MY_SHORT_NAME As String = "MacRun"
@@ -15,7 +15,7 @@ Module ToolBase
     ''' <summary>
     ''' The language folder of the tool. The commands are configured per site in the global
     ''' preferences, so their texts may lie there too: GlobalPath\Languages or GlobalPath when one
-    ''' of them holds a MacRun language file, else the add-in's Languages folder (016 ToolBaseFunctions).
+    ''' of them holds a MacRun language file, else the add-in's Languages folder (ToolsBase's ToolBaseFunctions).
     ''' </summary>
     Friend Function GetLanguageSourceGlobal(ByVal Startpath As String, ByVal GlobalPath As String) As String
         If GlobalPath <> "" Then

@@ -120,7 +120,7 @@ namespace VALRETIA.SETool.DraftBackground
             if ((SEAddin == null) && (SEAppl == null))
                 _CommandsUnlocked = true;
             else
-                _CommandsUnlocked = CheckSEVersion(_SEApplication, 226, 226);
+                _CommandsUnlocked = CheckSEVersion(_SEApplication, ToolBase.MY_SE_VERSION, ToolBase.MY_SE_MAX_VERSION);
 
             //   get nls utility for debug output
             if (_Nls == null)
@@ -226,32 +226,32 @@ namespace VALRETIA.SETool.DraftBackground
 
         public string GetCommandText(short i)
         {
-            return ((ToolInterfaceInfo)_ToolCommands.CommandDefinitions[i]).CommandText;
+            return _ToolCommands.CommandDefinitions[i].CommandText;
         }
 
         public string GetCommandDescription(short i)
         {
-            return ((ToolInterfaceInfo)_ToolCommands.CommandDefinitions[i]).CommandToolTip;
+            return _ToolCommands.CommandDefinitions[i].CommandToolTip;
         }
 
         public string GetCommandStatusBar(short i)
         {
-            return ((ToolInterfaceInfo)_ToolCommands.CommandDefinitions[i]).CommandStatusText;
+            return _ToolCommands.CommandDefinitions[i].CommandStatusText;
         }
 
         public string GetCommandGroup(short i)
         {
-            return ((ToolInterfaceInfo)_ToolCommands.CommandDefinitions[i]).CommandGroup;
+            return _ToolCommands.CommandDefinitions[i].CommandGroup;
         }
 
         public string GetCommandIconFile(short i)
         {
-            return ((ToolInterfaceInfo)_ToolCommands.CommandDefinitions[i]).CommandIcon;
+            return _ToolCommands.CommandDefinitions[i].CommandIcon;
         }
 
         public int GetCommandStyle(short i)
         {
-            return ((ToolInterfaceInfo)_ToolCommands.CommandDefinitions[i]).CommandStyle;
+            return _ToolCommands.CommandDefinitions[i].CommandStyle;
         }
 
         public int GetHelpContext(short i)
