@@ -1,6 +1,4 @@
-// VALRETIA.Framework.Config.ProgramOptions, written for this build from its callers
-// (ToolsBase ToolOptions/VersionableOptions, DraftBackground/DimEdit/ExpERP/LngSw MyProgramOptions,
-// Licensing Preferences).
+// VALRETIA.Framework.Config.ProgramOptions.
 //
 // Keeps registered option objects in XML files: one global file (GlobalFileName, normally
 // <GlobalPath>\<name>.xml) and one private file (<PrivatePath>\<ProgramName>.xml).

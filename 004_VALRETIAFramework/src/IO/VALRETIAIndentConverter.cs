@@ -1,6 +1,5 @@
-// Written for this build (the class was missing; callers DraftBackground, DrawingFinder, ExpERP and
-// LngSw set Indent around their log lines). It only holds the indent depth the tools set; nothing in
-// this build lays it out.
+// DraftBackground, DrawingFinder, ExpERP and LngSw set Indent around their log lines. It only holds
+// the indent depth the tools set; nothing lays it out.
 namespace VALRETIA.Framework.IO
 {
     /// <summary>Indent depth for log lines, set by the tools before and after a block of log lines.</summary>

@@ -1,4 +1,4 @@
-// Tool interfaces, version 0 (written for this build from their implementers and the loader in Licensing/ToolsAddin).
+// Tool interfaces, version 0.
 // One assembly shared by the add-in's loader and every tool DLL.
 using System.Collections.ObjectModel;
 

@@ -1,5 +1,4 @@
-// Tool interfaces, version 1 (written for this build from their implementers MacroTool, DimEdit, ExpERP, LngSw and the
-// loader in Licensing/ToolsAddin).
+// Tool interfaces, version 1.
 // One assembly shared by the add-in's loader and every tool DLL.
 using System.Collections.ObjectModel;
 

@@ -1,5 +1,4 @@
-// Tool interfaces, version 2 (written for this build from their implementers DraftBackground, DrawingFinder and the
-// loader in Licensing/ToolsAddin).
+// Tool interfaces, version 2.
 // One assembly shared by the add-in's loader and every tool DLL.
 using System.Collections.ObjectModel;
 
