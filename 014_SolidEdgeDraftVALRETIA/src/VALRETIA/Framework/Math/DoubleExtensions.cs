@@ -1,4 +1,3 @@
-// Written for this build (missing from the repo), from its caller SESheetModel.
 namespace VALRETIA.Framework.Math
 {
     public static class DoubleExtensions

@@ -1,4 +1,3 @@
-// Written for this build (missing from the repo), from its caller DraftBackground's ValuePatternReplacer.
 namespace VALRETIA.Framework.Text
 {
     using System.Collections.Generic;

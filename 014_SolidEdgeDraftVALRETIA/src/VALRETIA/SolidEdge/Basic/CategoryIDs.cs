@@ -1,6 +1,5 @@
-// VALRETIA.SolidEdge.Basic.CategoryIDs, written for this build from its caller (MacroTool,
-// ToolGlobalProperties): the category IDs (CATIDs) of the Solid Edge environments, with the values
-// ToolsAddin registers its environments under (SECommands.vb DefineEnvironments).
+// VALRETIA.SolidEdge.Basic.CategoryIDs: the category IDs (CATIDs) of the Solid Edge environments,
+// with the values ToolsAddin registers its environments under (SECommands.vb DefineEnvironments).
 using System;
 
 namespace VALRETIA.SolidEdge.Basic

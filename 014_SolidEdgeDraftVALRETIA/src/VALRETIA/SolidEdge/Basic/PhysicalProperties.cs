@@ -1,5 +1,4 @@
-// Written for this build (missing from the repo), from its caller ExpERP (SETransferElement, field
-// source MAT mass): the physical properties (mass) of parts, sheet metal parts and assemblies.
+// The physical properties (mass) of parts, sheet metal parts and assemblies.
 using System;
 
 namespace VALRETIA.SolidEdge.Basic

@@ -1,5 +1,4 @@
-// Written for this build (missing from the repo), from its caller ExpERP (SETransferElement, field
-// source PROP): the document properties by a fixed set of IDs. Part of the shared partial SEProperties.
+// The document properties by a fixed set of IDs. Part of the shared partial SEProperties.
 using System;
 using System.Globalization;
 

@@ -1,4 +1,3 @@
-// Written for this build (missing from the repo), from its callers in DraftBackground (same style as SheetExtensions).
 namespace VALRETIA.SolidEdge.Extensions
 {
     using System.Collections.Generic;

@@ -1,5 +1,4 @@
-// Written for this build (the classes were missing), from their caller LngSw's ToolBehavior_SwitchLayer:
-// the language layers of a draft sheet, their language names, the language shown, show one or all.
+// The language layers of a draft sheet, their language names, the language shown, show one or all.
 namespace VALRETIA.SolidEdge
 {
     using System;

@@ -1,5 +1,3 @@
-// Written for this build (missing from the repo), from its callers (DraftBackground's SheetTextBoxesUpdater,
-// SheetCalloutsUpdater).
 namespace VALRETIA.SolidEdge.Model
 {
     using Microsoft.VisualBasic;

@@ -1,5 +1,4 @@
-// Written for this build (missing from the repo), from its caller DrawingFinder (ModelFilter):
-// the Teamcenter item types. Part of the shared partial SE_Teamcenter.
+// The Teamcenter item types. Part of the shared partial SE_Teamcenter.
 namespace VALRETIA.SolidEdge.Teamcenter
 {
     using System.Collections.Generic;

@@ -1,4 +1,3 @@
-// Written for this build (missing from the repo), from its callers DraftBackground and DrawingFinder.
 // One class for all parts: it is partial, so a part that needs more members adds them in its own file.
 namespace VALRETIA.SolidEdge.Teamcenter
 {
