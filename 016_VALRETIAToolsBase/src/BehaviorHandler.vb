@@ -1,7 +1,6 @@
 ''' <summary>
-''' Step machine of a running command (written for this build from LngSw's older BehaviorHandler and
-''' the callers in ToolsBase and DraftBackground). Step 0 is idle; the behaviour's SwitchFunction does
-''' the work of each step.
+''' Step machine of a running command. Step 0 is idle; the behaviour's SwitchFunction does the work of
+''' each step.
 ''' </summary>
 Public Class BehaviorHandler
 

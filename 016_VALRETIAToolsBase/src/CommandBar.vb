@@ -1,5 +1,5 @@
 ''' <summary>
-''' The floating command bar of a command (written for this build from its callers in ToolsBase): groups
+''' The floating command bar of a command: groups
 ''' of buttons, check buttons and combo boxes on a CommandBarForm. The handler creates one for every
 ''' command; a form is only built for commands with DoCommandBar. Its position is kept in the common
 ''' command bar options (ConfigFileName).

@@ -1,6 +1,6 @@
 ''' <summary>
-''' A group of elements on the command bar (written for this build from its callers in the
-''' CommandBar* classes). The elements add themselves to Elements when they are created.
+''' A group of elements on the command bar. The elements add themselves to Elements when they are
+''' created.
 ''' </summary>
 Public Class CommandBarGroup
 

@@ -1,7 +1,6 @@
 ''' <summary>
-''' The control of one command bar group (written for this build from its callers in CommandBarForm
-''' and CommandBarGroup): a strip holding the group's element controls, led by the tool image when
-''' one is set.
+''' The control of one command bar group: a strip holding the group's element controls, led by the
+''' tool image when one is set.
 ''' </summary>
 Public Class CommandBarGroupControl
     Inherits UserControl

@@ -1,5 +1,5 @@
 ''' <summary>
-''' A text of the command bar (written for this build from its callers in the CommandBar* classes):
+''' A text of the command bar:
 ''' Text holds a language key or a plain text, LocalText the text in the tool's language.
 ''' </summary>
 Public Class CommandBarText

@@ -1,6 +1,5 @@
 ''' <summary>
-''' Holds both the ribbon button description and the runtime settings of one command (written for
-''' this build from LngSw's CommandDefinition and the callers in DraftBackground/ToolsBase).
+''' Holds both the ribbon button description and the runtime settings of one command.
 ''' </summary>
 Public Class CommandDefinition
     Inherits ToolInterfaceInfo

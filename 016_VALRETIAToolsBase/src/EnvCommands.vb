@@ -1,8 +1,7 @@
 Imports System.Collections.ObjectModel
 
 ''' <summary>
-''' The command ids a tool shows in one Solid Edge environment (written for this build from LngSw's
-''' EnvCommands and the callers in DraftBackground/ToolsBase).
+''' The command ids a tool shows in one Solid Edge environment.
 ''' </summary>
 Public Class EnvCommands
 

@@ -1,6 +1,5 @@
 ''' <summary>
-''' Base of the command behaviours (written for this build from LngSw's CommandBehavior and the
-''' callers in ToolsBase and DraftBackground). A command without a behaviour of its own gets this
+''' Base of the command behaviours. A command without a behaviour of its own gets this
 ''' one: InitStep moves to step 1, steps do nothing, mouse and key events are not implemented. Tools
 ''' override the members they need.
 ''' </summary>

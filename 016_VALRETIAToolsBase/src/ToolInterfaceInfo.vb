@@ -1,6 +1,5 @@
 ''' <summary>
-''' Button description of a command (written for this build from LngSw's ToolInterfaceInfo;
-''' DraftBackground casts its command definitions to it).
+''' Button description of a command (DraftBackground casts its command definitions to it).
 ''' </summary>
 Public Class ToolInterfaceInfo
 
