@@ -1,5 +1,5 @@
 ''' <summary>
-''' Win32 calls of the add-in (written for this build; the module was missing). On Linux the
+''' Win32 calls of the add-in. On Linux the
 ''' kernel32 call is served by the native replacement stubs/native/kernel32.c (libkernel32.so).
 ''' </summary>
 Module Win32
