@@ -1,9 +1,8 @@
 Namespace Common
 
     ''' <summary>
-    ''' Command line switches of the licence command, written for this build from its calls in
-    ''' LicenseTool.Main. A switch is given as -x or --long; one that takes a value (flag
-    ''' FLAG_VALUE) reads the next argument.
+    ''' Command line switches of the licence command. A switch is given as -x or --long; one that
+    ''' takes a value (flag FLAG_VALUE) reads the next argument.
     ''' Parse calls each given switch's action with the parser and the value ("" for plain
     ''' switches). Unknown arguments go to UnknownCommands; a value switch without its value goes to
     ''' MissingRequiredCommands.
