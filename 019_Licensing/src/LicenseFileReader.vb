@@ -5,8 +5,7 @@ Option Infer On
 
 ''' <summary>
 ''' Reads the licences of a licence file (*.lic) once, in the constructor, in the shape of
-''' LicenseRegistryReader. Written for this build from the older reading code (LicenseCommandVB's
-''' LicenseTool.ReadLicenseFile and SETools_Licenses.EvaluateLicenseString).
+''' LicenseRegistryReader.
 ''' The file holds leading ";" comment lines, then one encrypted header line (MOD_Crypt) of the form
 ''' "FileVersion:Type:D1:D2:UID1:UID2:...", then one clear line "index:ShortName:Name" for each UID
 ''' that is not "0", where index is the UID's position (1 for UID1). For Demo, D1 and D2 are the start

@@ -1,8 +1,7 @@
 Imports VALRETIA.Framework.Config
 
 ''' <summary>
-''' The License Manager's own settings (window positions, last licence folder), written for this build
-''' from its callers (FrmMain, Preferences) in the form of the tools' MyProgramOptions. They are kept
+''' The License Manager's own settings (window positions, last licence folder). They are kept
 ''' in the private options file AppData\TeldaVio\SE_Tools\Licensing.xml. The License Manager has no
 ''' global options of its own, so the global path it is given is not used.
 ''' </summary>

@@ -1,6 +1,5 @@
 ''' <summary>
-''' One name/value row of the tool info dialog (ToolInfo.GlobalInfo). Written for this build from
-''' its caller FrmMain.btnInfo_Click.
+''' One name/value row of the tool info dialog (ToolInfo.GlobalInfo).
 ''' </summary>
 Public Class ToolGlobalInfoHelper
     Public Sub New(name As String, value As String)

@@ -1,6 +1,5 @@
 ''' <summary>
-''' The tool info dialog of the License Manager, written for this build in its plainest working form
-''' from its caller FrmMain.btnInfo_Click: a list of the name/value rows FrmMain puts into
+''' The tool info dialog of the License Manager: a list of the name/value rows FrmMain puts into
 ''' GlobalInfo, the help link, and the command list of one tool (SetupCommandList) or the list of
 ''' all tools (SetupToolList). FrmMain fills GlobalInfo, Text, HelpLink and StartLink first and then
 ''' calls one of the Setup methods, which builds the view, before ShowDialog.

@@ -1,5 +1,4 @@
 ' Start of the License Manager (MyType WindowsForms): the application framework opens FrmMain.
-' Written for this build in the form the Visual Basic designer gives (no Application.myapp in the product).
 Option Strict On
 Option Explicit On
 
