@@ -42,8 +42,8 @@ Public Class OutputFormatter
     Dim _LineCount As Integer
 
     ''' <summary>
-    ''' Written for this build (011 calls it): without node output only the BOM is written
-    ''' (AllowMultipleRevisions is taken as 011 passes it; the output does not depend on it).
+    ''' Written for this build (ToolComand_ExportERP calls it): without node output only the BOM is written
+    ''' (AllowMultipleRevisions is taken as ToolComand_ExportERP passes it; the output does not depend on it).
     ''' </summary>
     Private _DoNodeOutput As Boolean = True
 

@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Step machine of a command (written for this build from the callers in SECommand and
-''' ToolComand_ExportERP, after 013's BehaviorHandler). The tool's step function
+''' ToolComand_ExportERP, after LngSw's BehaviorHandler). The tool's step function
 ''' (DelSwitchFunction) does the work of each step and tells whether the command goes on.
 ''' </summary>
 Friend Class CmdStepController

@@ -1,6 +1,6 @@
 ''' <summary>
 ''' One command of the tool (written for this build from the callers in ToolCommands and SECommand):
-''' its button texts (016's ToolInterfaceInfo), how it runs (run and terminate, dialogs, mouse and
+''' its button texts (ToolsBase's ToolInterfaceInfo), how it runs (run and terminate, dialogs, mouse and
 ''' keyboard events) and its step controller.
 ''' </summary>
 Friend Class CommandInfo

@@ -35,7 +35,7 @@ Friend Class CustomPropertyReader
         Dim seDoc As SolidEdgeDocument = TryCast(doc, SolidEdgeDocument)
         If seDoc Is Nothing Then Return False
         Try
-            ' the property set "Custom" as 014 enumerates it (empty when there is none)
+            ' the property set "Custom" as SolidEdgeDraftVALRETIA enumerates it (empty when there is none)
             Dim p As [Property] = TryCast(seDoc.Properties, PropertySets).EnumerateCustomProperties.FirstOrDefault(Function(x) x.Name = name)
             If p Is Nothing Then Return False
             value = If(p.Value Is Nothing, "", Convert.ToString(p.Value, Globalization.CultureInfo.InvariantCulture))

@@ -3,7 +3,7 @@ Imports VALRETIA.Framework.Interfaces
 
 ''' <summary>
 ''' Options of the tool (written for this build from the callers in VALRETIATool, SECommand,
-''' ToolCommands and ToolComand_ExportERP, on 016's ToolOptions as 010 does): the private options
+''' ToolCommands and ToolComand_ExportERP, on ToolsBase's ToolOptions as DimEdit does): the private options
 ''' under AppData\TeldaVio\SE_Tools and the global preferences ExpERP.xml with the output setup
 ''' (OutputOptions) and the field setup (TransferOptions).
 ''' </summary>
@@ -112,7 +112,7 @@ End Class
 ''' <summary>
 ''' Field setup of the export: the element (node) fields, the structure (BOM) fields and the fields
 ''' that give an element its ID (0) and revision (1). The fields are stored as TransferFieldSetting
-''' (XmlSerializer cannot write 004's TransferField, a class nested in an interface); InitLists
+''' (XmlSerializer cannot write Framework's TransferField, a class nested in an interface); InitLists
 ''' numbers them and hands them out as TransferFields.
 ''' </summary>
 <Category("VALRETIAToolGlobalPreferences")>
