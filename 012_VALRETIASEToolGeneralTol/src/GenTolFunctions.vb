@@ -76,7 +76,7 @@ Module GenTolFunctions
         Return True
     End Function
 
-    ''' <summary>The message in Solid Edge's status bar (016 ToolBaseFunctions; no application: nothing).</summary>
+    ''' <summary>The message in Solid Edge's status bar (ToolsBase's ToolBaseFunctions; no application: nothing).</summary>
     Private Sub SetStatus(Message As String)
         VALRETIA.ToolsBase.ToolBaseFunctions.SetStatusBar(VALRETIATool.SEApplication, Message)
     End Sub

@@ -1,7 +1,7 @@
 Option Compare Text
 
 ''' <summary>
-''' Options of the General Tolerance tool, on 010's pattern: the private settings (Data) in the
+''' Options of the General Tolerance tool, on DimEdit's pattern: the private settings (Data) in the
 ''' user's preferences folder and the (empty) global preferences GlobalPath\GenTol.xml.
 ''' </summary>
 Public Class MyProgramOptions

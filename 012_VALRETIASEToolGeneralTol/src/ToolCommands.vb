@@ -1,5 +1,5 @@
 ''' <summary>
-''' The Solid Edge command of the General Tolerance tool and its window frmMain (010's pattern):
+''' The Solid Edge command of the General Tolerance tool and its window frmMain (DimEdit's pattern):
 ''' Activate shows the window with MainNLS, SEAppl and SECmd set, Deactivate hides it, Terminate
 ''' closes it.
 ''' </summary>

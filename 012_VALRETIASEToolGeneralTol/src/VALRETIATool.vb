@@ -3,7 +3,7 @@ Option Compare Text
 Imports VALRETIATool.VALRETIAToolInterfaces1
 
 ''' <summary>
-''' Entry point called by the host (written for this build on 010 DimEdit's pattern). One command,
+''' Entry point called by the host (written for this build on DimEdit's pattern). One command,
 ''' "General Tolerances", that opens frmMain. The state is Shared so ToolCommands, frmMain and
 ''' GenTolFunctions reach the application, options and texts through this class.
 ''' </summary>
@@ -52,7 +52,7 @@ Public Class VALRETIATool
 
     ''' <summary>
     ''' Loads the texts (GenTol language file) and the options; with an application the command is
-    ''' unlocked only for Solid Edge major version 226, as 010. A global preferences folder is needed.
+    ''' unlocked only for Solid Edge major version 226, as DimEdit. A global preferences folder is needed.
     ''' </summary>
     Public Function InitializeToolEx(Language As String, ByRef SEAppl As Object, GlobalPath As String) As Boolean Implements IPBUTool.InitializeToolEx
         Dim FoundError As Boolean = False

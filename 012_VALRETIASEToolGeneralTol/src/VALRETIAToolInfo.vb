@@ -4,7 +4,7 @@ Imports VALRETIA.Framework.Text
 Imports VALRETIATool.VALRETIAToolInterfaces1
 
 ''' <summary>
-''' Identity and language texts of the General Tolerance tool reported to the host (010's pattern).
+''' Identity and language texts of the General Tolerance tool reported to the host (DimEdit's pattern).
 ''' The tool needs a licence (index 22, taken by no other tool).
 ''' </summary>
 Public Class VALRETIAToolInfo
