@@ -1,5 +1,5 @@
 // Replacement for Guifreaks Navisuite's NaviGroup (third-party control, not served; not the original code):
-// a small collapsible group with a titled header that holds child controls (010 DimEdit puts a panel of
+// a small collapsible group with a titled header that holds child controls (DimEdit puts a panel of
 // buttons in it). Only the members FrmMainGroups calls: New(IContainer), ISupportInitialize, Caption,
 // Expanded, ExpandedHeight, HeaderHeight, HeaderContextMenuStrip, Expand(), Collapse(). A left click on
 // the header toggles the group; a right click shows HeaderContextMenuStrip.

@@ -1,4 +1,4 @@
-// Stand-in for ObjectListView (BrightIdeasSoftware, not served; not rebuilt): the members 008
+// Stand-in for ObjectListView (BrightIdeasSoftware, not served; not rebuilt): the members
 // DraftBackground's replace viewers call: the cell edit events (CellEditStarting may cancel the edit
 // or put its own editor, e.g. a ComboBox, into e.Control; CellEditFinishing may cancel the write-back),
 // cell tool tips (CellToolTipShowing, shown in a ToolTip while the mouse rests on a cell), and

@@ -1,4 +1,4 @@
-// Stand-in for ObjectListView (BrightIdeasSoftware, not served; not rebuilt): the members 009
+// Stand-in for ObjectListView (BrightIdeasSoftware, not served; not rebuilt): the members
 // DrawingFinder's ObjectListViewHelper calls: check boxes with CheckAll/CheckedObjects, the
 // FormatRow/FormatCell events, and per column Groupable, AspectToStringConverter and ImageGetter.
 // An image key is shown as the row's image in the first column and as the text of an empty cell

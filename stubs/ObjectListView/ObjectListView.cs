@@ -375,7 +375,7 @@ namespace BrightIdeasSoftware
             System.Data.DataRowView drv = rowObject as System.Data.DataRowView;
             if (drv != null) return drv.Row.Table.Columns.Contains(AspectName) ? drv[AspectName] : null;
             object value = rowObject;
-            foreach (string part in AspectName.Split('.')) // a dotted name reads a nested member (009)
+            foreach (string part in AspectName.Split('.')) // a dotted name reads a nested member (DrawingFinder)
             {
                 if (value == null) return null;
                 PropertyDescriptor pd = TypeDescriptor.GetProperties(value).Find(part, true);
@@ -388,7 +388,7 @@ namespace BrightIdeasSoftware
         public virtual string GetStringValue(object rowObject)
         {
             object v = GetValue(rowObject);
-            if (AspectToStringConverter != null) return AspectToStringConverter(v); // 009
+            if (AspectToStringConverter != null) return AspectToStringConverter(v); // DrawingFinder
             return v == null || v is DBNull ? "" : Convert.ToString(v);
         }
 

@@ -1,5 +1,5 @@
 /* Native replacement (not Windows): kernel32 functions called by the product, built by build.sh
- * into out/libkernel32.so. Only what is called: LoadLibraryA (017 Win32.api_LoadLibrary).
+ * into out/libkernel32.so. Only what is called: LoadLibraryA (ToolsAddin's Win32.api_LoadLibrary).
  * A .NET DLL cannot be mapped like a Windows module here, so the call answers a stable non-zero
  * pseudo handle for an existing file and 0 (failure, as on Windows) for a missing one. */
 #include <sys/stat.h>

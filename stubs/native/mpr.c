@@ -1,5 +1,5 @@
-/* Native replacement (not Windows): the mpr function the product calls (NetworkHelper in 017,
- * 018 and 019), built by build.sh into out/libmpr.so. There are no mapped Windows network drives
+/* Native replacement (not Windows): the mpr function the product calls (NetworkHelper in ToolsAddin,
+ * LicenseCommand and Licensing), built by build.sh into out/libmpr.so. There are no mapped Windows network drives
  * here: every local name answers ERROR_NOT_CONNECTED ("not a network drive"), so the callers keep
  * the path as it is. */
 #define ERROR_NOT_CONNECTED 2250

@@ -1,5 +1,5 @@
-/* Native replacement (not Windows): the user32 functions the product calls (016 and 013
- * WindowsFormHelper, 011 ToolCommands), built by build.sh into out/libuser32.so.
+/* Native replacement (not Windows): the user32 functions the product calls (ToolsBase's and LngSw's
+ * WindowsFormHelper, ExpERP's ToolCommands), built by build.sh into out/libuser32.so.
  * Window handles of Mono's Windows Forms are X11 window ids; libX11 is opened at run time
  * (as Mono's Windows Forms does), so nothing here needs X11 headers.
  *   GetWindowRect / GetWindowInfo: the window's rectangle on the screen, where it can be had

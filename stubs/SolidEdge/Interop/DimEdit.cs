@@ -1,4 +1,4 @@
-// Stand-in for Solid Edge (not rebuilt): the dimension members 010 DimEdit and 012 GeneralTol call
+// Stand-in for Solid Edge (not rebuilt): the dimension members DimEdit and GeneralTol call
 // (Dimension, its per-dimension DimStyle, DisplayData, the document's DimensionStyles) and the
 // dimension enums. Implementation: ../Model/DimEdit.cs.
 // The code mixes two name families inside one enum; names that mean the same thing share a value

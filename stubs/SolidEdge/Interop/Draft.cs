@@ -1,12 +1,12 @@
-// Stand-in for Solid Edge (not rebuilt): SolidEdgeDraft_VALRETIA members beyond 014's own copies
-// (014/src/SolidEdgeDraft_VALRETIA/*.cs are compiled into this assembly and extended here).
+// Stand-in for Solid Edge (not rebuilt): SolidEdgeDraft_VALRETIA members beyond SolidEdgeDraftVALRETIA's own copies
+// (its src/SolidEdgeDraft_VALRETIA/*.cs are compiled into this assembly and extended here).
 using System.Collections;
 using System.Reflection;
 
 namespace SolidEdgeDraft_VALRETIA
 {
     /// <summary>
-    /// Takes the place of System.Runtime.InteropServices.TypeIdentifierAttribute for 014's own interface files
+    /// Takes the place of System.Runtime.InteropServices.TypeIdentifierAttribute for SolidEdgeDraftVALRETIA's own interface files
     /// (a namespace member wins over their using): with the real attribute the compiler treats those
     /// interfaces as embedded (NoPIA) types that other assemblies can't use.
     /// </summary>

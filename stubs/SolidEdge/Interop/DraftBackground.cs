@@ -1,5 +1,5 @@
-// Stand-in for Solid Edge (not rebuilt): interop members the DraftBackground tool (008/007) and its
-// helpers in 014 (SEAttributes, SE_Teamcenter) call, beyond the shared files. Implementations: ../Model/DraftBackground.cs.
+// Stand-in for Solid Edge (not rebuilt): interop members the DraftBackground tool and its
+// helpers in SolidEdgeDraftVALRETIA (SEAttributes, SE_Teamcenter) call, beyond the shared files. Implementations: ../Model/DraftBackground.cs.
 using System.Collections;
 using System.Reflection;
 
@@ -7,7 +7,7 @@ namespace SolidEdgeFramework_VALRETIA
 {
     public enum AttributeTypeConstants { seInteger = 1, seDouble = 2, seStringUnicode = 3 }
 
-    /// <summary>The attribute sets of an element (element.AttributeSets, read late bound by 014 SEAttributes).</summary>
+    /// <summary>The attribute sets of an element (element.AttributeSets, read late bound by SolidEdgeDraftVALRETIA's SEAttributes).</summary>
     [DefaultMember("Item")]
     public partial interface AttributeSets : IEnumerable
     {

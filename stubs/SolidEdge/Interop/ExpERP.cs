@@ -1,4 +1,4 @@
-// Stand-in for Solid Edge (not rebuilt): members 011 ExpERP calls (through 014's PhysicalProperties):
+// Stand-in for Solid Edge (not rebuilt): members ExpERP calls (through SolidEdgeDraftVALRETIA's PhysicalProperties):
 // the physical properties (mass) of parts, sheet metal parts and assemblies.
 using System.Collections;
 using System.Reflection;

@@ -20,10 +20,10 @@ namespace SolidEdgeFramework_VALRETIA
     public enum ShortCutMenuContextConstants { seShortCutForGraphicLocate = 0, seShortCutForEdgeBar = 1, seShortCutForView = 2, seShortCutForFeaturePathFinder = 3, seShortCutForCommandBar = 4 }
     public enum SeControlType { seControlTypeCommandButton = 1 }
     public enum SeUpdateMenuItemFlags { seCmdActive_Enabled = 1, seCmdActive_Checked = 2, seCmdActive_ChangeText = 4, seUpdateMenuItemTextDefined = 4 }
-    /// <summary>Window state of the application; 016 compares Application.WindowState with 1 (minimized).</summary>
+    /// <summary>Window state of the application; ToolsBase compares Application.WindowState with 1 (minimized).</summary>
     public enum WindowState { WdwStateNormal = 0, WdwStateMinimize = 1, WdwStateMaximize = 2 }
     public enum SeWindowState { seWindowStateNormal = 0, seWindowStateMinimized = 1, seWindowStateMaximized = 2 }
-    /// <summary>Command types for Application.CreateCommand: 016 uses 2 (interactive) and 1 (run and terminate).</summary>
+    /// <summary>Command types for Application.CreateCommand: ToolsBase uses 2 (interactive) and 1 (run and terminate).</summary>
     public enum SeCmdType { igCommandFormShow = 1, igCommandTerminateType = 1, igCommandInteractive = 2 }
     public enum DocumentStatus { igStatusAvailable = 0, igStatusInWork = 1, igStatusInReview = 2, igStatusReleased = 3, igStatusBaselined = 4, igStatusObsolete = 5, sedNotApplicable = 6, sedCheckedOut = 7 }
     public enum ObjectType { igDimension = 488188096, igBalloon = -768828720, igTextBox = 1330271344, igDrawingView = -1454706112, igOccurrence = 1052048 }
@@ -348,12 +348,12 @@ namespace SolidEdgeFramework_VALRETIA
 
 namespace SolidEdgeFramework_VALRETIA.SeConstants
 {
-    /// <summary>Placeholder: 019 imports this namespace and uses nothing from it.</summary>
+    /// <summary>Placeholder: Licensing imports this namespace and uses nothing from it.</summary>
     public static partial class SeConstantsInfo { }
 }
 
 namespace SolidEdgeFramework_VALRETIA.SolidEdgeConstants
 {
-    /// <summary>Application.WindowState values (013 CommandHandler; 016 compares with 1 = minimized).</summary>
+    /// <summary>Application.WindowState values (LngSw's CommandHandler; ToolsBase compares with 1 = minimized).</summary>
     public enum WindowState { igWinStateNoState = 0, igWinStateMinimized = 1, igWinStateFullScreen = 2 }
 }

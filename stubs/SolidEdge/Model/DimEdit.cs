@@ -1,4 +1,4 @@
-// Stand-in for Solid Edge (not rebuilt): the dimension members 010 DimEdit and 012 GeneralTol call.
+// Stand-in for Solid Edge (not rebuilt): the dimension members DimEdit and GeneralTol call.
 //   <Dimension Name="D1" Layer="Default" DimensionType="igLinearDimension" Value="0.05" X="0.1" Y="0.08"
 //              X1="0.075" Y1="0.08" X2="0.125" Y2="0.08" DisplayType="igDimModelValue" PrefixString="" ...>
 //     <DimStyle Name="ISO" Height="0.0035" TerminatorType="igDimFilledArrow" ... />

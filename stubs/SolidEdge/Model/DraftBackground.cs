@@ -1,5 +1,5 @@
-// Stand-in for Solid Edge (not rebuilt): in-memory members the DraftBackground tool (008/007) and its
-// helpers in 014 call (interfaces: ../Interop/DraftBackground.cs).
+// Stand-in for Solid Edge (not rebuilt): in-memory members the DraftBackground tool and its
+// helpers in SolidEdgeDraftVALRETIA call (interfaces: ../Interop/DraftBackground.cs).
 //   attribute sets of an element:  <TextBox ...><AttributeSet SetName="PBUTBTInfo" TemplateName="Title" /></TextBox>
 //   text box font:                 <TextBox Font="Arial" FontName="" TextSize="0.0035" Bold="false" Italic="false" Color="0" ... />
 //   balloon style:                 <Balloon StyleFont="Arial" StyleHeight="0.0035" CalloutTextWidthMode="seDimCalloutTextWidthAuto" ... />

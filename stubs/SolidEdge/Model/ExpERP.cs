@@ -1,4 +1,4 @@
-// Stand-in for Solid Edge (not rebuilt): the physical properties 011 ExpERP reads. They are written in
+// Stand-in for Solid Edge (not rebuilt): the physical properties ExpERP reads. They are written in
 // the document's root element: <PartDocument Mass="1.25" Density="7850" Volume="0.00016"> (kg, kg/m3, m3);
 // without Mass they count as not computed (Status 0). An assembly's mass is its own Mass attribute.
 using System.Collections.Generic;
