@@ -3,7 +3,7 @@
 // dimension enums. Implementation: ../Model/DimEdit.cs.
 // The code mixes two name families inside one enum; names that mean the same thing share a value
 // (igLinearDimension = igDimLinear, igBaseTolDisplay = igDimTwoPlaceValue, ...), so a state written
-// under one name is recognised under the other (map 010-012-020 §4a, §5.11).
+// under one name is recognised under the other.
 using System.Collections;
 using System.Reflection;
 
