@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Text
 
 ''' <summary>
-''' The output files of one export (written for this build from the callers in OutputFormatter):
+''' The output files of one export (used by OutputFormatter):
 ''' every file is written under a temporary name first and renamed to its target name at the end.
 ''' </summary>
 Public Class FileOutput

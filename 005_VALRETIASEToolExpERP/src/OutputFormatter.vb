@@ -42,7 +42,7 @@ Public Class OutputFormatter
     Dim _LineCount As Integer
 
     ''' <summary>
-    ''' Written for this build (ToolComand_ExportERP calls it): without node output only the BOM is written
+    ''' Set by ToolComand_ExportERP: without node output only the BOM is written
     ''' (AllowMultipleRevisions is taken as ToolComand_ExportERP passes it; the output does not depend on it).
     ''' </summary>
     Private _DoNodeOutput As Boolean = True

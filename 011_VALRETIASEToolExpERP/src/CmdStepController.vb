@@ -1,5 +1,5 @@
 ''' <summary>
-''' Step machine of a command (written for this build from the callers in SECommand and
+''' Step machine of a command (used by SECommand and
 ''' ToolComand_ExportERP, after LngSw's BehaviorHandler). The tool's step function
 ''' (DelSwitchFunction) does the work of each step and tells whether the command goes on.
 ''' </summary>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' One command of the tool (written for this build from the callers in ToolCommands and SECommand):
+''' One command of the tool (used by ToolCommands and SECommand):
 ''' its button texts (ToolsBase's ToolInterfaceInfo), how it runs (run and terminate, dialogs, mouse and
 ''' keyboard events) and its step controller.
 ''' </summary>

@@ -4,8 +4,8 @@ Imports TransferField = VALRETIA.Framework.Interfaces.ITransferOptions.TransferF
 Imports TransferFieldData = VALRETIA.Framework.Interfaces.ITransferOptions.TransferFieldData
 
 ''' <summary>
-''' Reads the custom properties (property set "Custom") of a Solid Edge document (written for this
-''' build from the callers in SETransferElement and OccurrenceInfoFilterEx).
+''' Reads the custom properties (property set "Custom") of a Solid Edge document (used by
+''' SETransferElement and OccurrenceInfoFilterEx).
 ''' </summary>
 Friend Class CustomPropertyReader
 

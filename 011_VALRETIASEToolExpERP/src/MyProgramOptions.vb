@@ -2,7 +2,7 @@ Imports System.ComponentModel
 Imports VALRETIA.Framework.Interfaces
 
 ''' <summary>
-''' Options of the tool (written for this build from the callers in VALRETIATool, SECommand,
+''' Options of the tool (used by VALRETIATool, SECommand,
 ''' ToolCommands and ToolComand_ExportERP, on ToolsBase's ToolOptions as DimEdit does): the private options
 ''' under AppData\TeldaVio\SE_Tools and the global preferences ExpERP.xml with the output setup
 ''' (OutputOptions) and the field setup (TransferOptions).

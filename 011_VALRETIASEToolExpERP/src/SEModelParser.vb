@@ -7,7 +7,7 @@ Imports TransferField = VALRETIA.Framework.Interfaces.ITransferOptions.TransferF
 Imports TransferFieldData = VALRETIA.Framework.Interfaces.ITransferOptions.TransferFieldData
 
 ''' <summary>
-''' Input side of the export (written for this build from its callers in ToolComand_ExportERP,
+''' Input side of the export (used by ToolComand_ExportERP,
 ''' TransferHandler, OutputFormatter and SETransferElement): reads the top document and, for an
 ''' assembly, its structure with SEAssemblyInfoParser, and answers the formatter's value requests
 ''' through SETransferElement.

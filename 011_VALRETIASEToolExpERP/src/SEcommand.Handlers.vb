@@ -1,5 +1,5 @@
 ''' <summary>
-''' The other half of SECommand (written for this build from its calls in SEcommand.vb): connects
+''' The other half of SECommand (called from SEcommand.vb): connects
 ''' and disconnects the handlers of the Solid Edge command and its mouse.
 ''' </summary>
 Partial Friend Class SECommand

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Small helpers shared by the whole tool (written for this build from the callers in VALRETIATool,
+''' Small helpers shared by the whole tool (used by VALRETIATool,
 ''' ToolCommands, SECommand, ToolComand_ExportERP and the assembly model classes).
 ''' </summary>
 Friend Module ToolBase

@@ -3,7 +3,7 @@ Imports TransferField = VALRETIA.Framework.Interfaces.ITransferOptions.TransferF
 Imports TransferFieldData = VALRETIA.Framework.Interfaces.ITransferOptions.TransferFieldData
 
 ''' <summary>
-''' Turns a read value into the text written for a field (written for this build from the callers in
+''' Turns a read value into the text written for a field (used by
 ''' SETransferElement, CustomPropertyReader and SEModelParser). The field's TargetFormat is either a
 ''' composite format ("{0}" ...) or a format string for the value ("0.00", "yyyy-MM-dd"); the
 ''' field's SourceType (BOOL, DATE, INT, DOUBLE, STRING) tells how a text value is read first.
