@@ -1,8 +1,8 @@
 Option Strict Off
 
 ''' <summary>
-''' Asks for the count of the "n x" functions (written for this build from its callers in
-''' FrmMainGroups: New, PrivateOptions, XPos, YPos, Func, ShowDialog). Func MultiplyXn edits
+''' Asks for the count of the "n x" functions (FrmMainGroups calls New, PrivateOptions, XPos,
+''' YPos, Func, ShowDialog). Func MultiplyXn edits
 ''' DimCountNumber, MultiplyXnFullCircle edits DimCount360Number; both also edit ShowSum. OK stores
 ''' the values in PrivateOptions, Cancel leaves them as they were.
 ''' </summary>
