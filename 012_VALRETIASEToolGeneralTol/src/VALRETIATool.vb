@@ -3,7 +3,7 @@ Option Compare Text
 Imports VALRETIATool.VALRETIAToolInterfaces1
 
 ''' <summary>
-''' Entry point called by the host (written for this build on DimEdit's pattern). One command,
+''' Entry point called by the host (on DimEdit's pattern). One command,
 ''' "General Tolerances", that opens frmMain. The state is Shared so ToolCommands, frmMain and
 ''' GenTolFunctions reach the application, options and texts through this class.
 ''' </summary>
