@@ -1,7 +1,7 @@
 Imports SolidEdgeFramework_VALRETIA
 
 ''' <summary>
-''' The other half of the partial CommandHandler (written for this build; it was missing): wires the
+''' The other half of the partial CommandHandler: wires the
 ''' events of the Solid Edge command (and its mouse) to the handlers in CommandHandler.vb and
 ''' unwires them again.
 ''' </summary>

@@ -1,5 +1,4 @@
-' Strongly typed access to My Project/Resources.resx (written for this build in the form of the
-' designer-generated file; the original was missing).
+' Strongly typed access to My Project/Resources.resx (in the form of the designer-generated file).
 Option Strict On
 Option Explicit On
 
