@@ -389,10 +389,10 @@ Friend Class FrmMainGroups
         If pGraphicDispatch IsNot Nothing Then
             Dim objType = CType(pGraphicDispatch.GetType().InvokeMember("Type", Reflection.BindingFlags.GetProperty, Nothing, pGraphicDispatch, Nothing), ObjectType)
             Select Case objType
-                Case 488188096
+                Case ObjectType.igDimension
                     Dim SEDim As SolidEdgeFrameworkSupport_VALRETIA.Dimension = CType(pGraphicDispatch, SolidEdgeFrameworkSupport_VALRETIA.Dimension)
                     If DimEdFunctions.SetDim(PrivateOptions.LastFunction, DropDwnToleranceDisplay.SelectedIndex, SEDim, PrivateOptions) Then _IsFirstChange = False
-                Case -768828720
+                Case ObjectType.igBalloon
             End Select
         End If
     End Sub

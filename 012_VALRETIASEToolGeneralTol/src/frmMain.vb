@@ -237,8 +237,8 @@ Friend Class frmMain
         ' value leads to the tolerance being applied; every other value does nothing.
         FeatureType = pGraphicDispatch.GetType.InvokeMember("Type", Reflection.BindingFlags.GetProperty, Nothing, pGraphicDispatch, Nothing)
         Select Case FeatureType
-            Case CType(-768828720, ObjectType)
-            Case CType(488188096, ObjectType)
+            Case ObjectType.igBalloon
+            Case ObjectType.igDimension
                 Dim3D = CType(pGraphicDispatch, Dimension)
                 Call GenTolFunctions.SetDim(Dim3D, Me.DataGridTol, Me.MainNLS)
             Case Else
