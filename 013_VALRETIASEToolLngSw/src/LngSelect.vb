@@ -73,8 +73,8 @@ Public Class LngSelect
         ' Retreive parameters of the form
         With ToolOptions.PrivateConfig
             ' The offsets are assigned before SetFormMode so that call runs with them in place.
-            WindowsFormHelper.DefaultLeftOffset = 10
-            WindowsFormHelper.DefaultTopOffset = 120
+            WindowsFormHelper.DefaultLeftOffset = ToolBase.FORM_DEF_X
+            WindowsFormHelper.DefaultTopOffset = ToolBase.FORM_DEF_Y
             WindowsFormHelper.SetFormMode(Me, SEApplication, False, MyCommands.CurrentCommand.CmdDefinition.DialogFloating, .ToolForm1Left, .ToolForm1Top)
             ' Setting of checkbox save in preference is done here, after positionning
             CheckBox1.Checked = .AutoApply
