@@ -358,7 +358,7 @@ Friend Class FrmMainGroups
             DropDwnToleranceDisplay.Focus()
             ' Group 0 means the click came from a favourite. The combo lives in the dimension-type
             ' group, so that group is expanded to show it.
-            If PrivateOptions.LastGroup = 0 Then
+            If PrivateOptions.LastGroup = DimEdFunctions.ENavGroups.NGFavorites Then
                 For Each ctrl As Object In Me.Controls
                     If TypeOf ctrl Is NaviGroup Then
                         If CType(ctrl, NaviGroup).Tag = DimEdFunctions.ENavGroups.NGDimType Then
@@ -475,7 +475,7 @@ Friend Class FrmMainGroups
         End If
         If btnNumber >= 0 Then
 
-            grp = GetNaviGroupFromForm(Me, 0)
+            grp = GetNaviGroupFromForm(Me, DimEdFunctions.ENavGroups.NGFavorites)
             Try
                 ' The flow panel is taken as group 0's first child, as AddButtons adds it. The
                 ' group is then resized for the new button count.
@@ -528,7 +528,7 @@ Friend Class FrmMainGroups
             Next
         End If
         ' The favourite button is removed from group 0 and the group's height is recomputed.
-        grp = GetNaviGroupFromForm(Me, 0)
+        grp = GetNaviGroupFromForm(Me, DimEdFunctions.ENavGroups.NGFavorites)
         Try
             fly = CType(grp.Controls(0), FlowLayoutPanel)
             For Each favButton As Object In fly.Controls
