@@ -177,7 +177,7 @@ Friend Class ToolCommands
             Return 1
         End If
         Select Case CmdId
-            Case 0
+            Case CommandId.CmdSwitchLayer
                 Return 1
             Case Else
                 Return 0
