@@ -445,26 +445,21 @@ Module DimensionHelper
 
   End Function
   Private Function Line2String(x1 As Double, y1 As Double, x2 As Double, y2 As Double) As String
-    Dim retString As String = Point2String(x1, y1) & "-" & Point2String(x2, y2)
-    Return retString
+    Return Point2String(x1, y1) & "-" & Point2String(x2, y2)
   End Function
   Private Function Line3String(x1 As Double, y1 As Double, z1 As Double, x2 As Double, y2 As Double, z2 As Double) As String
-    Dim retString As String = Point3String(x1, y1, z1) & "-" & Point3String(x2, y2, z2)
-    Return retString
+    Return Point3String(x1, y1, z1) & "-" & Point3String(x2, y2, z2)
   End Function
   Private Function Point2String(x1 As Double, y1 As Double) As String
-    Dim retString As String = "(" & Distance2String(x1) & ":" & Distance2String(y1) & ")"
-    Return retString
+    Return "(" & Distance2String(x1) & ":" & Distance2String(y1) & ")"
   End Function
   Private Function Point3String(x1 As Double, y1 As Double, z1 As Double) As String
-    Dim retString As String = "(" & Distance2String(x1) & ":" & Distance2String(y1) & ":" & Distance2String(z1) & ")"
-    Return retString
+    Return "(" & Distance2String(x1) & ":" & Distance2String(y1) & ":" & Distance2String(z1) & ")"
   End Function
   Private Function Distance2String(val As Double) As String
     ' Scales by 1000 with two decimals in the current culture. For example, 0.0125 gives "12.50",
     ' or "12,50" under a comma-decimal culture.
-    Dim valString As String = Format(val * 1000, "0.00")
-    Return valString
+    Return Format(val * 1000, "0.00")
   End Function
 #End Region
 

@@ -308,8 +308,6 @@ Public Class VALRETIATool
     ''' whatever culture NLS then reports.
     ''' </summary>
     Private Function SetMyLanguage(Culture As String) As String
-        Dim SetCulture As String
-
         _Nls.LangFilePath = ""
         _Nls.AppName = "DimEd"
         _Nls.LangFilePath = ToolBase.GetLanguageSource(My.Application.Info.DirectoryPath)
@@ -317,8 +315,7 @@ Public Class VALRETIATool
         If _Nls.LastError <> "" Then
             _Nls.Language = "en-US"    ' standard to english
         End If
-        SetCulture = _Nls.Language
-        Return SetCulture
+        Return _Nls.Language
     End Function
     ''' <summary>
     ''' RC 1, 2 and 3 get specific texts. Any other non-zero RC shows an empty message but still
