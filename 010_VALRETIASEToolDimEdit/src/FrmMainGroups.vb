@@ -703,7 +703,7 @@ Friend Class FrmMainGroups
     ''' at 4 per row give (9+3)\4 = 3 rows, so HeaderHeight + 120 + 3.
     ''' </summary>
     Private Function GetHeightFromButtons(grp As NaviGroup, Buttons As Integer) As Integer
-        Dim TotalLines As Integer = CType(Buttons + _ButtonsInLine - 1, Integer) \ _ButtonsInLine
+        Dim TotalLines As Integer = (Buttons + _ButtonsInLine - 1) \ _ButtonsInLine
         ' An empty group, such as favourites with none stored, still keeps one row of space.
         If TotalLines = 0 Then TotalLines = 1
         Return grp.HeaderHeight + TotalLines * _BUTTON_SIZE + 3
