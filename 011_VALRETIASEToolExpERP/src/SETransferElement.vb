@@ -430,15 +430,13 @@ Friend Class SETransferElement
             ' removed and the text is trimmed. Without any ID field the element cannot be
             ' identified, so this throws. The same TransferFieldData is reused for the
             ' revision read.
-            Dim tmpId As String = Trim(txtValue.OutValue.Replace(vbCrLf, ""))
-            ID = tmpId
+            ID = Trim(txtValue.OutValue.Replace(vbCrLf, ""))
         Else
             Throw New NotImplementedException(GetLocalString("Parse.IdUndefined", "No ID value found", "", ""))
         End If
         If TrOptions.IDFields.Count > 1 Then
             GetElementValue(TrOptions.IDFields(1), txtValue)
-            Dim tmpRev As String = Trim(txtValue.OutValue.Replace(vbCrLf, ""))
-            Rev = tmpRev
+            Rev = Trim(txtValue.OutValue.Replace(vbCrLf, ""))
         Else
             Rev = ""
         End If

@@ -79,14 +79,12 @@ Friend Class ToolPrivateOptions
   Public Function Save() As String
 
     Dim _xmlSer As XmlSerializer = New XmlSerializer(GetType(ToolPrivateOptions))
-    Dim _RetValue As String
     Dim _TextWriter As New StringWriter()
 
     _xmlSer.Serialize(_TextWriter, Me)
     _TextWriter.Close()
-    _RetValue = _TextWriter.ToString()
 
-    Return _RetValue
+    Return _TextWriter.ToString()
 
   End Function
 
