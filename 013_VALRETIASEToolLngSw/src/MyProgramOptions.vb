@@ -78,8 +78,7 @@ Friend Class MyProgramOptions
 
     Friend Property CommonCommandBarConfig() As ToolCommonCommandBarOptions
         Get
-            Dim t As New ToolCommonCommandBarOptions
-            Return t
+            Return New ToolCommonCommandBarOptions
         End Get
         Set(ByVal value As ToolCommonCommandBarOptions)
 
@@ -136,8 +135,7 @@ Friend Class MyProgramOptions
     Friend ReadOnly Property GlobalPrefsUserPath() As String
         Get
             ' Retreive the path where setup has to copy global preferences(Used by auto updates).
-            Dim UserUpdateConfigFilePath As String = IO.Path.Combine(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), PRIVATE_CONFIG_FILE_SUB_PATH), "Upgrade")
-            Return UserUpdateConfigFilePath
+            Return IO.Path.Combine(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), PRIVATE_CONFIG_FILE_SUB_PATH), "Upgrade")
         End Get
     End Property
 
