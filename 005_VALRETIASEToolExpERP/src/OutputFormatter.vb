@@ -75,7 +75,6 @@ Public Class OutputFormatter
 
         Me._outFiles = GenerateOutputFileNames(Me._OutOptions, InParser)
         If Me._outFiles Is Nothing Then
-            Me.ErrText = Me.ErrText
             success = False
         Else
             ' Stale .temp files are removed before any target is checked, and a failure here
