@@ -112,8 +112,7 @@ Module DimensionType_1400
               And String.IsNullOrEmpty(selectedDim.PrimaryLowerTolerance))
     End If
     If (isValid) Then
-      Dim i As Integer = SubFunction
-      Select Case i
+      Select Case SubFunction
         ' Target is nominal display. From two-place or alpha-tol, only the tolerance is converted
         ' by UnitToAlphaTol and the display type is kept. From model value, the alpha tolerance
         ' signs are removed before the switch to nominal.
@@ -187,10 +186,9 @@ Module DimensionType_1400
       End If
     End If
     If (isValid) Then
-      Dim i As Integer = SubFunction
       ' SubFunction 0 selects alt value, 1 nominal, 2 stacked tolerance and 3 stacked limit. Any
       ' other value changes nothing.
-      Select Case i
+      Select Case SubFunction
         Case 0
           selectedDim.DisplayType = DimDispTypeConstants.igDimAltValue
           Exit Function
@@ -229,10 +227,9 @@ Module DimensionType_1400
       End If
     End If
     If (isValid) Then
-      Dim i As Integer = SubFunction
       ' SubFunction 0 selects nominal values, 1 alt values and 2 alt nominal values. Any other
       ' value changes nothing.
-      Select Case i
+      Select Case SubFunction
         Case 0
           selectedDim.DisplayType = DimDispTypeConstants.igDimAlignAndNominalValues
           Exit Function
