@@ -42,8 +42,8 @@ Public Class OutputFormatter
     Dim _LineCount As Integer
 
     ''' <summary>
-    ''' Written for this build (011 calls it): without node output only the BOM is written
-    ''' (AllowMultipleRevisions is taken as 011 passes it; the output does not depend on it).
+    ''' Set by ToolComand_ExportERP: without node output only the BOM is written
+    ''' (AllowMultipleRevisions is taken as ToolComand_ExportERP passes it; the output does not depend on it).
     ''' </summary>
     Private _DoNodeOutput As Boolean = True
 
@@ -75,7 +75,6 @@ Public Class OutputFormatter
 
         Me._outFiles = GenerateOutputFileNames(Me._OutOptions, InParser)
         If Me._outFiles Is Nothing Then
-            Me.ErrText = Me.ErrText
             success = False
         Else
             ' Stale .temp files are removed before any target is checked, and a failure here

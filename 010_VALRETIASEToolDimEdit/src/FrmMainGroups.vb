@@ -358,7 +358,7 @@ Friend Class FrmMainGroups
             DropDwnToleranceDisplay.Focus()
             ' Group 0 means the click came from a favourite. The combo lives in the dimension-type
             ' group, so that group is expanded to show it.
-            If PrivateOptions.LastGroup = 0 Then
+            If PrivateOptions.LastGroup = DimEdFunctions.ENavGroups.NGFavorites Then
                 For Each ctrl As Object In Me.Controls
                     If TypeOf ctrl Is NaviGroup Then
                         If CType(ctrl, NaviGroup).Tag = DimEdFunctions.ENavGroups.NGDimType Then
@@ -389,10 +389,10 @@ Friend Class FrmMainGroups
         If pGraphicDispatch IsNot Nothing Then
             Dim objType = CType(pGraphicDispatch.GetType().InvokeMember("Type", Reflection.BindingFlags.GetProperty, Nothing, pGraphicDispatch, Nothing), ObjectType)
             Select Case objType
-                Case 488188096
+                Case ObjectType.igDimension
                     Dim SEDim As SolidEdgeFrameworkSupport_VALRETIA.Dimension = CType(pGraphicDispatch, SolidEdgeFrameworkSupport_VALRETIA.Dimension)
                     If DimEdFunctions.SetDim(PrivateOptions.LastFunction, DropDwnToleranceDisplay.SelectedIndex, SEDim, PrivateOptions) Then _IsFirstChange = False
-                Case -768828720
+                Case ObjectType.igBalloon
             End Select
         End If
     End Sub
@@ -475,7 +475,7 @@ Friend Class FrmMainGroups
         End If
         If btnNumber >= 0 Then
 
-            grp = GetNaviGroupFromForm(Me, 0)
+            grp = GetNaviGroupFromForm(Me, DimEdFunctions.ENavGroups.NGFavorites)
             Try
                 ' The flow panel is taken as group 0's first child, as AddButtons adds it. The
                 ' group is then resized for the new button count.
@@ -528,7 +528,7 @@ Friend Class FrmMainGroups
             Next
         End If
         ' The favourite button is removed from group 0 and the group's height is recomputed.
-        grp = GetNaviGroupFromForm(Me, 0)
+        grp = GetNaviGroupFromForm(Me, DimEdFunctions.ENavGroups.NGFavorites)
         Try
             fly = CType(grp.Controls(0), FlowLayoutPanel)
             For Each favButton As Object In fly.Controls
@@ -703,12 +703,10 @@ Friend Class FrmMainGroups
     ''' at 4 per row give (9+3)\4 = 3 rows, so HeaderHeight + 120 + 3.
     ''' </summary>
     Private Function GetHeightFromButtons(grp As NaviGroup, Buttons As Integer) As Integer
-        Dim NewHeight As Integer
-        Dim TotalLines As Integer = CType(Buttons + _ButtonsInLine - 1, Integer) \ _ButtonsInLine
+        Dim TotalLines As Integer = (Buttons + _ButtonsInLine - 1) \ _ButtonsInLine
         ' An empty group, such as favourites with none stored, still keeps one row of space.
         If TotalLines = 0 Then TotalLines = 1
-        NewHeight = grp.HeaderHeight + TotalLines * _BUTTON_SIZE + 3
-        Return NewHeight
+        Return grp.HeaderHeight + TotalLines * _BUTTON_SIZE + 3
     End Function
 
     ''' <summary>

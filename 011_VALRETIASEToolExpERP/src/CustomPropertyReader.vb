@@ -4,8 +4,8 @@ Imports TransferField = VALRETIA.Framework.Interfaces.ITransferOptions.TransferF
 Imports TransferFieldData = VALRETIA.Framework.Interfaces.ITransferOptions.TransferFieldData
 
 ''' <summary>
-''' Reads the custom properties (property set "Custom") of a Solid Edge document (written for this
-''' build from the callers in SETransferElement and OccurrenceInfoFilterEx).
+''' Reads the custom properties (property set "Custom") of a Solid Edge document (used by
+''' SETransferElement and OccurrenceInfoFilterEx).
 ''' </summary>
 Friend Class CustomPropertyReader
 
@@ -35,7 +35,7 @@ Friend Class CustomPropertyReader
         Dim seDoc As SolidEdgeDocument = TryCast(doc, SolidEdgeDocument)
         If seDoc Is Nothing Then Return False
         Try
-            ' the property set "Custom" as 014 enumerates it (empty when there is none)
+            ' the property set "Custom" as SolidEdgeDraftVALRETIA enumerates it (empty when there is none)
             Dim p As [Property] = TryCast(seDoc.Properties, PropertySets).EnumerateCustomProperties.FirstOrDefault(Function(x) x.Name = name)
             If p Is Nothing Then Return False
             value = If(p.Value Is Nothing, "", Convert.ToString(p.Value, Globalization.CultureInfo.InvariantCulture))
