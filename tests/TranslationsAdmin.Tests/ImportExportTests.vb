@@ -9,7 +9,7 @@ Imports Xl = DocumentFormat.OpenXml.Spreadsheet
 Public Class ImportExportTests
     Implements IDisposable
 
-    Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "ta001_" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "ta_" & Guid.NewGuid().ToString("N"))
     Private ReadOnly Editor As LangTranslationEditor
 
     Public Sub New()

@@ -5,7 +5,7 @@
 Friend Class StoreFixture
     Implements IDisposable
 
-    Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "nls021_" & Guid.NewGuid().ToString("N"))
+    Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "nls_" & Guid.NewGuid().ToString("N"))
     Public ReadOnly FileName As String
 
     Public Sub New()

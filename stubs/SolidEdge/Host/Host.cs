@@ -39,7 +39,7 @@ namespace SEStandIn.Host
             string dll = Path.Combine(dir, "ToolsAddin.dll");
             Type t = null;
             if (!loadAddIn) Out("Starting without add-in (--no-addin).");
-            else if (!File.Exists(dll)) Out("Starting without add-in: " + dll + " does not exist yet (the add-in, part 017, is not built).");
+            else if (!File.Exists(dll)) Out("Starting without add-in: " + dll + " does not exist yet (the add-in, ToolsAddin, is not built).");
             else
             {
                 try
