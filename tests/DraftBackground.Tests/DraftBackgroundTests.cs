@@ -1,4 +1,4 @@
-// Tests of the DraftBackground tool (008 + 007) on the SE stand-in, with hand-written drafts (Data/*.dft).
+// Tests of the DraftBackground tool on the SE stand-in, with hand-written drafts (Data/*.dft).
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -259,6 +259,22 @@ namespace DraftBackground.Tests
                 Assert.Equal("Title: Bracket, left ([???])", (string)sheet.Elements("TextBox").Single().Attribute("Text"));
                 Assert.Equal(2, sheet.Elements("Balloon").Count());
                 Assert.Equal("Bracket, left", (string)sheet.Elements("Balloon").Last().Attribute("BalloonText"));
+            }
+        }
+
+        [Fact]
+        public void SheetWithoutBackground_IsPassedOver_AndTheOtherSheetIsFilled()
+        {
+            using (var w = new Work())
+            {
+                string file = Path.Combine(w.Dir, "Texts.dft");
+                File.WriteAllText(file, Draft.Replace("<Sheet Name=\"Sheet1\"", "<Sheet Name=\"Sheet0\" Key=\"W0\" />\n    <Sheet Name=\"Sheet1\""));
+                var doc = w.Open(file);
+                TextUpdater(new ToolGlobalOptions { EnableTextBoxProcessing = true, EnableCalloutProcessing = true }, doc).UpdateSheetTexts();
+                doc.Save();
+                var sheets = Work.Sheets(file, "igWorkingSection");
+                Assert.Empty(sheets[0].Elements("TextBox"));
+                Assert.Equal("Title: Bracket ([???])", (string)sheets[1].Element("TextBox").Attribute("Text"));
             }
         }
 

@@ -4,12 +4,12 @@ Imports Xl = DocumentFormat.OpenXml.Spreadsheet
 
 ''' <summary>
 ''' The import merge into a store and the export of a category to a workbook read back.
-''' The store is the default Preferences/Translations.xml that ships with 001 (EN=1, DE=2; LAYERS, PROPERTIES).
+''' The store is the default Preferences/Translations.xml that ships with TranslationsAdmin (EN=1, DE=2; LAYERS, PROPERTIES).
 ''' </summary>
 Public Class ImportExportTests
     Implements IDisposable
 
-    Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "ta001_" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "ta_" & Guid.NewGuid().ToString("N"))
     Private ReadOnly Editor As LangTranslationEditor
 
     Public Sub New()
