@@ -660,13 +660,13 @@ Public Class FormTransAdmin
     If formNewKey.ShowDialog() = Windows.Forms.DialogResult.OK Then
       tbTransName = formNewKey.TBoxValue1.Text.Trim()
       Try
-        ' The CultureInfo constructor throws for an unknown culture name, and the empty catch then
-        ' skips AddLanguage without a message. EnglishName becomes the display name; for example,
+        ' The CultureInfo constructor throws for an unknown culture name, and the catch then
+        ' skips AddLanguage and shows the message. EnglishName becomes the display name; for example,
         ' "de-DE" gives "German (Germany)".
-        Dim ci As Globalization.CultureInfo = New Globalization.CultureInfo(formNewKey.TBoxValue1.Text)
+        Dim ci As Globalization.CultureInfo = New Globalization.CultureInfo(tbTransName)
         TranslationEdit.AddLanguage(tbTransName, ci.EnglishName)
       Catch ex As Exception
-
+        MsgBox(ex.Message, MsgBoxStyle.Exclamation, My.Application.Info.Title)
       End Try
 
       'fill combo boxes
@@ -879,7 +879,7 @@ Public Class FormTransAdmin
   ' decide which contextmenu should be active
   Private Function DecideRightClickMenu(ByVal Model As Object, ByVal Column As BrightIdeasSoftware.OLVColumn) As ContextMenuStrip
 
-    If CboCategory.SelectedIndex = 10 Then
+    If CboCategory.SelectedIndex < 0 Then
       Return Nothing
 
     ElseIf CboCategory.SelectedIndex > 0 Then
