@@ -811,11 +811,11 @@ Public Class OutputFormatter
 
             BasePattern = NamePattern.Substring(0, NamePattern.Length - FileExtension.Length)
 
-            ' The temp name swaps the extension for ".temp", so
+            ' The temp name keeps the extension and appends ".temp", so
             ' "Bom_{0}_{1}_{2:yyyyMMddHHmmss}.erp" becomes
-            ' "Bom_{0}_{1}_{2:yyyyMMddHHmmss}.temp". Two patterns that differ only in their
-            ' extension therefore produce the same temp file name.
-            NamePatternTemp = BasePattern & ".temp"
+            ' "Bom_{0}_{1}_{2:yyyyMMddHHmmss}.erp.temp". Two patterns that differ only in their
+            ' extension therefore produce different temp file names.
+            NamePatternTemp = BasePattern & FileExtension & ".temp"
             Return True
         Else
             Return False

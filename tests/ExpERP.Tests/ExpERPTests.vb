@@ -166,7 +166,7 @@ Public Class ExpERPTests
         Assert.Equal({"Parent;Child;Qty", "Top;Part1;3", "Top;Sub;1", "Top;Sheet;1", "Top;Buy;1", "Sub;Part1;1", "Sub;Bolt;4"},
                      Lines("Bom_Top_A.erp"))
         Assert.Equal(2, parser.UniqueAsmElementList.Count)
-        Assert.False(IO.File.Exists(Path.Combine(_Data.Target, "Nodes_Top_A.temp")))
+        Assert.False(IO.File.Exists(Path.Combine(_Data.Target, "Nodes_Top_A.erp.temp")))
     End Sub
 
     <Fact>
@@ -249,6 +249,20 @@ Public Class ExpERPTests
         Assert.Equal(ITransferOutputOptions.EOutputNodeMode.SeparateEachElement, one.OutputNodesMode)
         Assert.Equal("[NODES]", Lines("All_Top_A.txt")(0))
         Assert.Contains("[BOM]", Lines("All_Top_A.txt"))
+    End Sub
+
+    <Fact>
+    Public Sub NodeAndBomPatternsThatDifferOnlyInTheExtensionGetTheirOwnFiles()
+        Dim t As New TransferOptions
+        t.IDFields.AddRange({F("FILE", "namewithoutextension", "ID"), F("PROP", "Revision", "Rev")})
+        t.ElementFields.Add(F("NODE", "id", "ID"))
+        t.StructureFields.AddRange({F("PARENT", "id", "Parent"), F("BL", "id", "Child")})
+        Dim parser As SEModelParser = Nothing
+
+        Assert.True(Export("Top.asm", t, Output(Sub(x) x.NodeFilePattern = "Exp_{0}_{1}.art", Sub(x) x.BomFilePattern = "Exp_{0}_{1}.list"), parser))
+
+        Assert.Equal({"ID", "Top", "Part1", "Sub", "Bolt", "Sheet", "Buy"}, Lines("Exp_Top_A.art"))
+        Assert.Equal({"Parent;Child", "Top;Part1", "Top;Sub", "Top;Sheet", "Top;Buy", "Sub;Part1", "Sub;Bolt"}, Lines("Exp_Top_A.list"))
     End Sub
 
     <Fact>
