@@ -35,7 +35,7 @@ Class PrefixedCustomProperties
         If props IsNot Nothing Then
             For Each prp As SolidEdgeFramework_VALRETIA.Property In props
                 ' name starts with prefix and is longer than prefix
-                If prp.Name.StartsWith(NamePrefix) And prp.Name.Length > NamePrefix.Length Then
+                If prp.Name.StartsWith(NamePrefix & "_") And prp.Name.Length > NamePrefix.Length Then
                     ' Drops the prefix and the one separator character after it; with prefix
                     ' "P", "P_Weight_S1" becomes "Weight_S1".
                     ret.Add(prp.Name.Substring(NamePrefix.Length + 1))
@@ -66,7 +66,7 @@ Class PrefixedCustomProperties
                 name = prop.Substring(at + 1)
             End If
             If name = sheetName Then
-                ret.Add(prop.Substring(0, at))
+                ret.Add(If(at >= 0, prop.Substring(0, at), prop))
             End If
         Next
 
