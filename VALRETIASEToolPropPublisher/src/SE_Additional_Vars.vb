@@ -83,8 +83,8 @@ Module SE_Additional_Vars
                     End If
 
                     If GConfig.GlobalConfigExtended.UserVariableSplit.Item(I).VariablePublishEnabled Then
-                        ' A failure while publishing is ignored, so the remaining entries are
-                        ' still processed.
+                        ' A failure while publishing is logged and skipped, so the remaining
+                        ' entries are still processed.
                         Try
                             ' The name is set before Expose is turned on. The preceding Expose = 0
                             ' leaves entries without publishing hidden.
@@ -94,6 +94,7 @@ Module SE_Additional_Vars
                             oDim.SetComment("VALRETIA AdvPropPublisher, published this variable")
 
                         Catch ex As Exception
+                            g_Logging.WriteLog("UVAR", 4, "Publishing failed for " & VarSE & ": " & ex.Message)
                         End Try
                     End If
 
@@ -120,6 +121,7 @@ Module SE_Additional_Vars
                             oVar.SetComment("VALRETIA AdvPropPublisher, published this variable")
 
                         Catch ex As Exception
+                            g_Logging.WriteLog("UVAR", 4, "Publishing failed for " & VarSE & ": " & ex.Message)
                         End Try
                     End If
                     ToolBase.ReleaseCOM(oVar)
