@@ -174,10 +174,10 @@ Module SE_Draft
                 UpdateSheetProperties(oDoc, docProperties, oSheetsToProcess, _SheetSpecificPropertyNames, True)
             End If
 
-            ReleaseCOM(oMainSection)
-            ReleaseCOM(oActiveSheet)
         End If
 
+        ReleaseCOM(oMainSection)
+        ReleaseCOM(oActiveSheet)
         g_Logging.UnindentLog()
     End Sub
 
