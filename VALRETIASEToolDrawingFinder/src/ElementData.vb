@@ -94,6 +94,9 @@ Friend Class ElementData
         Me.ElementDict = New Dictionary(Of String, BaseModelInfo)
         Me._TopDocument = TryCast(SEAppl.ActiveDocument, SolidEdgeFramework_VALRETIA.SolidEdgeDocument)
         Me._IsInplaceActivated = False
+        Me._IsAssembly = False
+        Me._IsPart = False
+        Me._IsSheetmetal = False
 
         MInfoFactory.SEMainVersion = SEMainVersion
         MInfoFactory.MgmMode = MMode

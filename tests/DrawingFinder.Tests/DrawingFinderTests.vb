@@ -203,6 +203,15 @@ Public Class DrawingFinderTests
     End Sub
 
     <Fact>
+    Public Sub ReadingAPartAfterAnAssemblyClearsTheAssemblyFlag()
+        Dim data As ElementData = ReadTop(_Data.PathOf(_Data.DirA, "Top.asm"))
+        _App.Documents.Open(_Data.PathOf(_Data.DirA, "Plate.par"))
+        data.SetTopDocument(_App, Tool.SolidEdgeVersion, Tool.ManagedMode)
+        Assert.True(data.TopIsPartDoc)
+        Assert.False(data.TopIsAssembly)
+    End Sub
+
+    <Fact>
     Public Sub TheCheckedDrawingsOpenAfterTheCommand()
         _App.Documents.Open(_Data.PathOf(_Data.DirA, "Top.asm"))
         _App.Events.RaiseBeforeCommandRun(4711)
