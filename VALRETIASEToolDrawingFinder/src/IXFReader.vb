@@ -236,10 +236,10 @@ Class IXFReader
         Return utc.ToLocalTime
     End Function
     ''' <summary>
-    ''' Returns "" when the child element is absent. Expects ReadInfo to have set _ImanInfo.
+    ''' Returns "" when the child element or the whole team-data section is absent.
     ''' </summary>
     Public Function GetImanInfo(name As String) As String
-        Dim e = _ImanInfo.Element(name)
+        Dim e = _ImanInfo?.Element(name)
         If e Is Nothing Then Return ""
         Return e.Value
     End Function
@@ -263,6 +263,7 @@ Class IXFReader
         _FileInfo = New FileSpecInfo(FileSpec)
         _CheckOutIn = New CheckInfo(FileInfo.Element(_IXFCheckOutNode))
         _ImanInfo = FileInfo.Element(_IXFImanNode)
+        If _ImanInfo Is Nothing Then Return
 
         _ItemId = GetImanInfo("ItemID")
         _RevisionId = GetImanInfo("RevID")
