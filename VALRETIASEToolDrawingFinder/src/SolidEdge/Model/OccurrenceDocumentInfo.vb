@@ -263,7 +263,13 @@ Namespace SolidEdge.Model
                         If IsAssembly Then
                             ' DirectCast throws for a non-assembly document. The Catch below then
                             ' leaves IsWeldment False.
-                            IsWeldment = DirectCast(thisOcc.SubOccurrenceDocument, AssemblyDocument).WeldmentAssembly
+                            Dim OccAsm As AssemblyDocument = DirectCast(thisOcc.SubOccurrenceDocument, AssemblyDocument)
+                            If OccAsm.IsFileFamilyByDocument Then
+                                FamilyMember = MemberName(OccAsm.DisplayName)
+                                IsAssemblyFamily = True
+                                FileKey = String.Format("{0}!{1}", FullFileName, FamilyMember)
+                            End If
+                            IsWeldment = OccAsm.WeldmentAssembly
                         Else
                             If CollectSEOccDocuments Then
                                 Dim part As PartDocument = TryCast(SEDocument, PartDocument)
@@ -429,8 +435,8 @@ Namespace SolidEdge.Model
             Return fileKey
         End Function
         ''' <summary>
-        ''' Unlike the Occurrence overload, subassembly keys here have the family member suffix
-        ''' stripped.
+        ''' As in the Occurrence overload, a family member's key keeps its member suffix
+        ''' ("file!member"), so two members of one family are two documents.
         ''' </summary>
         Public Shared Function GetFileKey(SubOcc As SubOccurrence, parent As OccurrenceNodeInfo, seVersion As Integer) As String
             Dim fileKey As String = ""
@@ -456,7 +462,7 @@ Namespace SolidEdge.Model
             End If
             If fileKey = "" Then
                 If SubOcc.Subassembly Then
-                    fileKey = FileNameWithoutMemberName(SubOcc.SubOccurrenceFileName)
+                    fileKey = SubOcc.SubOccurrenceFileName
                 Else
                     fileKey = SubOcc.SubOccurrenceFileName
                 End If
