@@ -212,6 +212,31 @@ Public Class DrawingFinderTests
     End Sub
 
     <Fact>
+    Public Sub AParserSkipFromTheFirstHandlerIsKeptWhenALaterOneContinues()
+        _App.Documents.Open(_Data.PathOf(_Data.DirA, "Top.asm"))
+        Dim parser As New SEAssemblyBaseParser
+        Dim leaves As New List(Of String)
+        parser.AddPreBranchDelegate(Function(n, first) If(n.Name = "Sub1.asm:1", ISEAssemblyParserDelegates.EAsmParserDelegateResult.SkipElement, ISEAssemblyParserDelegates.EAsmParserDelegateResult.ContinueParse))
+        parser.AddPreBranchDelegate(Function(n, first) ISEAssemblyParserDelegates.EAsmParserDelegateResult.ContinueParse)
+        parser.AddLeafDelegate(Function(n, first)
+                                   leaves.Add(n.OccurrencePath)
+                                   Return ISEAssemblyParserDelegates.EAsmParserDelegateResult.ContinueParse
+                               End Function)
+        Assert.True(parser.TraverseAssembly(CType(_App.ActiveDocument, SolidEdgeAssembly_VALRETIA.AssemblyDocument)))
+        ' Sub1's children (Plate again, Bolt) are skipped, so Bolt is first met at the top level
+        Assert.Equal({"/Plate.par:1", "/Sub2.asm:1/Washer.par:1", "/Sub2.asm:1/Cover.psm:1", "/Bolt.par:1"}, leaves)
+    End Sub
+
+    <Fact>
+    Public Sub AParseAbortedAtTheTopReportsAbortedAfterwards()
+        _App.Documents.Open(_Data.PathOf(_Data.DirA, "Top.asm"))
+        Dim parser As New SEAssemblyBaseParser
+        parser.AddPreBranchDelegate(Function(n, first) ISEAssemblyParserDelegates.EAsmParserDelegateResult.AbortParse)
+        Assert.False(parser.TraverseAssembly(CType(_App.ActiveDocument, SolidEdgeAssembly_VALRETIA.AssemblyDocument)))
+        Assert.Equal(ISEAssemblyParser.EAsmParserResult.ParseAborted, parser.TraverseResult)
+    End Sub
+
+    <Fact>
     Public Sub TheCheckedDrawingsOpenAfterTheCommand()
         _App.Documents.Open(_Data.PathOf(_Data.DirA, "Top.asm"))
         _App.Events.RaiseBeforeCommandRun(4711)

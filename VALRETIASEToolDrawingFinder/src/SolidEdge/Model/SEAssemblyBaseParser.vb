@@ -71,8 +71,8 @@ Namespace SolidEdge.Model
             _ParserOptions = options
             If Not occFilter Is Nothing Then
                 _OccurrenceFilter = occFilter
-                _OccurrenceFilter.SetParserOptions(options)
             End If
+            _OccurrenceFilter.SetParserOptions(options)
         End Sub
 
 #Region "ISEAssemblyParser"   '' Top level methods calls.
@@ -207,7 +207,8 @@ Namespace SolidEdge.Model
                 ' At the top level a skip has nothing to skip, so any result other than
                 ' ContinueParse ends the parse; the same holds for the bottom-up call below.
                 If delegateResult <> ISEAssemblyParserDelegates.EAsmParserDelegateResult.ContinueParse Then
-                    Return ISEAssemblyParser.EAsmParserResult.ParseAborted
+                    _TraverseResult = ISEAssemblyParser.EAsmParserResult.ParseAborted
+                    Return _TraverseResult
                 End If
 
             End If
@@ -337,8 +338,7 @@ Namespace SolidEdge.Model
                 If result = ISEAssemblyParserDelegates.EAsmParserDelegateResult.AbortParse Then Exit For
             Next
 
-            If result >= ISEAssemblyParserDelegates.EAsmParserDelegateResult.SkipElement Then
-                DelegatesResult = result
+            If DelegatesResult >= ISEAssemblyParserDelegates.EAsmParserDelegateResult.SkipElement Then
                 Return
             End If
 
@@ -351,8 +351,6 @@ Namespace SolidEdge.Model
                 End If
                 If result = ISEAssemblyParserDelegates.EAsmParserDelegateResult.AbortParse Then Exit For
             Next
-
-            DelegatesResult = result
 
         End Sub
 
@@ -390,8 +388,7 @@ Namespace SolidEdge.Model
                 If result = ISEAssemblyParserDelegates.EAsmParserDelegateResult.AbortParse Then Exit For
             Next
 
-            If result >= ISEAssemblyParserDelegates.EAsmParserDelegateResult.SkipElement Then
-                DelegatesResult = result
+            If DelegatesResult >= ISEAssemblyParserDelegates.EAsmParserDelegateResult.SkipElement Then
                 Return
             End If
 
@@ -402,8 +399,6 @@ Namespace SolidEdge.Model
                 End If
                 If result = ISEAssemblyParserDelegates.EAsmParserDelegateResult.AbortParse Then Exit For
             Next
-
-            DelegatesResult = result
 
         End Sub
 
@@ -440,8 +435,7 @@ Namespace SolidEdge.Model
                 If result = ISEAssemblyParserDelegates.EAsmParserDelegateResult.AbortParse Then Exit For
             Next
 
-            If result >= ISEAssemblyParserDelegates.EAsmParserDelegateResult.SkipElement Then
-                DelegatesResult = result
+            If DelegatesResult >= ISEAssemblyParserDelegates.EAsmParserDelegateResult.SkipElement Then
                 Return
             End If
 
@@ -452,8 +446,6 @@ Namespace SolidEdge.Model
                 End If
                 If result = ISEAssemblyParserDelegates.EAsmParserDelegateResult.AbortParse Then Exit For
             Next
-
-            DelegatesResult = result
 
         End Sub
 
@@ -666,6 +658,7 @@ Namespace SolidEdge.Model
                     ' back with NewDocFound False.
                     result = TraverseDocSubOccurrences(TryCast(StartOccurrence.OccurrenceDocument, SolidEdgeAssembly_VALRETIA.AssemblyDocument), Level, ParentInfo, ParentDoc)
                 End Try
+                ToolBase.ReleaseCOM(subOccs)
             End If
 
             Return result
@@ -700,6 +693,7 @@ Namespace SolidEdge.Model
                     ' already handled children.
                     result = TraverseDocSubOccurrences(TryCast(StartOccurrence.SubOccurrenceDocument, SolidEdgeAssembly_VALRETIA.AssemblyDocument), Level, ParentInfo, ParentDoc)
                 End Try
+                ToolBase.ReleaseCOM(subOccs)
             End If
 
             Return result
