@@ -280,7 +280,7 @@ Namespace SolidEdge.Model
         ''' references.
         ''' </summary>
         Public Sub AddExcludedOccurrence(nodeName As String, parent As OccurrenceNodeInfo, excludeMessage As String)
-            ExcludedOccurrences.Add(String.Format("Excluded {0} in {1}/ ({2})", nodeName, parent.OccurrencePath, excludeMessage))
+            ExcludedOccurrences.Add(String.Format("Excluded {0} in /{1} ({2})", nodeName, parent.OccurrencePath, excludeMessage))
         End Sub
 
         Public Sub AddExcludedSubStructure(nodeName As String, parent As OccurrenceNodeInfo, excludeMessage As String)
