@@ -175,11 +175,9 @@ Public Class VALRETIATool
         End If
 
         _ToolOptions = New MyProgramOptions(GlobalPath)
-        If _ToolOptions.HasGlobalPrefs = False And False Then
+        If _ToolOptions.HasGlobalPrefs = False Then
             _CommandsUnlocked = False
             MsgBox(_Nls.GetNLString("MessageText.ErrorPreferenceFile", 0, _ToolOptions.GlobalPrefsError), MsgBoxStyle.Exclamation, "DftMgr")
-        Else
-            _CommandsUnlocked = True
         End If
 
         ' This checks the shared application field through the property, not the SEAppl parameter.
@@ -465,20 +463,26 @@ Public Class VALRETIATool
     Private Sub EdgeAppEvents_AfterCommandRun(ByVal theCommandID As Integer) Handles _EdgeAppEvents.AfterCommandRun
         Dim oDocs As Object = Nothing
         If ToolBase.ToolPostActionInfo.IsPostActionsNeeded(theCommandID) Then
-            If SEApplication IsNot Nothing Then
-                oDocs = SEApplication.Documents
-                ' Alerts are turned off so that opening the queued drafts raises no host prompts,
-                ' and they are turned back on afterwards.
-                SEApplication.DisplayAlerts = False
-                For Each item In ToolBase.ToolPostActionInfo.DraftsToOpen
-                    oDocs.Open(item)
-                Next
-                ToolBase.ReleaseCOM(oDocs)
-                SEApplication.DisplayAlerts = True
-            End If
-            ' Cleared even when there is no application, so queued drafts never carry over to a
-            ' later command.
-            ToolBase.ToolPostActionInfo.ClearActions()
+            Try
+                If SEApplication IsNot Nothing Then
+                    oDocs = SEApplication.Documents
+                    ' Alerts are turned off so that opening the queued drafts raises no host prompts,
+                    ' and they are turned back on afterwards.
+                    SEApplication.DisplayAlerts = False
+                    Try
+                        For Each item In ToolBase.ToolPostActionInfo.DraftsToOpen
+                            oDocs.Open(item)
+                        Next
+                    Finally
+                        ToolBase.ReleaseCOM(oDocs)
+                        SEApplication.DisplayAlerts = True
+                    End Try
+                End If
+            Finally
+                ' Cleared even when there is no application, so queued drafts never carry over to a
+                ' later command.
+                ToolBase.ToolPostActionInfo.ClearActions()
+            End Try
         End If
     End Sub
 
