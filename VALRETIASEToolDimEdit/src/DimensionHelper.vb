@@ -302,7 +302,7 @@ Module DimensionHelper
     ElseIf oldSuffix.Contains(findRight) And Not hasPrefix Then
       selectedDim.SuffixString = oldSuffix.Replace(findRight, "").TrimStart
     ElseIf hasPrefix Then
-      selectedDim.SuffixString = findRight & IIf((oldPrefix.Length > 0), " ", "") & oldSuffix
+      selectedDim.SuffixString = findRight & IIf((oldSuffix.Length > 0), " ", "") & oldSuffix
     End If
 
   End Sub

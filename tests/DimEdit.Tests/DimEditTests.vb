@@ -131,6 +131,15 @@ Public Class DimEditTests
     End Sub
 
     <Fact>
+    Public Sub BaseSizeDim_SeparatesTheBracketFromAnExistingSuffix()
+        Dim L1 = Dimension("L1")
+        L1.SuffixString = "max"
+        SetDim(F.BaseSizeDim, L1)                    ' empty prefix: the brackets go around the value
+        Assert.Equal("[", L1.PrefixString)
+        Assert.Equal("] max", L1.SuffixString)
+    End Sub
+
+    <Fact>
     Public Sub Special_ReferenceEqualAndInspection()
         Dim A1 = Dimension("A1")
         SetDim(F.ReferenceDim, A1)
