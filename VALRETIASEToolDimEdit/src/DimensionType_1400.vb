@@ -123,11 +123,11 @@ Module DimensionType_1400
           If selectedDim.DisplayType = DimDispTypeConstants.igDimTwoPlaceValue _
             Or selectedDim.DisplayType = DimDispTypeConstants.igDimAltAndPrimAlphaTol Then
             DimensionHelper.UnitToAlphaTol(selectedDim)
-            Exit Function
+            Return True
           End If
           DimensionHelper.RemoveAlphaTolSigns(selectedDim)
           selectedDim.DisplayType = DimDispTypeConstants.igDimNominalValue
-          Exit Function
+          Return True
         ' Target is two-place. From alpha-tol only the display type is switched. From the other
         ' accepted types, the AlphaToUnitTol result decides the outcome.
         Case 1
@@ -136,11 +136,11 @@ Module DimensionType_1400
           End If
           If selectedDim.DisplayType = DimDispTypeConstants.igDimAltAndPrimAlphaTol Then
             selectedDim.DisplayType = DimDispTypeConstants.igDimTwoPlaceValue
-            Exit Function
+            Return True
           End If
 
           If DimensionHelper.AlphaToUnitTol(selectedDim) Then
-            Exit Function
+            Return True
           End If
           Return False
         Case 2
@@ -149,13 +149,13 @@ Module DimensionType_1400
           End If
           If selectedDim.DisplayType = DimDispTypeConstants.igDimTwoPlaceValue Then
             selectedDim.DisplayType = DimDispTypeConstants.igDimAltAndPrimAlphaTol
-            Exit Function
+            Return True
           End If
 
           ' The display type is changed only after AlphaToUnitTol reports success.
           If DimensionHelper.AlphaToUnitTol(selectedDim) Then
             selectedDim.DisplayType = DimDispTypeConstants.igDimAltAndPrimAlphaTol
-            Exit Function
+            Return True
           End If
       End Select
     End If
@@ -191,16 +191,16 @@ Module DimensionType_1400
       Select Case SubFunction
         Case 0
           selectedDim.DisplayType = DimDispTypeConstants.igDimAltValue
-          Exit Function
+          Return True
         Case 1
           selectedDim.DisplayType = DimDispTypeConstants.igDimNominalValue
-          Exit Function
+          Return True
         Case 2
           selectedDim.DisplayType = DimDispTypeConstants.igDimAltValueWithStackedTol
-          Exit Function
+          Return True
         Case 3
           selectedDim.DisplayType = DimDispTypeConstants.igDimAltValueWithStackedLimit
-          Exit Function
+          Return True
       End Select
       Exit Function
     End If
@@ -232,13 +232,13 @@ Module DimensionType_1400
       Select Case SubFunction
         Case 0
           selectedDim.DisplayType = DimDispTypeConstants.igDimAlignAndNominalValues
-          Exit Function
+          Return True
         Case 1
           selectedDim.DisplayType = DimDispTypeConstants.igDimAlignAndAltValues
-          Exit Function
+          Return True
         Case 2
           selectedDim.DisplayType = DimDispTypeConstants.igDimAlignAndAltNominalValues
-          Exit Function
+          Return True
       End Select
       Exit Function
     End If
