@@ -13,9 +13,9 @@ Module Prefix_600
         Select Case selectedDim.DimensionType
             Case DimTypeConstants.igLinearDimension
                 ' For linear dimensions the token is toggled in the prefix text, and EnablePrefix
-                ' is set to False afterwards.
+                ' is set to True afterwards.
                 selectedDim.PrefixString = DimensionHelper.AddOrRemoveSubStringAfter(selectedDim.PrefixString, "%DI", ReplaceList)
-                selectedDim.EnablePrefix = False
+                selectedDim.EnablePrefix = True
                 Return True
 
             Case DimTypeConstants.igRadialDimension,

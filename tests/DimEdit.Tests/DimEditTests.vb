@@ -131,6 +131,14 @@ Public Class DimEditTests
     End Sub
 
     <Fact>
+    Public Sub PrefixDiameter_LeavesThePrefixShownOnALinearDimension()
+        Dim L1 = Dimension("L1")
+        SetDim(F.PrefixDiameter, L1)
+        Assert.Equal("%DI", L1.PrefixString)
+        Assert.True(L1.EnablePrefix)
+    End Sub
+
+    <Fact>
     Public Sub BaseSizeDim_SeparatesTheBracketFromAnExistingSuffix()
         Dim L1 = Dimension("L1")
         L1.SuffixString = "max"
