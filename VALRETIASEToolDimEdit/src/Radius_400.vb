@@ -32,6 +32,7 @@ Module Radius_400
             ' RadiusLineConnInside.
             selectedDim.Style.LineConnect = False
             selectedDim.TerminatorPosition = False
+            Return True
         Else
             Return False
         End If
@@ -42,6 +43,7 @@ Module Radius_400
         If selectedDim.DimensionType = DimTypeConstants.igRadialDimension Then
             selectedDim.Style.LineConnect = True
             selectedDim.TerminatorPosition = False
+            Return True
         Else
             Return False
         End If
