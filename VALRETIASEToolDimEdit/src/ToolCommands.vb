@@ -29,7 +29,9 @@ Friend Class ToolCommands
     Public Sub TerminateCommand()
         _IsDeactivated = False
         If m_SECommand IsNot Nothing Then m_SECommand.Done = True
-        ToolBase.ReleaseCOM(m_SECommand)
+        Dim cmd As SolidEdgeFramework_VALRETIA.Command = m_SECommand
+        m_SECommand = Nothing
+        ToolBase.ReleaseCOM(cmd)
     End Sub
     Public Sub FormToTop(Hide As Boolean)
         If _GroupsForm IsNot Nothing And VALRETIATool.ToolOptions.PrivateConfig.FormFloating Then
