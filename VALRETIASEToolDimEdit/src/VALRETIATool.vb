@@ -185,7 +185,7 @@ Public Class VALRETIATool
     Public Function TerminateTool() As Boolean Implements IPBUTool.TerminateTool
         Dim FoundError As Boolean
         ' User preferences are saved before the shared state below is cleared.
-        ToolOptions.SaveMyUserChanges()
+        If ToolOptions IsNot Nothing Then ToolOptions.SaveMyUserChanges()
 
         _CommandTexts = Nothing
         _CommandDescriptions = Nothing
