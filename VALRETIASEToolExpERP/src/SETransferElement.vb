@@ -428,13 +428,14 @@ Friend Class SETransferElement
             GetElementValue(TrOptions.IDFields(0), txtValue)
             ' The first ID field gives ID, and the optional second gives Rev. Line breaks are
             ' removed and the text is trimmed. Without any ID field the element cannot be
-            ' identified, so this throws. The same TransferFieldData is reused for the
+            ' identified, so this throws. A new TransferFieldData is used for the
             ' revision read.
             ID = Trim(txtValue.OutValue.Replace(vbCrLf, ""))
         Else
             Throw New NotImplementedException(GetLocalString("Parse.IdUndefined", "No ID value found", "", ""))
         End If
         If TrOptions.IDFields.Count > 1 Then
+            txtValue = New TransferFieldData
             GetElementValue(TrOptions.IDFields(1), txtValue)
             Rev = Trim(txtValue.OutValue.Replace(vbCrLf, ""))
         Else
@@ -450,7 +451,7 @@ Friend Class SETransferElement
             If Not found Then
                 _Logger.WarnFormat("Property {0} not defined in Custom properties", Field.SourceNameString)
                 FieldData.InValue = Field.SourceDefault
-                FieldData.OutValue = Field.SourceDefault
+                _Formater.FormatValue(FieldData.InValue, FieldData, Field)
             End If
         End If
     End Sub
@@ -479,6 +480,7 @@ Friend Class SETransferElement
                             materials.GetCurrentGageName(_ModelDoc, matName)
                             FieldData.InValue = matName
                         Catch ex As Exception
+                        Finally
                             ToolBase.ReleaseCOM(materials)
                         End Try
                     End If

@@ -183,7 +183,7 @@ Public Class ExpERPTests
         Assert.Equal("ID;File;Number;Weight;Missing;Material;Mass;Const", Lines("Nodes_Top_A.erp")(0))
         Assert.Contains("Part1;Part1.par;E-001;1.50;none;Steel;1.250;X1", Lines("Nodes_Top_A.erp"))
         ' a missing custom property gives its default; an assembly has no material name
-        Assert.Contains("Top;Top.asm;E-100;0;none;;12.500;X1", Lines("Nodes_Top_A.erp"))
+        Assert.Contains("Top;Top.asm;E-100;0.00;none;;12.500;X1", Lines("Nodes_Top_A.erp"))
         Assert.Contains("A;Part1;True;red;Top assembly;BOM", Lines("Bom_Top_A.erp"))
         Assert.Contains("A;Bolt;True;-;Sub assembly;BOM", Lines("Bom_Top_A.erp"))
         ' the shared configuration keeps its source types (the readers work on copies)
