@@ -141,6 +141,7 @@ Namespace SolidEdge.Model
                         ' nongraphic can never have a graphic quantity count
                         _QuantityCount = 0
                         Try
+                            _QuantityNonGraphic = True
                             If (occDoc.HasNonGraphicQuantity) Then
                                 _QuantityValue = thisSubOcc.ThisAsOccurrence.NongraphicQuantity
                                 _QuantityDescription = thisSubOcc.ThisAsOccurrence.NongraphicDescription
@@ -414,7 +415,7 @@ Namespace SolidEdge.Model
             ' gives 5. A nongraphic document without a nongraphic quantity adds nothing.
             If (ModeEnableOccUserQuantity) Then
                 ' add an occurrence at this level
-                If (OccurrenceDocument.IsNonGraphic) Then
+                If (OccurrenceDocument IsNot Nothing AndAlso OccurrenceDocument.IsNonGraphic) Then
                     ' nongraphic can never have a graphic quantity count
                     If (OccurrenceDocument.HasNonGraphicQuantity) Then
                         ' The incoming node's count is 0, so its QuantityValue is its nongraphic
@@ -560,7 +561,7 @@ Namespace SolidEdge.Model
         Public Overrides Function ToString() As String
             Dim qtyText As String
             If (Me.QuantityNonGraphic) Then
-                If (QuantityNonGraphic) Then
+                If (OccurrenceDocument.HasNonGraphicQuantity) Then
                     qtyText = String.Format("QNG={0}{1}", QuantityValue, QuantityDescription)
                 Else
                     qtyText = String.Format("NG='{0}'", QuantityDescription)
