@@ -9,7 +9,7 @@ Imports VALRETIA.Framework.IO
 ''' Per-user form settings kept as XML text. The attributes control how each property is shown in a
 ''' property grid.
 ''' </summary>
-Friend Class ToolPrivateOptions
+Public Class ToolPrivateOptions
 
   Public Const FORM_DEF_X = 10
   Public Const FORM_DEF_Y = 120
