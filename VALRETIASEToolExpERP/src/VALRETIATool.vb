@@ -170,6 +170,8 @@ Public Class VALRETIATool
 
   Public Function GetCommandText(ByVal i As Short) As String Implements IPBUTool.GetCommandText
 
+    Dim _RC As Integer
+    If _Commands Is Nothing Then Return _Nls.GetNLString("VALRETIATool.ToolName", _RC)
     Return _Commands.CommandInfos(i).CommandText
 
   End Function
@@ -186,7 +188,9 @@ Public Class VALRETIATool
   ''' </summary>
   Public Function GetCommandStatusBar(ByVal i As Short) As String Implements IPBUTool.GetCommandStatusBar
 
-    If _InitErrorText = "" Then
+    If _Commands Is Nothing Then
+      Return _InitErrorText
+    ElseIf _InitErrorText = "" Then
       Return _Commands.CommandInfos(i).CommandStatusText
     Else
       Return _InitErrorText & vbCr & _Commands.CommandInfos(i).CommandStatusText
@@ -285,6 +289,7 @@ Public Class VALRETIATool
   Public Function GetEnvironmentCommands(EnvCatid As String) As Collection(Of Integer) Implements IPBUTool.GetEnvironmentCommands
 
     Dim _result As Collection(Of Integer) = Nothing
+    If _Commands Is Nothing Then Return _result
     For Each _env As EnvCommands In _Commands.Environments
       If EnvCatid.ToLower = _env.Catid Then
         _result = _env.CommandIDs
