@@ -70,9 +70,9 @@ Friend Class frmMain
         ' The constructor takes the range followed by the fine, medium, coarse and very coarse
         ' values, and the bound grid uses the same column order. "-" means the class has no value
         ' for that range.
-        Tolerances(Index) = New Tolerance(MainNLS.GetNLString("Classes.Range", mLangID, "0,5", "3"), "±0,05", "±0,1", "±0,15", "-")
+        Tolerances(Index) = New Tolerance(MainNLS.GetNLString("Classes.Range", mLangID, "0,5", "3"), "±0,05", "±0,1", "±0,2", "-")
         Index += 1
-        Tolerances(Index) = New Tolerance(MainNLS.GetNLString("Classes.Range", mLangID, "3", "6"), "±0,05", "±0,1", "±0,2", "±0,5")
+        Tolerances(Index) = New Tolerance(MainNLS.GetNLString("Classes.Range", mLangID, "3", "6"), "±0,05", "±0,1", "±0,3", "±0,5")
         Index += 1
         Tolerances(Index) = New Tolerance(MainNLS.GetNLString("Classes.Range", mLangID, "6", "30"), "±0,1", "±0,2", "±0,5", "±1")
         Index += 1

@@ -43,11 +43,11 @@ Public Class GeneralTolTests
         Dim L3 = Dimension("L3")                      ' 3 mm: still "over 0,5 to 3"
         Assert.True(GenTolFunctions.SetDim(L3, Frm.DataGridTol, VALRETIA.SETool.GeneralTol.VALRETIATool.ToolNls))
         Assert.Equal(FS.DimDispTypeConstants.igBaseTolDisplay, L3.DisplayType)
-        Assert.Equal("+0.15", L3.PrimaryUpperTolerance)
-        Assert.Equal("-0.15", L3.PrimaryLowerTolerance)
+        Assert.Equal("+0.2", L3.PrimaryUpperTolerance)
+        Assert.Equal("-0.2", L3.PrimaryLowerTolerance)
         L3.Xml.SetAttributeValue("Value", "0.0030001")  ' over 3 to 6
         GenTolFunctions.SetDim(L3, Frm.DataGridTol, VALRETIA.SETool.GeneralTol.VALRETIATool.ToolNls)
-        Assert.Equal("+0.2", L3.PrimaryUpperTolerance)
+        Assert.Equal("+0.3", L3.PrimaryUpperTolerance)
         Frm.Close()
     End Sub
 
