@@ -289,9 +289,9 @@ Partial Class CommandHandler
     ' Idle Handler
     Private Sub CmdIdleHandler(ByVal lCount As Integer, ByRef pbMore As Boolean)
         If Not _IsDeactivated Then
-            ' Only for floating forms of commands without a dialog flag. A minimized app hides the
+            ' Only for floating forms of commands with a dialog flag. A minimized app hides the
             ' form; otherwise it is raised each idle cycle.
-            If Not _CmdDefinition.DoDialog And _CmdDefinition.DialogFloating Then
+            If _CmdDefinition.DoDialog And _CmdDefinition.DialogFloating Then
                 ' always show (visible only works in floating mode) and place it top most in case of real modalless
                 If VALRETIATool.SEApplication.WindowState = SolidEdgeFramework_VALRETIA.SolidEdgeConstants.WindowState.igWinStateMinimized Then
                     FormSwitchDisplay(False)
