@@ -59,11 +59,11 @@ Public Class VALRETIATool
         End If
     End Function
     ''' <summary>
-    ''' When SEApplication is Nothing the given GlobalPath is not passed on and "" is used instead.
+    ''' When SEApplication is Nothing the given GlobalPath is still passed on.
     ''' </summary>
     Public Overloads Function InitializeToolEx(ByVal Language As String, ByRef SEApplication As Object, ByVal GlobalPath As String) As Boolean Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUTool.InitializeToolEx
         If SEApplication Is Nothing Then
-            Return Initialize(Language, Nothing, Nothing, "")
+            Return Initialize(Language, Nothing, Nothing, GlobalPath)
         Else
             Return Initialize(Language, Nothing, TryCast(SEApplication, SolidEdgeFramework_VALRETIA.Application), GlobalPath)
         End If
