@@ -6,7 +6,7 @@ Imports System.Xml.Serialization
 ''' Private option object, to create a new setting add a new property in the class
 ''' </summary>
 ''' <remarks></remarks>
-Friend Class ToolPrivateOptions
+Public Class ToolPrivateOptions
 
     ' Template variables
 
