@@ -503,7 +503,7 @@ Friend Class SEAddinTools
 					End If
 				End If
 
-				If CommandName = "" Then
+				If CommandName = "" Or aToolURL = "" Then
 					Return aToolURL
 				Else
 					' A command inside a release info page gets its own page when ToolName plus
@@ -1068,6 +1068,7 @@ Friend Class SEAddinTools
 						Try
 							_Logger.DebugFormat("Copy {0} to {1}", aFile.Name, aDestLanguagesPath)
 							aFile.CopyTo(Path.Combine(aDestLanguagesPath, aFile.Name), True)
+							RemoveReadOnlyAttribute(Path.Combine(aDestLanguagesPath, aFile.Name))
 							aCount += 1
 						Catch ex As Exception
 							_Logger.ErrorFormat("Global preferences Copy Error: {0}", ex.Message)
@@ -1102,9 +1103,9 @@ Friend Class SEAddinTools
 				Dim aInterval As TimeSpan
 				Try
 					aDate = CType(aDateStr, Date)
-					' Returning here still runs the Finally block. The offline flag, the offline
-					' hours and a possible reset of the sync date are therefore applied on both
-					' the success path and the date-error path.
+					' Returning here still runs the Finally block. The offline flag is therefore
+					' set on both the success path and the date-error path; the offline hours and
+					' a possible reset of the sync date only on the success path.
 					Return aValue
 				Catch ex As Exception 'Date format error
 					aValue = ""
@@ -1121,7 +1122,7 @@ Friend Class SEAddinTools
 						' TotalHours is rounded into an Integer; a sync 36.4 hours ago gives 36. A
 						' negative value means the saved sync date lies in the future, so it is
 						' reset to now.
-						_OfflineHours = aInterval.TotalHours
+						If aValue <> "" Then _OfflineHours = aInterval.TotalHours
 						If _OfflineHours < 0 Then
 							Microsoft.Win32.Registry.SetValue(aPath, REG_VAL_GLOB_SYNC_Date, Now())
 						End If
@@ -1206,10 +1207,9 @@ Friend Class SEAddinTools
 				If aTool.ToolShortName <> "" Then
 
 					aDoubleFlag = _SEAddinToolNames.ContainsKey(aTool.ToolShortName)
-					' The first file with a given short name owns the name lookup. A later file
-					' with the same name may still replace the indexed entry below without
-					' changing this lookup.
-					If Not aDoubleFlag Then _SEAddinToolNames.Add(aTool.ToolShortName, aTool)
+					' The name lookup holds only tools that are in the indexed list. A later file
+					' with the same name that replaces the indexed entry below replaces it in
+					' this lookup as well.
 
 					aTool.GetEnabled()
 					If aTool.ToolIndex = 0 Then
@@ -1227,6 +1227,7 @@ Friend Class SEAddinTools
 								Continue For
 							End If
 							_SEAddinTools.Add(aCount, aTool)
+							_SEAddinToolNames.Add(aTool.ToolShortName, aTool)
 						End If
 					ElseIf aTool.ToolIndex < 100 Then
 						aIndex = aTool.ToolIndex
@@ -1236,11 +1237,13 @@ Friend Class SEAddinTools
 										   aAssemblyName & "(" & _SEAddinToolNames(aTool.ToolShortName).AsmName & ")"
 							Else
 								_SEAddinTools.Add(aIndex, aTool)
+								_SEAddinToolNames.Add(aTool.ToolShortName, aTool)
 							End If
 						ElseIf aTool.ToolShortName = _SEAddinTools(aIndex).ToolShortName Then
 							If aTool.ToolSEVersion > _SEAddinTools(aIndex).ToolSEVersion Then
 								_SEAddinTools.Remove(aIndex)
 								_SEAddinTools.Add(aIndex, aTool)
+								_SEAddinToolNames(aTool.ToolShortName) = aTool
 							ElseIf aTool.ToolSEVersion = _SEAddinTools(aIndex).ToolSEVersion Then
 								aToolError &= (vbCrLf & String.Format("Tool {0} already loaded with same name " &
 								"and version = {1}, file {2} ",
@@ -1272,6 +1275,7 @@ Friend Class SEAddinTools
 			aValue = Microsoft.Win32.Registry.GetValue(aPath, REG_VAL_HELP_URL, REG_VAL_HELP_URL_DEFAULT).ToString
 		Catch ex As Exception
 			'use Web Help, if Release URL was not set in registry
+			aValue = REG_VAL_HELP_URL_DEFAULT
 		End Try
 
 		' "file:" in any letter case selects a local help folder; anything else is treated as a
@@ -1300,9 +1304,9 @@ Friend Class SEAddinTools
 		_HelpURLBase = "" : _HelpURLRelease = "" : _HelpURLReleaseDefault = "" : _HelpURLTools = "" : _HelpURLToolsDefault = ""
 
 		aHelpDir = StartURL
-		If StartURL.StartsWith("file:///") Then
+		If StartURL.ToLower.StartsWith("file:///") Then
 			aHelpDir = StartURL.Substring("file:///".Length)
-		ElseIf StartURL.StartsWith("file:") Then
+		ElseIf StartURL.ToLower.StartsWith("file:") Then
 			aHelpDir = StartURL.Substring("file:".Length)
 		End If
 		_HelpURLReleaseInfo = String.Format(RELEASE_FILE_NAME_FORMAT, SetupVersion.Minor)
