@@ -120,7 +120,7 @@ Friend Class EnvironmentInfo
     End Function
     ''' <summary>
     ''' A group name that already exists returns its existing key. Otherwise the code probes upward
-    ''' from toolGroupKey for a free key and stops once the key passes 100.
+    ''' from toolGroupKey until it reaches a free key.
     ''' </summary>
     Public Function AddGroupByKey(ByVal toolGroupKey As Integer, ByVal groupName As String) As Integer
         For grCount As Integer = 0 To Me.Groups.Count - 1
@@ -135,6 +135,9 @@ Friend Class EnvironmentInfo
                 'assume couldn't find a unique value.
                 Exit While
             End If
+        End While
+        While Me.Groups.ContainsKey(grIndex)
+            grIndex = grIndex + 1
         End While
         ' ToolConfiguredKey keeps the requested key, while Key gets the slot that was actually
         ' used.
@@ -190,7 +193,7 @@ Friend Class GroupInfo
     End Function
     ''' <summary>
     ''' A command with the same CombinedID returns its existing key. Otherwise the code probes
-    ''' upward from toolCommandKey for a free key and stops once the key passes 100.
+    ''' upward from toolCommandKey until it reaches a free key.
     ''' </summary>
     Friend Function AddCommandByKey(ByVal toolCommandKey As Integer, ByVal toolIndex As Integer, ByVal commandIndex As Short) As Integer
         Dim cmdTemp As New CommandInfo(toolIndex, commandIndex, toolCommandKey)
@@ -206,6 +209,9 @@ Friend Class GroupInfo
                 'assume couldn't find a unique value.
                 Exit While
             End If
+        End While
+        While CmdList.ContainsKey(cmdOn)
+            cmdOn = cmdOn + 1
         End While
         cmdTemp.Key = cmdOn
         CmdList.Add(cmdOn, cmdTemp)

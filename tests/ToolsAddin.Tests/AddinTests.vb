@@ -254,3 +254,23 @@ Public Class NoticeTests
     End Sub
 
 End Class
+
+''' <summary>
+''' The ribbon slots of groups and commands: a requested key that is taken moves up to the next free one.
+''' </summary>
+Public Class CommandDataTests
+
+    <Fact>
+    Public Sub KeysTakenUpTo101_NewGroupAndCommandAsking100_GetFreeKey102()
+        Dim env As New EnvironmentInfo With {.Groups = New SortedList(Of Integer, GroupInfo)}
+        env.AddGroupByKey(100, "A")
+        env.AddGroupByKey(101, "B")
+        Assert.Equal(102, env.AddGroupByKey(100, "C"))
+
+        Dim group As New GroupInfo("A", 100)
+        group.AddCommandByKey(100, 1, 0)
+        group.AddCommandByKey(101, 1, 1)
+        Assert.Equal(102, group.AddCommandByKey(100, 1, 2))
+    End Sub
+
+End Class
