@@ -70,9 +70,10 @@ Class InternetHelper
                 'Getting the Web Response.
                 Dim response As HttpWebResponse = request.GetResponse()
 
+                Dim statusCode As HttpStatusCode = response.StatusCode
                 response.Close()
-                logger.Debug($"Test URL: {url} => {response.StatusCode}")
-                Return (response.StatusCode = HttpStatusCode.OK)
+                logger.Debug($"Test URL: {url} => {statusCode}")
+                Return (statusCode = HttpStatusCode.OK)
 
             Catch ex As Exception
                 Return False
@@ -105,6 +106,8 @@ Class InternetHelper
         Catch exc As Exception
             logger.Warn(exc.Message)
             Return ""
+        Finally
+            WC.Dispose()
         End Try
 
         If My.Computer.FileSystem.FileExists(target) Then
