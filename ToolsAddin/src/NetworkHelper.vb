@@ -41,6 +41,8 @@ Class NetworkHelper
                     root = UNCBuffer.Trim
                     'Cut last char (NUL)
                     root = root.Remove(root.Length - 1, 1)
+                Else
+                    root = physDir.Root.FullName
                 End If
                 'Recombine the UNC to the original mapped path
                 Return Recombine(root, physDir)
