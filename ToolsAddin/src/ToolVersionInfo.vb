@@ -200,14 +200,14 @@ Friend Class ToolVersionInfo
 
     ''' <summary>
     ''' An empty Version (0.0) means "not newer": the current major is 0, the string does not parse,
-    ''' or the remote version is older.
+    ''' or the remote version is the same or older.
     ''' </summary>
     Private Shared Function GetNewerVersion(CurrentVersion As System.Version, NewVersion As String) As System.Version
         Dim newMPVersion As System.Version = Nothing
         If CurrentVersion.Major > 0 Then
             System.Version.TryParse(NewVersion, newMPVersion)
             If Not newMPVersion Is Nothing Then
-                If CurrentVersion.CompareTo(newMPVersion) <= 0 Then
+                If CurrentVersion.CompareTo(newMPVersion) < 0 Then
                     Return newMPVersion
                 End If
             End If
