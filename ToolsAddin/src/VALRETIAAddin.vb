@@ -342,6 +342,7 @@ Public Class VALRETIAAddin : Inherits SolidEdgeAddin
                 ' lists, plus CommandIcons, CommandStyles and the help lists, must hold the
                 ' same number of entries in the same order.
                 For i As Integer = 0 To .CommandIds.Count - 1
+                    ReleaseCOM(oLoadedButton)
                     oLoadedButton = oCommandBars.FindControl(SolidEdgeFramework_VALRETIA.SeControlType.seControlTypeCommandButton, .SECommandIds(i), Nothing, Nothing)
                     If Not oLoadedButton Is Nothing Then
                         ' The flag clears as soon as any button is found, but the loop still
@@ -559,6 +560,7 @@ Public Class VALRETIAAddin : Inherits SolidEdgeAddin
                         newVersionDialog.NewSeVersion = oNewSeVersion
                         newVersionDialog.NewVersion = oNewVersion
                         newVersionDialog.ShowDialog()
+                        newVersionDialog.Dispose()
                     Else
                         _Logger.Info("No new versions found")
                     End If
@@ -691,12 +693,12 @@ Public Class VALRETIAAddin : Inherits SolidEdgeAddin
             ' To specify that the add-in implements a particular Solid Edge
             ' category, add a subkey under the Implemented Categories key 
             ' using the category GUID as the name of the subkey.
-            rk.CreateSubKey("Implemented Categories\" + "{26B1D2D1-2B03-11d2-B589-080036E8B802}")
+            rk.CreateSubKey("Implemented Categories\" + "{26B1D2D1-2B03-11d2-B589-080036E8B802}").Close()
 
             ' One subkey per environment ID decides which environments the add-in connects to.
             For i As Integer = 0 To Env.Count - 1
                 Console.WriteLine("Register for environment " & Env.Values(i).ID & "(" & Env.Values(i).Name & ")")
-                rk.CreateSubKey("Environment Categories\" & Env.Values(i).ID)
+                rk.CreateSubKey("Environment Categories\" & Env.Values(i).ID).Close()
             Next
 
             Console.WriteLine("Assembly location " & System.IO.Path.GetDirectoryName(t.Assembly.Location))
