@@ -72,6 +72,8 @@ Class InternetHelper
         Catch ex As Exception
             logger.Warn(ex.Message)
             Return ""
+        Finally
+            wc.Dispose()
         End Try
         If My.Computer.FileSystem.FileExists(outFileName) Then
             Return outFileName
