@@ -644,7 +644,7 @@ AppExit:
                         End If
                     Else
                         Console.WriteLine(String.Format("Wrong Tool Version: {0} ""{1}"", Solid Edge Version is {2}",
-                                                        toolFound.SEToolInfo.ToolName, toolVersion, tools.SEVersion))
+                                                        toolVersion, toolFound.SEToolInfo.ToolName, tools.SEVersion))
                     End If
 
                 Catch ex As Exception
