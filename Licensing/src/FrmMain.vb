@@ -793,6 +793,8 @@ HandleErr:
                             tools.GlobalPathInfos.SaveGlobalPath(tools.GlobalPathInfos.DefaultPreferencesPath, tools.ToolPath)
 
                             txtGlobalPref.Text = tools.GlobalPathInfos.SavedPreferencesPath
+                            SetupGlobalPathDisplay(tools)
+                            SetupButtonsDependentOnGlobal(tools)
 
                         End If
                     End If
