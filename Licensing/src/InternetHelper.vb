@@ -70,9 +70,10 @@ Friend Class InternetHelper
             Dim request As HttpWebRequest = DirectCast(WebRequest.Create(url), HttpWebRequest)
             request.Method = "HEAD"
             Dim response As HttpWebResponse = DirectCast(request.GetResponse(), HttpWebResponse)
+            Dim statusCode As HttpStatusCode = response.StatusCode
             response.Close()
-            logger.Debug($"Test URL: {url} => {response.StatusCode}")
-            Return (response.StatusCode = HttpStatusCode.OK)
+            logger.Debug($"Test URL: {url} => {statusCode}")
+            Return (statusCode = HttpStatusCode.OK)
         Catch ex As Exception
             Return False
         End Try
@@ -99,6 +100,8 @@ Friend Class InternetHelper
         Catch ex As Exception
             logger.Warn(ex.Message)
             Return ""
+        Finally
+            clsWebClient.Dispose()
         End Try
 
         If My.Computer.FileSystem.FileExists(destinationFilePath) Then
