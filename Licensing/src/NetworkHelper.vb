@@ -36,6 +36,8 @@ Friend Class NetworkHelper
                     ' name.
                     root = uncpath.Trim
                     root = root.Remove(root.Length - 1, 1) '## remove null char
+                Else
+                    Return pathIn
                 End If
 
                 Return NetworkHelper.Recombine(root, di)
