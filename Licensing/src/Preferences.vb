@@ -253,9 +253,10 @@ Friend NotInheritable Class Preferences
     Private Sub PropValueChanged(s As Object, e As PropertyValueChangedEventArgs)
 
         ' An edit to FilePrefsVersion is not counted as a user change and never enables Save. The
-        ' grid's active control text is set back to ToolPrefsVersion.
+        ' object gets its old value back and the grid's active control text is set back to ToolPrefsVersion.
         If e.ChangedItem.Label = "FilePrefsVersion" Then
             Try
+                CType(s, PropertyGrid).SelectedObject.FilePrefsVersion = e.OldValue
                 CType(s, PropertyGrid).ActiveControl.Text = CType(s, PropertyGrid).SelectedObject.ToolPrefsVersion
             Catch ex As Exception
             End Try
@@ -270,9 +271,9 @@ Friend NotInheritable Class Preferences
 
 
     ''' <summary>
-    ''' Rotates up to ten numbered backups, then moves the live file to .bak0. With .bak0 to .bak9
+    ''' Rotates up to ten numbered backups, then copies the live file to .bak0. With .bak0 to .bak9
     ''' present, .bak9 is deleted, .bak8 becomes .bak9 and so on down to .bak0 becoming .bak1. The
-    ''' file is moved, not copied, so it stays absent until SaveUserChanges writes it again.
+    ''' file is copied, not moved, so it stays in place until SaveUserChanges writes it again.
     ''' </summary>
     Private Sub BackupOptionFile(Filename As String)
         Dim backupFile As String
@@ -289,9 +290,11 @@ Friend NotInheritable Class Preferences
                 System.IO.File.Move(backupFile, Filename & ".bak" & (i + 1).ToString)
             End If
         Next
-        ' After the loop backupFile holds the .bak0 name. If Filename does not exist this throws,
-        ' and the caller then skips saving.
-        System.IO.File.Move(Filename, backupFile)
+        ' After the loop backupFile holds the .bak0 name. If Filename does not exist there is
+        ' nothing to back up.
+        If System.IO.File.Exists(Filename) Then
+            System.IO.File.Copy(Filename, backupFile)
+        End If
     End Sub
 
 
