@@ -226,8 +226,8 @@ Friend Class ToolGlobalPath
             'Global path missing, Offline mode
             If Not String.IsNullOrEmpty(offlinePath) Then
                 path = SetOfflineMode(globalPath, offlinePath)
-                isOffline = True
-                globalPathExists = True
+                isOffline = (path <> "")
+                globalPathExists = isOffline
             Else
                 ' Use local default path
                 path = ""
@@ -397,7 +397,7 @@ Friend Class ToolGlobalPath
         ' IIf evaluates both branches, so the String.Format always runs.
         Dim msg As String = CStr(IIf(PathIsOffline, String.Format(" and is Offline since {0} hours", OfflineHours), " and is Online"))
         Dim pathStatus As String = CStr(IIf(PathExists, "exists", "not found"))
-        If PathExists Then msg = ""
+        If Not PathExists Then msg = ""
         _Logger.InfoFormat("Global path {0}{1}", pathStatus, msg)
     End Sub
 

@@ -95,6 +95,21 @@ Public Class LicensingTests
     End Sub
 
     ''' <summary>
+    ''' A network folder that cannot be reached and was never copied offline (no sync date): there
+    ''' is no offline copy, so the folder counts as not found, not as an offline folder "".
+    ''' </summary>
+    <Fact>
+    Public Sub UnreachableNetworkFolderNeverCopied_IsNotFound()
+        Using Reg As New RegistryPlaces
+            Reg.SetValue("HKEY_LOCAL_MACHINE\" & LoaderPlace.BASE & "\Version " & LoaderPlace.SE_MAJOR, "GlobalPreferencesPath", "\\nohost\share\prefs")
+            Dim Tools As New SEAddinTools(_Place.ToolsPath, False)
+            Assert.Equal("", Tools.GlobalPathInfos.PreferencesPath)
+            Assert.False(Tools.GlobalPathInfos.PathIsOffline)
+            Assert.False(Tools.GlobalPathInfos.PathExists)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' The live command texts the add-in asks for carry the icon file back.
     ''' </summary>
     <Fact>
