@@ -143,6 +143,8 @@ Friend Class ToolVersionInfo
 
         ' delete downloaded file
         System.IO.File.Delete(localFilePath)
+        _NewSEVersion = NewSolidEdgeMPString
+        _NewToolsVersion = NewToolsVersionString
         ' True when either the tools or the Solid Edge check found a version at least as new
         ' as the current one.
         Return newToolsVersionAvailable Or newSolidEdgeVersionAvailable

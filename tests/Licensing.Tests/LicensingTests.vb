@@ -124,4 +124,22 @@ Public Class LicensingTests
         Assert.Equal("LngSw.png", ImageFile)
     End Sub
 
+    ''' <summary>
+    ''' The version file of SE Tools 2.5.0.0 on Solid Edge 226.0.3: newer versions are reported with
+    ''' their texts.
+    ''' </summary>
+    <Theory>
+    <InlineData("2.6.0.0", "226.0.5", True, "2.6.0.0", "Update 5")>
+    Public Sub VersionFile_OnlyNewerVersionsAreReported(toolsLine As String, seLine As String, expectNew As Boolean, expectTools As String, expectSE As String)
+        Using Server As New LocalServer
+            Server.Files.Add("/vartools/SETOOLS2.txt", "version:" & toolsLine & vbLf & "solidedge:" & seLine)
+            Dim Tools As New SEAddinTools(_Place.ToolsPath, False) ' finds the base URL, as the License Manager does
+            Dim Info As New ToolVersionInfo(Server.BaseURL)
+            Dim NewTools As String = "", NewSE As String = ""
+            Assert.Equal(expectNew, Info.NewVersionAvailable(New Version(2, 5, 0, 0), New Version(226, 0, 3, 0), NewTools, NewSE))
+            Assert.Equal({expectTools, expectSE}, {NewTools, NewSE})
+            Assert.Equal({expectTools, expectSE}, {Info.NewToolsVersion, Info.NewSEVersion})
+        End Using
+    End Sub
+
 End Class

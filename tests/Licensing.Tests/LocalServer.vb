@@ -2,14 +2,16 @@
 Imports System.Net
 
 ''' <summary>
-''' A web server on 127.0.0.1 that answers the base address with 200 and anything else with 404,
-''' so the base URL probe of the product finds it and no other address is asked.
+''' A web server on 127.0.0.1 that answers the base address and the paths in Files (with their text)
+''' with 200 and anything else with 404, so the base URL probe of the product finds it and no other
+''' address is asked.
 ''' </summary>
 Friend Class LocalServer
     Implements IDisposable
 
     Private ReadOnly _Listener As New HttpListener
     Public ReadOnly BaseURL As String
+    Public ReadOnly Files As New Dictionary(Of String, String)
 
     Public Sub New()
         Dim Probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
@@ -26,7 +28,13 @@ Friend Class LocalServer
         Try
             Dim Context As HttpListenerContext = _Listener.EndGetContext(result)
             _Listener.BeginGetContext(AddressOf Answer, Nothing)
-            Context.Response.StatusCode = If(Context.Request.Url.AbsolutePath = "/", 200, 404)
+            Dim Body As String = Nothing
+            Dim Found As Boolean = Files.TryGetValue(Context.Request.Url.AbsolutePath, Body)
+            Context.Response.StatusCode = If(Context.Request.Url.AbsolutePath = "/" OrElse Found, 200, 404)
+            If Found AndAlso Context.Request.HttpMethod = "GET" Then
+                Dim Bytes As Byte() = Text.Encoding.UTF8.GetBytes(Body)
+                Context.Response.OutputStream.Write(Bytes, 0, Bytes.Length)
+            End If
             Context.Response.Close()
         Catch ex As Exception
             ' listener stopped
