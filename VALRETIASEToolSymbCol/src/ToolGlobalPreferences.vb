@@ -136,7 +136,7 @@ Public Class ToolGlobalPreferences
     <Category("Class")>
     <Description("Version of these preferences = 1, do NOT change")>
     <DisplayName("FilePrefsVersion")>
-    <DefaultValue(1)>
+    <DefaultValue(0)>
     Public Property FilePrefsVersion As Integer
         Get
             Return _FilePrefsVersion
@@ -146,7 +146,7 @@ Public Class ToolGlobalPreferences
         End Set
     End Property
     ''' <summary>
-    ''' A new instance starts at 0, not at the DefaultValue of 1. Within this class only
+    ''' A new instance starts at 0, the same as the DefaultValue. Within this class only
     ''' UpgradeFromPreviousVersion sets it to 1.
     ''' </summary>
     Private _FilePrefsVersion As Integer = 0
