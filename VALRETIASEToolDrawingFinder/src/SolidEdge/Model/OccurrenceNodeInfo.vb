@@ -236,6 +236,7 @@ Friend Class OccurrenceNodeInfo
                     If occDoc.IsNonGraphic Then
                         _QuantityCount = 0
                         Try
+                            _QuantityNonGraphic = True
                             'Use the volume quanity information if set
                             If occDoc.HasNonGraphicQuantity Then
                                 ' SubOccurrence quantities are read through ThisAsOccurrence.
@@ -340,13 +341,13 @@ Friend Class OccurrenceNodeInfo
     ''' <summary>
     ''' Graphic items add the next occurrence's count. Non-graphic items add its QuantityValue only
     ''' when the document has a non-graphic quantity, otherwise nothing. With the mode off each
-    ''' occurrence adds 1. With the mode on, this node's OccurrenceDocument must not be Nothing.
+    ''' occurrence adds 1. With the mode on, a node without OccurrenceDocument counts as graphic.
     ''' </summary>
     Public Sub AddQuantity(ByVal NextOcc As OccurrenceNodeInfo)
         'Note that quanity is associaated with the occurrence that is counted for the assembly
         'NextOcc is a check on the next occurrence of this item into the assembly
         If (OccurrenceNodeInfo.ModeEnableOccUserQuantity) Then
-            If OccurrenceDocument.IsNonGraphic Then
+            If OccurrenceDocument IsNot Nothing AndAlso OccurrenceDocument.IsNonGraphic Then
                 If (OccurrenceDocument.HasNonGraphicQuantity) Then
                     ' NextOcc.QuantityValue returns its stored amount here because non-graphic
                     ' nodes have a count of 0.
@@ -389,7 +390,7 @@ Friend Class OccurrenceNodeInfo
         ' Output looks like "L1->Bolt:1(#=3, Q=6)", or for non-graphic items "L1->Paint:1(#=1,
         ' QNG=2.5Litre)". Value and description are joined without a separator.
         If (Me.QuantityNonGraphic) Then
-            If (Me.QuantityNonGraphic) Then
+            If (OccurrenceDocument.HasNonGraphicQuantity) Then
                 info = String.Format("QNG={0}{1}", Me.QuantityValue, Me.QuantityDescription)
             Else
                 info = String.Format("NG='{0}'", Me.QuantityDescription)
