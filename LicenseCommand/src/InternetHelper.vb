@@ -45,9 +45,10 @@ Class InternetHelper
             Dim request As System.Net.HttpWebRequest = System.Net.WebRequest.Create(url)
             request.Method = "HEAD"
             Dim response As System.Net.HttpWebResponse = request.GetResponse
+            Dim statusCode As HttpStatusCode = response.StatusCode
             response.Close()
-            logger.Debug(String.Format("Test URL: {0} => {1}", url, response.StatusCode))
-            Return (response.StatusCode = HttpStatusCode.OK)
+            logger.Debug(String.Format("Test URL: {0} => {1}", url, statusCode))
+            Return (statusCode = HttpStatusCode.OK)
         Catch ex As Exception
             Return False
         End Try
