@@ -22,6 +22,8 @@ Class NetworkHelper
         If WNetGetConnection(Dn, buf, DriveNameLen) = 0 Then
             Root = buf.Trim
             Root = Root.Remove(Root.Length - 1, 1)
+        Else
+            Return pathIn
         End If
         Return Recombine(Root, d)
     End Function
