@@ -145,8 +145,8 @@ Friend Class ToolVersionInfo
         System.IO.File.Delete(localFilePath)
         _NewSEVersion = NewSolidEdgeMPString
         _NewToolsVersion = NewToolsVersionString
-        ' True when either the tools or the Solid Edge check found a version at least as new
-        ' as the current one.
+        ' True when either the tools or the Solid Edge check found a version newer than the
+        ' current one.
         Return newToolsVersionAvailable Or newSolidEdgeVersionAvailable
     End Function
 
@@ -163,7 +163,7 @@ Friend Class ToolVersionInfo
 
         newVersionString = ""
 
-        ' The current version counts too, so an equal version also returns True.
+        ' Only a version newer than the current one returns True.
         Dim NewVersion As Version = GetNewerVersion(currentVersion, fields(1))
         If NewVersion.Major > 0 Then
             newVersionString = NewVersion.ToString
@@ -227,7 +227,7 @@ Friend Class ToolVersionInfo
     End Function
 
     ''' <summary>
-    ''' Returns the parsed file version when it is equal to or newer than CurrentVersion.
+    ''' Returns the parsed file version when it is newer than CurrentVersion.
     ''' Otherwise it returns 0.0, whose Major of 0 tells callers there is nothing newer.
     ''' </summary>
     Private Shared Function GetNewerVersion(CurrentVersion As Version,
@@ -245,10 +245,10 @@ Friend Class ToolVersionInfo
         Dim newVersion1 As Version = Nothing
         If Version.TryParse(NewVersion, newVersion1) Then
 
-            ' Return also same version number for patch version
-            If CurrentVersion.CompareTo(newVersion1) <= 0 Then
-                ' For example, current 224.0.3 with file 224.0.5 or 224.0.3 returns the file
-                ' version, while file 224.0.2 returns 0.0.
+            ' Return only a newer version number, an equal one is no update
+            If CurrentVersion.CompareTo(newVersion1) < 0 Then
+                ' For example, current 224.0.3 with file 224.0.5 returns the file version,
+                ' while file 224.0.3 or 224.0.2 returns 0.0.
                 Return newVersion1
             End If
 

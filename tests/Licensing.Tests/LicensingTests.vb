@@ -126,10 +126,11 @@ Public Class LicensingTests
 
     ''' <summary>
     ''' The version file of SE Tools 2.5.0.0 on Solid Edge 226.0.3: newer versions are reported with
-    ''' their texts.
+    ''' their texts, the installed ones are no update (License Manager: "SE Tools are up to date").
     ''' </summary>
     <Theory>
     <InlineData("2.6.0.0", "226.0.5", True, "2.6.0.0", "Update 5")>
+    <InlineData("2.5.0.0", "226.0.3.0", False, "", "")>
     Public Sub VersionFile_OnlyNewerVersionsAreReported(toolsLine As String, seLine As String, expectNew As Boolean, expectTools As String, expectSE As String)
         Using Server As New LocalServer
             Server.Files.Add("/vartools/SETOOLS2.txt", "version:" & toolsLine & vbLf & "solidedge:" & seLine)
