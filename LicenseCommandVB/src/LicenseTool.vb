@@ -444,7 +444,7 @@ ReadLicensesEndWithExitCode:
                                             Console.WriteLine(String.Format("Disable Tool: {0} ""{1}""", thisTool.ToolIndex, thisTool.ToolName))
                                         End If
                                     Else
-                                        Console.WriteLine(String.Format("Wrong Tool Version: {0} ""{1}"", Solid Edge Version is {2}", thisTool.ToolName, toolSEVersion, thisTools.SEVersion))
+                                        Console.WriteLine(String.Format("Wrong Tool Version: {0} ""{1}"", Solid Edge Version is {2}", toolSEVersion, thisTool.ToolName, thisTools.SEVersion))
                                     End If
                                 End If
                             Catch ex As Exception
