@@ -1012,8 +1012,8 @@ Friend Class SEAddinTools
 		If Not globalPathFound And isNetworkPath Then 'Offline
 			If offlinePath <> "" Then
 				aPath = ManageOnlineStatus(False, globalPath, offlinePath)
-				isOffline = True
-				globalPathFound = True  'use offline Folder
+				isOffline = (aPath <> "")
+				globalPathFound = isOffline  'use offline Folder
 			Else
 				aPath = ""
 			End If
