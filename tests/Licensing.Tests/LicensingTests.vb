@@ -95,6 +95,21 @@ Public Class LicensingTests
     End Sub
 
     ''' <summary>
+    ''' A network folder that cannot be reached and was never copied offline (no sync date): there
+    ''' is no offline copy, so the folder counts as not found, not as an offline folder "".
+    ''' </summary>
+    <Fact>
+    Public Sub UnreachableNetworkFolderNeverCopied_IsNotFound()
+        Using Reg As New RegistryPlaces
+            Reg.SetValue("HKEY_LOCAL_MACHINE\" & LoaderPlace.BASE & "\Version " & LoaderPlace.SE_MAJOR, "GlobalPreferencesPath", "\\nohost\share\prefs")
+            Dim Tools As New SEAddinTools(_Place.ToolsPath, False)
+            Assert.Equal("", Tools.GlobalPathInfos.PreferencesPath)
+            Assert.False(Tools.GlobalPathInfos.PathIsOffline)
+            Assert.False(Tools.GlobalPathInfos.PathExists)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' The live command texts the add-in asks for carry the icon file back.
     ''' </summary>
     <Fact>
@@ -107,6 +122,25 @@ Public Class LicensingTests
         Assert.True(Free.GetCurrentToolTexts(0, Caption, ToolTip, Description, ImageFile))
         Assert.Equal("Language", Caption)
         Assert.Equal("LngSw.png", ImageFile)
+    End Sub
+
+    ''' <summary>
+    ''' The version file of SE Tools 2.5.0.0 on Solid Edge 226.0.3: newer versions are reported with
+    ''' their texts, the installed ones are no update (License Manager: "SE Tools are up to date").
+    ''' </summary>
+    <Theory>
+    <InlineData("2.6.0.0", "226.0.5", True, "2.6.0.0", "Update 5")>
+    <InlineData("2.5.0.0", "226.0.3.0", False, "", "")>
+    Public Sub VersionFile_OnlyNewerVersionsAreReported(toolsLine As String, seLine As String, expectNew As Boolean, expectTools As String, expectSE As String)
+        Using Server As New LocalServer
+            Server.Files.Add("/vartools/SETOOLS2.txt", "version:" & toolsLine & vbLf & "solidedge:" & seLine)
+            Dim Tools As New SEAddinTools(_Place.ToolsPath, False) ' finds the base URL, as the License Manager does
+            Dim Info As New ToolVersionInfo(Server.BaseURL)
+            Dim NewTools As String = "", NewSE As String = ""
+            Assert.Equal(expectNew, Info.NewVersionAvailable(New Version(2, 5, 0, 0), New Version(226, 0, 3, 0), NewTools, NewSE))
+            Assert.Equal({expectTools, expectSE}, {NewTools, NewSE})
+            Assert.Equal({expectTools, expectSE}, {Info.NewToolsVersion, Info.NewSEVersion})
+        End Using
     End Sub
 
 End Class
