@@ -131,13 +131,6 @@ Friend Class EnvironmentInfo
         Dim grIndex As Integer = toolGroupKey
         While Me.Groups.ContainsKey(grIndex)
             grIndex = grIndex + 1
-            If grIndex > 100 Then
-                'assume couldn't find a unique value.
-                Exit While
-            End If
-        End While
-        While Me.Groups.ContainsKey(grIndex)
-            grIndex = grIndex + 1
         End While
         ' ToolConfiguredKey keeps the requested key, while Key gets the slot that was actually
         ' used.
@@ -203,13 +196,6 @@ Friend Class GroupInfo
             End If
         Next
         Dim cmdOn As Integer = toolCommandKey
-        While CmdList.ContainsKey(cmdOn)
-            cmdOn = cmdOn + 1
-            If cmdOn > 100 Then
-                'assume couldn't find a unique value.
-                Exit While
-            End If
-        End While
         While CmdList.ContainsKey(cmdOn)
             cmdOn = cmdOn + 1
         End While
