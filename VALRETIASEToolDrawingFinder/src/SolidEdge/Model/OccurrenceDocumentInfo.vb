@@ -461,11 +461,7 @@ Namespace SolidEdge.Model
                 End If
             End If
             If fileKey = "" Then
-                If SubOcc.Subassembly Then
-                    fileKey = SubOcc.SubOccurrenceFileName
-                Else
-                    fileKey = SubOcc.SubOccurrenceFileName
-                End If
+                fileKey = SubOcc.SubOccurrenceFileName
             End If
             Return fileKey
         End Function
