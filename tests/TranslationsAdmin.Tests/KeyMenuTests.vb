@@ -1,5 +1,8 @@
 Imports TranslationsAdmin
 
+' the key menu and the Change key dialog are forms: Mono's GDI+ must not build two at once
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' The key list's context menu as FormTransAdmin.DecideRightClickMenu picks it for the selected category (a right
 ''' click below the rows). The store is the shipped Preferences/Translations.xml with categories added in memory.
