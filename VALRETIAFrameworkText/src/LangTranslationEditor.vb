@@ -377,8 +377,7 @@ Public Class LangTranslationEditor
         Dim Ret As EEditError = EEditError.Undefined
         ' The key must be absent from the category in every language before it is added for Lang.
         If LangReader.TranslationCountByKey(Category, Key) = 0 Then
-            AddTranslation(Category, Lang, Key, PrimText)
-            Ret = EEditError.Success
+            Ret = If(AddTranslation(Category, Lang, Key, PrimText), EEditError.Success, EEditError.Invalid)
         Else
             Ret = EEditError.Exists
         End If
@@ -612,10 +611,10 @@ Public Class LangTranslationEditor
             TranslationStorage.DataIsChanged()
         Next
 
-        ' The second pass removes rows in any category whose Keyword equals CategoryName as
-        ' passed, which covers the translations of the category's own name.
+        ' The second pass removes the translations of the category's own name, which are stored
+        ' under CategoryID 0 with the uppercased name as Keyword.
         TrRows = TranslationStorage.Dataset.Tables("P_Translations").AsEnumerable.
-                Where(Function(L) L.Field(Of String)("Keyword") = CategoryName)
+                Where(Function(L) L.Field(Of Int32)("CategoryID") = 0 And L.Field(Of String)("Keyword") = CategoryName.ToUpper)
         For i As Integer = TrRows.Count - 1 To 0 Step -1
             TrRows(i).Delete()
             TranslationStorage.DataIsChanged()

@@ -43,6 +43,19 @@ Public Class TranslationStoreTests
     End Sub
 
     <Fact>
+    Public Sub CategoryTranslations_DeleteTheCaptionAndNoKeyOfAnotherCategory()
+        Using f As New StoreFixture
+            Dim ed = f.OpenEditor()
+            Assert.True(ed.DeleteAllTranslationsForCategory("GENERAL"))
+            Assert.Equal("General settings", ed.TranslationReader.GetTranslation("MENU", "EN", "GENERAL"))
+            ' a name given in lower case still finds the stored uppercased caption
+            Assert.True(ed.AddCategoryTranslation("MENU", "DE", "Menü"))
+            Assert.True(ed.DeleteAllTranslationsForCategory("menu"))
+            Assert.Empty(ed.GetCategoriesTranslated(2))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CategoryCaptions_ComeOnlyFromCategoryZero()
         Using f As New StoreFixture
             Dim ed = f.OpenEditor()
@@ -65,6 +78,8 @@ Public Class TranslationStoreTests
             Assert.Equal(LangTranslationEditor.EEditError.Success, ed.ValidateKey("Maybe", "GENERAL"))
             Assert.Equal(LangTranslationEditor.EEditError.Success, ed.AddKey("GENERAL", "EN", "Maybe", "Maybe"))
             Assert.Equal(1, ed.TranslationReader.TranslationCountByKey("GENERAL", "Maybe"))
+            ' an unknown category adds nothing and says so
+            Assert.Equal(LangTranslationEditor.EEditError.Invalid, ed.AddKey("NOPE", "EN", "Maybe", "Maybe"))
 
             Assert.Equal(LangTranslationEditor.EEditError.Success, ed.ChangeKey("GENERAL", "EN", "No", "No", "Never", "Never"))
             Assert.Equal("Never", ed.TranslationReader.GetTranslation("GENERAL", "EN", "Never"))
